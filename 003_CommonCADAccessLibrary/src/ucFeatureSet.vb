@@ -1,0 +1,3 @@
+Public Class ucFeatureSet
+
+End Class

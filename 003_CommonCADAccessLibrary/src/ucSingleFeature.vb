@@ -1,0 +1,3 @@
+Public Class ucSingleFeature
+
+End Class

@@ -1,0 +1,14 @@
+Imports System.Windows.Controls
+''' <summary>
+''' Must match x:Class in its XAML for InitializeComponent to resolve.
+''' </summary>
+Public Class UcFeatureBasicProperties_Slot
+    Public Sub New()
+
+        ' This call is required by the designer.
+        InitializeComponent()
+
+        ' Add any initialization after the InitializeComponent() call.
+
+    End Sub
+End Class

@@ -1,0 +1,13 @@
+''' <summary>
+''' Must match x:Class in its XAML for InitializeComponent to resolve.
+''' </summary>
+Public Class UcPCDBasicScan
+    Public Sub New()
+
+        ' This call is required by the designer.
+        InitializeComponent()
+
+        ' Add any initialization after the InitializeComponent() call.
+
+    End Sub
+End Class

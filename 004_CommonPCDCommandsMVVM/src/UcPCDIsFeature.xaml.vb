@@ -1,0 +1,7 @@
+Imports Common.ProcessINSFile
+
+''' <summary>
+''' Has an Expander_IsConstructedFeature element but adds no members of its own.
+''' </summary>
+Public Class UcPCDIsFeature
+End Class

@@ -1,0 +1,8 @@
+Imports Common.ProcessINSFile
+
+''' <summary>
+''' Hosts a SimplePropertyGrid named Test but adds no members of its own.
+''' </summary>
+Public Class UcPCDIsModal
+
+End Class

@@ -1,0 +1,7 @@
+Imports Common.PCDWrapper
+
+''' <summary>
+''' Adds no members beyond those generated from its XAML markup.
+''' </summary>
+Public Class UcVWSlot
+End Class

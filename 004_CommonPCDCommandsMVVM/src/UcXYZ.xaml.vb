@@ -1,0 +1,8 @@
+Imports Common.PCDWrapper
+
+''' <summary>
+''' Adds no members beyond those generated from its XAML markup.
+''' </summary>
+Public Class UcXYZ
+
+End Class
