@@ -393,16 +393,16 @@ Public Class ClsIgesHeader
             HeaderList.Add(GetHollerithString(ProductIdentificationForTheReceivingSystem))
             ' F6 always writes six decimals, so 1.0 becomes "1.000000" and 0.01 becomes
             ' "0.010000".
-            HeaderList.Add(String.Format("{0:F6}", ModelSpaceScale))
+            HeaderList.Add(String.Format(Globalization.CultureInfo.InvariantCulture, "{0:F6}", ModelSpaceScale))
             HeaderList.Add(UnitFlags)
             HeaderList.Add(GetHollerithString(UnitString))
             ' An unset nullable value gives an empty string here, leaving an empty field between
             ' two commas.
             HeaderList.Add(MaximumNumberOfLineWeightGradations.ToString)
-            HeaderList.Add(WidthOfMaximumLineWeightInUnits.ToString)
+            HeaderList.Add(If(WidthOfMaximumLineWeightInUnits?.ToString(Globalization.CultureInfo.InvariantCulture), ""))
             HeaderList.Add(GetHollerithString(DateAndTimeOfExchangeFileGeneration))
-            HeaderList.Add(String.Format("{0:F6}", MinimumResolutionOrGranularityOfTheModel))
-            HeaderList.Add(String.Format("{0:F6}", ApproximateMaximumCoordinateValueOccurringInTheModel))
+            HeaderList.Add(String.Format(Globalization.CultureInfo.InvariantCulture, "{0:F6}", MinimumResolutionOrGranularityOfTheModel))
+            HeaderList.Add(String.Format(Globalization.CultureInfo.InvariantCulture, "{0:F6}", ApproximateMaximumCoordinateValueOccurringInTheModel))
             HeaderList.Add(GetHollerithString(NameOfAuthor))
             HeaderList.Add(GetHollerithString(AuthorsOrganization))
             HeaderList.Add(FlagValueCorrespondingToTheVersionOfTheSpecification)
@@ -465,7 +465,7 @@ Public Class ClsIgesHeader
                 ' Columns 73 to 80 hold the section letter and line number, so the data part of a
                 ' line may hold at most 72 characters. A buffer of exactly 72 does not trigger a
                 ' split.
-                If HeaderString.Length > 72 Then
+                Do While HeaderString.Length > 72 AndAlso (isStringIndex OrElse isIntegerIndex OrElse isRealIndex)
                     ' Every position from 1 to 26 is in one of the arrays, so for a list of up to
                     ' 26 items this check always passes and any buffer over 72 characters is
                     ' split.
@@ -480,7 +480,8 @@ Public Class ClsIgesHeader
                         HeaderLines.Add(strLine)
                         HeaderString = [Rem]
                     End If
-                End If
+                    index = HeaderLines.Count + 1
+                Loop
                 If itm = _HeaderList.Count - 1 Then
                     ' With the defaults and '.' as decimal separator, the whole header is the 71
                     ' characters

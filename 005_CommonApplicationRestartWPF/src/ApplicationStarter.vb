@@ -14,7 +14,7 @@ End Class
 ''' </summary>
 Friend Module ApplicationStarter
     Private Const ConstClassName As String = "ApplicationStarter"
-    Friend friendTraceListener As Diagnostics.TextWriterTraceListener
+    Friend friendTraceListener As System.Diagnostics.TextWriterTraceListener
     Private ReadOnly ApplicationStarterPresenter As New ClsApplicationStarterPresenter
     ''' <summary>
     ''' Evaluating DirAppData here creates the folder, so the FileStream in CreateLogFile has a
@@ -129,6 +129,7 @@ Friend Module ApplicationStarter
 
                 ' Start the process.
                 objProcess.Start()
+                result = 0
 
                 ' Logs the elapsed time since StartTime, including the wait.
                 Trace.WriteLine($"{sMethodDisplay} {DateHelper.GetFormattedTimeSpan(StartTime)}")
@@ -281,7 +282,7 @@ Friend Module ApplicationStarter
         Dim sMethodName As String = $"{ConstClassName} - {NameOf(GetFilesToDelete)}"
 
         Try
-            Dim arrayFullFileNames As String() = _sFilesToDelete.Split(","c, StringSplitOptions.RemoveEmptyEntries)
+            Dim arrayFullFileNames As String() = _sFilesToDelete.Split({","c}, StringSplitOptions.RemoveEmptyEntries)
             Trace.WriteLine($"[#2500] {sMethodName} raw: '{_sFilesToDelete}' - entries: {arrayFullFileNames.Length}")
 
             For Each sFullFileName As String In arrayFullFileNames.ToList()
