@@ -8,10 +8,11 @@ Module Program
         Dim part As String = If(args.Length > 0, args(0), "")
         Dim rest As String() = args.Skip(1).ToArray()
         Select Case part
+            Case "001" : Example001.Run(rest)
             Case "002" : Example002.Run(rest)
             Case "008" : Example008.Run(rest)
             Case Else
-                Console.WriteLine("Usage: Examples <part> [arguments]   parts: 002 008")
+                Console.WriteLine("Usage: Examples <part> [arguments]   parts: 001 002 008")
         End Select
     End Sub
 

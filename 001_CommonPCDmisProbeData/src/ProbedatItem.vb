@@ -57,7 +57,7 @@ Public Class ProbedatItem
 		Try
 			If Key IsNot Nothing Then
 				' Probe / Connect Name
-				_ItemName = Key.Split(" "c, StringSplitOptions.None)(0)
+				_ItemName = Key.Split(New Char() {" "c}, StringSplitOptions.None)(0)
 			End If
 
 			_ParentProbedatItem = ConnectedProbedatItem
@@ -74,7 +74,7 @@ Public Class ProbedatItem
 					' are reported and skipped, and parsing goes on.
 					If line.StartsWith("connect", StringComparison.CurrentCulture) Then
 
-						sArr = line.Split(" "c, StringSplitOptions.None)
+						sArr = line.Split(New Char() {" "c}, StringSplitOptions.None)
 						If sArr.Length = 8 Then
 							Connect = New Connect(sArr)
 							If ConnectDictionary Is Nothing Then
@@ -91,7 +91,7 @@ Public Class ProbedatItem
 					ElseIf line.StartsWith("ITEM:", StringComparison.CurrentCulture) Then
 						' "ITEM: TESASTAR_MP" gives connection type TESASTAR_MP, which IsProbe
 						' recognises. Any other part count is reported and skipped.
-						sArr = line.Split(" "c, StringSplitOptions.None)
+						sArr = line.Split(New Char() {" "c}, StringSplitOptions.None)
 						If sArr.Length = 2 Then
 							_ConnectionType = sArr(1)
 						Else
@@ -121,7 +121,7 @@ Public Class ProbedatItem
 
 			' The address is inherited only when the parent exists, has connects and holds a
 			' positive address.
-			If ConnectedProbedatItem IsNot Nothing AndAlso ConnectedProbedatItem.ConnectDictionary.Count > 0 AndAlso ConnectedProbedatItem.iConnectionAddress > 0 Then
+			If ConnectedProbedatItem IsNot Nothing AndAlso ConnectedProbedatItem.ConnectDictionary IsNot Nothing AndAlso ConnectedProbedatItem.ConnectDictionary.Count > 0 AndAlso ConnectedProbedatItem.iConnectionAddress > 0 Then
 				iConnectionAddress = ConnectedProbedatItem.iConnectionAddress
 
 			End If

@@ -22,8 +22,8 @@ Public Class ProbedatItemsCollection
 			If LinesPerItemDictionary Is Nothing Then Return
 
 			For Each itemEntry As KeyValuePair(Of String, List(Of String)) In LinesPerItemDictionary
-				' This constructor sets only ItemName. Lines, connects and autojoints stay unset.
-				Dim newProbedatItem As New ProbedatItem(itemEntry)
+				' The key and lines are parsed into connects, connection type and autojoints.
+				Dim newProbedatItem As New ProbedatItem(itemEntry.Key, itemEntry.Value, Nothing)
 				Me.Add(newProbedatItem)
 
 			Next

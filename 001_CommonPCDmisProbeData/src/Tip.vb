@@ -45,18 +45,17 @@ Public Class Tip
 			Dim sRegExPattern As String
 			Dim regMatch As Match
 
-			' One digit, a colon, a space, then letters, digits, underscores or hyphens, in any
-			' case. Regex.Match returns the first hit, so "12: T1A0" yields "2: T1A0" and tip
-			' number 2.
-			sRegExPattern = "[0-9][:][ ][A-Z0-9_-]*"
+			' Digits, a colon, a space, then letters, digits, underscores or hyphens, in any
+			' case. Regex.Match returns the first hit, so "12: T1A0" yields tip number 12.
+			sRegExPattern = "[0-9]+[:][ ][A-Z0-9_-]*"
 			' A Nothing tip name makes Regex.Match throw, which ends in the warning and rethrow
 			' below.
 			regMatch = Regex.Match(TipnameInProbeFile, sRegExPattern, RegexOptions.IgnoreCase)
 			If regMatch.Success Then
 				Dim sTipName As String = regMatch.Value
 				' A successful match holds exactly one colon, so this split gives two parts and
-				' the first is a single digit.
-				sArr = regMatch.Value.Split(":"c, StringSplitOptions.None)
+				' the first is the number.
+				sArr = regMatch.Value.Split(New Char() {":"c}, StringSplitOptions.None)
 
 				If sArr.Length = 2 Then
 					If Integer.TryParse(sArr(0), _Tipnummer) = False Then
@@ -68,15 +67,15 @@ Public Class Tip
 
 			_ParentProbedatItem = ConnectedProbedatItem
 			For Each line As String In ListOfLinesPerItem
-				' The item name is taken only when the line holds exactly one colon. Name and type
-				' are set only when that name splits into exactly two space-separated parts.
+				' The item name is everything after the first colon, trimmed. Name and type are set
+				' only when that name splits into exactly two space-separated parts.
 				If line.StartsWith("ITEM", StringComparison.CurrentCulture) Then
 					'ITEM: 0: WS5253_13 - QP_I7610
-					sArr = line.Split(":"c, StringSplitOptions.None)
+					sArr = line.Split(New Char() {":"c}, 2)
 					If sArr.Length = 2 Then
-						_ItemName = sArr(1)
+						_ItemName = sArr(1).Trim
 					End If
-					sArr = ItemName.Split(" "c, StringSplitOptions.None)
+					sArr = ItemName.Split(New Char() {" "c}, StringSplitOptions.None)
 					If sArr.Length = 2 Then
 						_TipName = sArr(0)
 						_Type = sArr(1)
@@ -87,11 +86,11 @@ Public Class Tip
 					' count. Fields 1-3 are the point, 4-6 the direction, 8 the diameter and 9 the
 					' type. Field 7 is not read. CDbl reads with the current culture, and a
 					' non-numeric field throws.
-					sArr = line.Trim.Split(" "c, StringSplitOptions.None)
+					sArr = line.Trim.Split(New Char() {" "c}, StringSplitOptions.None)
 					If sArr.Length = 10 Then
-						_Point = New Point(CDbl(sArr(1)), CDbl(sArr(2)), CDbl(sArr(3)))
-						_Vector = New Vektor3(CDbl(sArr(4)), CDbl(sArr(5)), CDbl(sArr(6)))
-						_Diameter = CDbl(sArr(8))
+						_Point = New Point(Double.Parse(sArr(1), Globalization.CultureInfo.InvariantCulture), Double.Parse(sArr(2), Globalization.CultureInfo.InvariantCulture), Double.Parse(sArr(3), Globalization.CultureInfo.InvariantCulture))
+						_Vector = New Vektor3(Double.Parse(sArr(4), Globalization.CultureInfo.InvariantCulture), Double.Parse(sArr(5), Globalization.CultureInfo.InvariantCulture), Double.Parse(sArr(6), Globalization.CultureInfo.InvariantCulture))
+						_Diameter = Double.Parse(sArr(8), Globalization.CultureInfo.InvariantCulture)
 						' When the ITEM line comes first, the type read here replaces the one
 						' taken from the item name.
 						_Type = sArr(9)
@@ -106,7 +105,7 @@ Public Class Tip
 			' The address is inherited only from a parent with connects and a positive address.
 			' Otherwise it stays 0.
 			If ConnectedProbedatItem IsNot Nothing Then
-				If ConnectedProbedatItem.ConnectDictionary.Count > 0 Then
+				If ConnectedProbedatItem.ConnectDictionary IsNot Nothing AndAlso ConnectedProbedatItem.ConnectDictionary.Count > 0 Then
 					If ConnectedProbedatItem.iConnectionAddress > 0 Then
 						iConnectionAddress = ConnectedProbedatItem.iConnectionAddress
 					End If
