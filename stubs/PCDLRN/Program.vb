@@ -1,0 +1,196 @@
+' Stand-in for the measuring program's automation library (host program, not rebuilt): application, part programs and command lists, kept in memory.
+Imports System.Runtime.InteropServices
+
+<ProgId("PCDLRN.Application")>
+Public Class Application
+    Public Property Visible As Boolean
+    Public Property StatusBar As String = ""
+    Public ReadOnly Property PartPrograms As New PartPrograms(Me)
+
+    Public ReadOnly Property FullName As String
+        Get
+            Return GetType(Application).Assembly.Location
+        End Get
+    End Property
+
+    Public ReadOnly Property ActivePartProgram As PartProgram
+        Get
+            Return PartPrograms.Active
+        End Get
+    End Property
+End Class
+
+Public Interface IPartPrograms
+    ReadOnly Property Parent As Application
+End Interface
+
+Public Class PartPrograms
+    Implements IPartPrograms
+    Private ReadOnly L As New List(Of PartProgram)
+    Friend Active As PartProgram
+
+    Friend Sub New(app As Application)
+        Parent = app
+    End Sub
+
+    Public ReadOnly Property Parent As Application Implements IPartPrograms.Parent
+
+    Public ReadOnly Property Count As Integer
+        Get
+            Return L.Count
+        End Get
+    End Property
+
+    ' 1-based; Nothing when out of range.
+    Default Public ReadOnly Property Item(index As Integer) As PartProgram
+        Get
+            Return If(index >= 1 AndAlso index <= L.Count, L(index - 1), Nothing)
+        End Get
+    End Property
+
+    ' A new, empty part program; it becomes the active one.
+    Public Function Add(name As String) As PartProgram
+        Active = New PartProgram(Me, name)
+        L.Add(Active)
+        Return Active
+    End Function
+End Class
+
+Public Interface IPartProgram
+    ReadOnly Property CadModel As CadModel
+End Interface
+
+Public Class PartProgram
+    Implements IPartProgram
+
+    Friend Sub New(pps As PartPrograms, name As String)
+        Parent = pps
+        FullName = name
+        Commands = New Commands(Me)
+        CadModel = New CadModel(Me)
+    End Sub
+
+    Public ReadOnly Property Parent As PartPrograms
+    Public ReadOnly Property FullName As String
+    Public ReadOnly Property Commands As Commands
+    Public ReadOnly Property CadModel As CadModel Implements IPartProgram.CadModel
+    Public Property CurrentArm As PPArm
+    Public Property ConnectedToSlave As Boolean
+
+    Public ReadOnly Property Application As Application
+        Get
+            Return Parent.Parent
+        End Get
+    End Property
+End Class
+
+' The program's command list: 1-based, new commands go after the insertion point, which then moves onto them.
+Public Class Commands
+    Friend ReadOnly L As New List(Of Rec)
+    Private Ip As Rec
+    Private LastUid As Integer
+    Private Shared LastProgram As Integer
+    Private ReadOnly Hi As Integer = Threading.Interlocked.Increment(LastProgram)
+
+    Friend Sub New(pp As PartProgram)
+        Parent = pp
+    End Sub
+
+    Public ReadOnly Property Parent As PartProgram
+
+    Public ReadOnly Property Count As Integer
+        Get
+            Return L.Count
+        End Get
+    End Property
+
+    Private Function H(r As Rec) As Command
+        Return If(r Is Nothing, Nothing, New Command(Me, r))
+    End Function
+
+    ' By ID (a String) or by 1-based position; Nothing when absent. Item is also called as a statement, so it is a method and At the default.
+    Public Function Item(index As Object) As Command
+        If TypeOf index Is String Then Return H(L.FindLast(Function(r) String.Equals(r.Id, CStr(index), StringComparison.OrdinalIgnoreCase)))
+        Dim i As Integer = CInt(index)
+        Return If(i >= 1 AndAlso i <= L.Count, H(L(i - 1)), Nothing)
+    End Function
+
+    Default Public ReadOnly Property At(index As Object) As Command
+        Get
+            Return Item(index)
+        End Get
+    End Property
+
+    Public Function Add(type As OBTYPE, Optional autoPosition As Boolean = True) As Command
+        LastUid += 1
+        Dim r As New Rec With {.T = type, .Hi = Hi, .Lo = LastUid, .Arm = CInt(Parent.CurrentArm)}
+        L.Insert(If(Ip Is Nothing, L.Count, L.IndexOf(Ip) + 1), r)
+        Ip = r
+        Return H(r)
+    End Function
+
+    Public Sub InsertionPointAfter(cmd As Command)
+        Ip = cmd?.R
+    End Sub
+
+    Friend Sub Remove(r As Rec)
+        Dim i As Integer = L.IndexOf(r)
+        If i < 0 Then Return
+        If Ip Is r Then Ip = If(i > 0, L(i - 1), Nothing)
+        L.RemoveAt(i)
+    End Sub
+
+    Public Function FindByUniqueID(hi As Integer, lo As Integer) As Command
+        Return H(L.Find(Function(r) r.Hi = hi AndAlso r.Lo = lo))
+    End Function
+
+    ' 1-based position, 0 when the command is not in this list.
+    Public Function IndexOf(cmd As Command) As Integer
+        Return L.IndexOf(cmd.R) + 1
+    End Function
+
+    Public ReadOnly Property LastCommand As Command
+        Get
+            Return H(L.LastOrDefault())
+        End Get
+    End Property
+
+    Public ReadOnly Property CurrentCommand As Command
+        Get
+            Return H(If(Ip, L.LastOrDefault()))
+        End Get
+    End Property
+
+    ' The last alignment start or recall at or before the insertion point.
+    Public ReadOnly Property CurrentAlignment As Command
+        Get
+            Dim i As Integer = If(Ip Is Nothing, L.Count - 1, L.IndexOf(Ip))
+            Do While i >= 0 AndAlso L(i).T <> OBTYPE.START_ALIGN AndAlso L(i).T <> OBTYPE.RECALL_ALIGN
+                i -= 1
+            Loop
+            Return If(i < 0, Nothing, H(L(i)))
+        End Get
+    End Property
+End Class
+
+Public Class ToolkitInternalCommands
+    Friend ReadOnly L As New List(Of Command)
+
+    Friend Sub New(owner As Command)
+        Parent = owner
+    End Sub
+
+    Public ReadOnly Property Parent As Command
+
+    Public ReadOnly Property Count As Integer
+        Get
+            Return L.Count
+        End Get
+    End Property
+
+    Public ReadOnly Property Item(index As Integer) As Command
+        Get
+            Return L(index - 1)
+        End Get
+    End Property
+End Class
