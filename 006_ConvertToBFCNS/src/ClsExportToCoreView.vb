@@ -38,7 +38,7 @@ Public Class ClsExportToCoreView
 
             ' The Progress is created on the calling thread, so the status bar is updated
             ' there and not from the worker.
-            Dim progress = New Progress(Of ClsStatusBarInfo)(AddressOf progress_ProgressChanged)
+            Dim progress As IProgress(Of ClsStatusBarInfo) = New Progress(Of ClsStatusBarInfo)(AddressOf progress_ProgressChanged)
             Dim i_CSVFeatures = i_VM_MainWindow.FeaturesInExecutionOrder
 
             Await Task.Run(

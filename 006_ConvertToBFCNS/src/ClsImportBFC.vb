@@ -73,6 +73,7 @@ Public Class ClsImportBFC
                     Dim FeatureLoader As New RshKernel.Feature.MMFeatureStatic
                     ' LoadBFC fills aFeatures.
                     FeatureLoader.LoadBFC(BFCFileName, aFeatures, Nothing)
+                    If i_VM_MainWindow IsNot Nothing Then i_VM_MainWindow.IMMFeatureList = aFeatures
 
                     For Each item In aFeatures
                         Dim aCircle = TryCast(item, RshKernel.Feature.MMF_Circle)

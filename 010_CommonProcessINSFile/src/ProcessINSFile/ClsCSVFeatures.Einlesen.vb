@@ -1,0 +1,106 @@
+Imports System.ComponentModel
+Imports System.Globalization
+Imports System.IO
+
+Partial Public Module ProcessINSFile
+
+    Partial Public Class ClsCSVFeatures
+
+        ''' <summary>
+        ''' Reads a CSV file into CSVFeatures, after what it holds already. One record a line, fields
+        ''' separated by ";", the first field the record kind; empty lines and lines starting with
+        ''' "#" are skipped. Numbers use a decimal point.
+        '''   SET;name                      the following FEAT records belong to this set ("SET;" ends it)
+        '''   FEAT;name;type;method;X;Y;Z;I;J;K;I1;J1;K1;I2;J2;K2;Var1;Var2;Thick;Attr1;RoleName;Orient;Flip(0/1)
+        '''   TXT;feature;comment line
+        '''   TOL;feature;type;name;lower;upper;outputflag(0/1)[;axis letter]
+        '''   MST;feature;strategy name;value
+        '''   OPR;name;operation type;main feature[;feature...]   (the main feature is its first feature)
+        ''' A record names only features read before it. A wrong record throws a FormatException
+        ''' naming the file and line.
+        ''' </summary>
+        Public Sub Einlesen_CSVDatei(sFileName As String,
+                                     CSVFeatures As ClsCSVFeatures,
+                                     _CSVSettings As oCSVSettings,
+                                     Operation As ENUM_OPERATION,
+                                     Loc_AsyncWorker As BackgroundWorker,
+                                     e As DoWorkEventArgs)
+            CSVFeatures.CSVSettings = _CSVSettings
+            Dim currentSet As CSV_SET = Nothing
+            Dim lineNumber = 0
+
+            For Each line In File.ReadLines(sFileName)
+                lineNumber += 1
+                If Loc_AsyncWorker IsNot Nothing AndAlso Loc_AsyncWorker.CancellationPending Then
+                    e.Cancel = True
+                    Return
+                End If
+                If line.Trim() = "" OrElse line.StartsWith("#") Then Continue For
+
+                Dim f = line.Split(";"c)
+                Dim Field = Function(index As Integer) If(index < f.Length, f(index).Trim(), "")
+                Dim Feature = Function(index As Integer) As ClsCSVFeature
+                                  Dim found = CSVFeatures.FindCSVFeatureByName(Field(index))
+                                  If found Is Nothing Then Throw New FormatException($"{sFileName}, line {lineNumber}: unknown feature '{Field(index)}'")
+                                  Return found
+                              End Function
+
+                Select Case Field(0).ToUpperInvariant()
+                    Case "SET"
+                        currentSet = If(Field(1) = "", Nothing, New CSV_SET With {.Name = Field(1)})
+
+                    Case "FEAT"
+                        Dim aFeature As New ClsCSVFeature With {
+                            .ID = Field(1), .CSVFeatureName = Field(1), .CSVFullFileName = sFileName,
+                            .CSVFeatureType = Field(2), .VWMP = Field(3),
+                            .X = Field(4), .Y = Field(5), .Z = Field(6),
+                            .IUnflipped = Field(7), .JUnflipped = Field(8), .KUnflipped = Field(9),
+                            .I1 = Field(10), .J1 = Field(11), .K1 = Field(12),
+                            .I2 = Field(13), .J2 = Field(14), .K2 = Field(15),
+                            .Var1 = Field(16), .Var2 = Field(17), .Thick = Field(18), .Attr1 = Field(19),
+                            .RoleName = Field(20), .Orient = Field(21), .IsMarkedForFlipVector = Field(22) = "1",
+                            .ParentCSV_SET = currentSet, .Parent = CSVFeatures}
+                        aFeature.I = Flip(aFeature.IUnflipped, aFeature.IsMarkedForFlipVector)
+                        aFeature.J = Flip(aFeature.JUnflipped, aFeature.IsMarkedForFlipVector)
+                        aFeature.K = Flip(aFeature.KUnflipped, aFeature.IsMarkedForFlipVector)
+                        CSVFeatures.FindPCDTypeAndAssignAssociatedImage(aFeature)
+                        CSVFeatures.AllCSVFeaturesAndOperations.Add(aFeature)
+
+                    Case "TXT"
+                        Feature(1).TXT.Items.Add(String.Join(";", f.Skip(2)))
+
+                    Case "TOL"
+                        Feature(1).TG.TolItems.Add(New CSV_TOL With {
+                            .Type = Field(2), .Name = Field(3), .Lower = Field(4), .Upper = Field(5),
+                            .OutputFlag = Field(6), .AxisLetter = Field(7)})
+
+                    Case "MST"
+                        Feature(1).MST.ParamPairs.Add(New oParamPair(Field(2), Field(3)))
+
+                    Case "OPR"
+                        Dim aOPR As New CSV_OPR With {.ID = Field(1), .Name = Field(1), .OperationType = Field(2), .CSVFullFileName = sFileName}
+                        For index = 3 To f.Length - 1
+                            aOPR.FeatureInExecutionOrder.Add(Feature(index))
+                        Next
+                        If aOPR.FeatureInExecutionOrder.Count = 0 Then Throw New FormatException($"{sFileName}, line {lineNumber}: operation without features")
+                        aOPR.CSVFeature = aOPR.FeatureInExecutionOrder(0)
+                        aOPR.AssociateImageFromOPRType()
+                        CSVFeatures.AllCSVFeaturesAndOperations.Add(aOPR)
+
+                    Case Else
+                        Throw New FormatException($"{sFileName}, line {lineNumber}: unknown record '{Field(0)}'")
+                End Select
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' The vector component reversed when the feature is marked for flipping.
+        ''' </summary>
+        Private Shared Function Flip(value As String, isFlipped As Boolean) As String
+            If Not isFlipped OrElse value = "" Then Return value
+            Return (0 - ToDouble(value)).ToString(CultureInfo.InvariantCulture)
+        End Function
+
+    End Class
+
+End Module

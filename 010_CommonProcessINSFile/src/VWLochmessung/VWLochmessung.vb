@@ -1,0 +1,216 @@
+Imports Common.Math.WAI
+Imports Common.ProcessINSFile.ProcessINSFile
+
+' The hit pattern of a VW hole measurement (VW 10126): the hits, edge points and approach moves that the
+' writers of Common.WriteToPCD turn into part-program commands. All points and vectors are in CAD coordinates.
+' "FlipDependent" members give the data for the side the feature is measured from: with the feature's
+' IsMarkedForFlipVector set, every vector is reversed (the points stay).
+Namespace VWLochmessung
+
+    Friend Module FlipHelper
+        Friend Function IsFlipped(ByVal Feature As ClsCSVFeature) As Boolean
+            Return Feature IsNot Nothing AndAlso Feature.IsMarkedForFlipVector
+        End Function
+    End Module
+
+    Public Class ClsVWHit
+        Public Property ID As String
+        Public Property VP As VectorPoint
+        Public Property MoveToApproachHit As ClsMove
+
+        Public Sub New()
+            VP = New VectorPoint
+        End Sub
+
+        Public Sub New(ByVal Point As Point, ByVal Vector As Vektor3, Optional ByVal ID As String = "")
+            VP = New VectorPoint(Point, Vector)
+            Me.ID = ID
+        End Sub
+
+        Public Property Point As Point
+            Get
+                Return VP.Point
+            End Get
+            Set(value As Point)
+                VP.Point = value
+            End Set
+        End Property
+
+        Public Property Vector As Vektor3
+            Get
+                Return VP.Vector
+            End Get
+            Set(value As Vektor3)
+                VP.Vector = value
+            End Set
+        End Property
+
+        ''' <summary>A copy with the vector reversed when Flip is set.</summary>
+        Public Function Flipped(ByVal Flip As Boolean) As ClsVWHit
+            If Not Flip Then Return Me
+            Return New ClsVWHit(Point, -Vector, ID) With {.MoveToApproachHit = MoveToApproachHit}
+        End Function
+    End Class
+
+    Public Class ClsVWHits
+        Inherits List(Of ClsVWHit)
+
+        ''' <summary>The IDs of the hits in the part program, in order.</summary>
+        Public ReadOnly Property HitsList As List(Of String)
+            Get
+                Return Me.Select(Function(h) h.ID).ToList
+            End Get
+        End Property
+
+        Public Function FlipDependent(ByVal Flip As Boolean) As ClsVWHits
+            Dim res As New ClsVWHits
+            res.AddRange(Me.Select(Function(h) h.Flipped(Flip)))
+            Return res
+        End Function
+    End Class
+
+    ''' <summary>Hits on a surface, with the surface vector.</summary>
+    Public Class ClsVWSurfaceHits
+        Inherits ClsVWHits
+        Public Property Vektor As Vektor3
+    End Class
+
+    ''' <summary>An edge point: the hit on the feature, the hit on the surface beside it and the IDs they got.</summary>
+    Public Class ClsVWEdgePoint
+        Public Property HitOnFeature As ClsVWHit
+        Public Property HitOnSurface As ClsVWHit
+        Public Property ProjectedPointsOnPlaneID As String
+
+        Public ReadOnly Property HitOnFeatureID As String
+            Get
+                Return HitOnFeature?.ID
+            End Get
+        End Property
+    End Class
+
+    Public Class ClsVWEdgePoints
+        Inherits List(Of ClsVWEdgePoint)
+
+        Public Property Feature As ClsCSVFeature
+
+        Public ReadOnly Property FeatureHitsList As List(Of ClsVWHit)
+            Get
+                Return Me.Select(Function(e) e.HitOnFeature).ToList
+            End Get
+        End Property
+
+        Public ReadOnly Property FeatureHitsIDList As List(Of String)
+            Get
+                Return Me.Select(Function(e) e.HitOnFeatureID).ToList
+            End Get
+        End Property
+
+        Public ReadOnly Property SurfaceHitsIDList As List(Of String)
+            Get
+                Return Me.Where(Function(e) e.HitOnSurface IsNot Nothing).Select(Function(e) e.HitOnSurface.ID).ToList
+            End Get
+        End Property
+
+        Public ReadOnly Property GetVWGEdgePointHitsListFlipDependent As IEnumerable(Of ClsVWEdgePoint)
+            Get
+                Return Me.Select(Function(e) New ClsVWEdgePoint With {.HitOnFeature = e.HitOnFeature?.Flipped(IsFlipped(Feature)),
+                                     .HitOnSurface = e.HitOnSurface?.Flipped(IsFlipped(Feature)), .ProjectedPointsOnPlaneID = e.ProjectedPointsOnPlaneID})
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>A move to a point (CAD coordinates), written in the current alignment.</summary>
+    Public Class ClsMove
+        Public Property Point As Point
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(ByVal Point As Point)
+            Me.Point = Point
+        End Sub
+
+        Public Sub WriteMove(ByRef cmd As PCDLRN.Command)
+            ' Common.Math's Point.ToLocalCoordinates(cmd).WriteMoveCommand(cmd), as the writers of 007 call it.
+            CObj(Point).ToLocalCoordinates(cmd).WriteMoveCommand(cmd)
+        End Sub
+    End Class
+
+    ''' <summary>The approach moves of a feature, for both sides of the sheet.</summary>
+    Public Class ClsFeatureMoves
+        Public Property Feature As ClsCSVFeature
+        Public Property CentralMoveToApproachFeature As Point
+        Public Property CentralMoveToApproachFeatureFlipped As Point
+        Public Property MoveToApproachVap As ClsMove
+        Public Property MoveToApproachVapFlipped As ClsMove
+
+        Public Function GetCentralMoveToApproachFeatureFlipDependent() As Point
+            Return If(IsFlipped(Feature), CentralMoveToApproachFeatureFlipped, CentralMoveToApproachFeature)
+        End Function
+
+        Public ReadOnly Property MoveToApproachVapFlipDependent As ClsMove
+            Get
+                Return If(IsFlipped(Feature), MoveToApproachVapFlipped, MoveToApproachVap)
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>Measuring principle data of a hole: moves, edge points and the IDs of the hits used in the calculation.</summary>
+    Public Class ClsMP
+        Public Property Moves As ClsFeatureMoves
+        Public Property HasErrorsDuringAccessCAD As Boolean
+        Public Property VWEdgePoints As ClsVWEdgePoints
+        Public Property RLKFeatureHitsFürBerechnung As New List(Of String)
+        Public Property RLKFeatureHitsAufKurzerSeiteList As New List(Of String)
+    End Class
+
+    ''' <summary>Measuring principle data of a rectangular hole (EK).</summary>
+    Public Class ClsEK
+        Inherits ClsMP
+    End Class
+
+    ''' <summary>All hits of one VW hole measurement.</summary>
+    Public Class ClsVWLochMessung
+        Public Property Feature As ClsCSVFeature
+        Public Property MP As ClsMP
+        Public Property AlignHits As New ClsVWHits
+        Public Property FeatHits As New ClsVWHits
+        Public Property FeatHitsAtMeasureDepth As New ClsVWHits
+        Public Property VapHits As New ClsVWHits
+        Public Property LagebestHits As New ClsVWHits
+        Public Property PlaneOnTopHits As New ClsVWSurfaceHits
+        Public Property Istebene1Hits As New ClsVWSurfaceHits
+        Public Property MoveToApproachVAP As ClsMove
+        Public Property PrehitDistance As Double
+        Public Property PrehitDistanceFlipped As Double
+        ''' <summary>IDs of the hits projected into the nominal plane, filled by the writers.</summary>
+        Public Property ProjectedPointsOnPlaneID As New List(Of String)
+
+        Public Function GetIstebene1HitsFlipDependent() As ClsVWSurfaceHits
+            Dim res As New ClsVWSurfaceHits With {.Vektor = If(IsFlipped(Feature) AndAlso Istebene1Hits.Vektor IsNot Nothing, -Istebene1Hits.Vektor, Istebene1Hits.Vektor)}
+            res.AddRange(Istebene1Hits.FlipDependent(IsFlipped(Feature)))
+            Return res
+        End Function
+
+        Public Function GetVAPFlipDependent() As ClsVWHit
+            Return VapHits.FirstOrDefault?.Flipped(IsFlipped(Feature))
+        End Function
+
+        Public Function GetVWEdgePointsFlipDependent() As ClsVWEdgePoints
+            Return MP?.VWEdgePoints
+        End Function
+
+        Public Function GetFeatureHitsAtMeasureDepthFlipDependent() As ClsVWHits
+            Return FeatHitsAtMeasureDepth.FlipDependent(IsFlipped(Feature))
+        End Function
+
+        Public Function GetProjectedFeatureHits() As List(Of String)
+            Return ProjectedPointsOnPlaneID
+        End Function
+
+        Public Function GetPrehitDistanceFlipDependent() As Double
+            Return If(IsFlipped(Feature), PrehitDistanceFlipped, PrehitDistance)
+        End Function
+    End Class
+
+End Namespace

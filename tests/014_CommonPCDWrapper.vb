@@ -1,0 +1,73 @@
+Imports Common.PCDWrapper
+Imports PCDLRN
+
+''' <summary>The rules the command tree (004), the writers (007) and the CAD access views (003) rest on.</summary>
+Public Class CommonPCDWrapperTests
+
+    Private Shared Function NewProgram(ParamArray Types As OBTYPE()) As PartProgram
+        Dim PP As PartProgram = New Application().PartPrograms.Add("C:\Parts\Door.prg")
+        For n As Integer = 0 To Types.Length - 1
+            PP.Commands.Add(Types(n), True).ID = "C" & (n + 1)
+        Next
+        Return PP
+    End Function
+
+    ''' <summary>The part program read into wrappers, in order and with the flags of each command's type, the same on one or three threads.</summary>
+    <Fact>
+    Public Sub WrappedCommands_KeepOrderAndFlags_OnAnyNumberOfThreads()
+        Dim PP = NewProgram(OBTYPE.START_ALIGN, OBTYPE.CIRCLE, OBTYPE.CONCIRCLE, OBTYPE.BASICHIT, OBTYPE.MOVEPT)
+        Dim W = New ClsPPWrapper(PP).WrappedCommands
+        Assert.Equal({"C1", "C2", "C3", "C4", "C5"}, W.ToArray.Select(Function(c) c.ID))
+        Assert.True(W.Item(0).IsAlignment)
+        Assert.True(W.Item(1).IsMeasuredFeature AndAlso Not W.Item(1).IsConstructedFeature)
+        Assert.True(W.Item(2).IsConstructedFeature AndAlso Not W.Item(2).IsMeasuredFeature)
+        Assert.True(W.Item(3).IsHit AndAlso W.Item(4).IsMove AndAlso Not W.Item(4).IsFeature)
+        Assert.Equal(W.ToArray.Select(Function(c) c.ID), New ClsCommandsWrapper(PP.Commands, 3).ToArray.Select(Function(c) c.ID))
+        Assert.Equal(4, W.Item(3).Index)
+        Assert.Equal("C2", New ClsPPWrapper(PP).WrappedCommandsPCD.ItemInPP("c2").ID)
+        Assert.Null(New ClsPPWrapper(PP).WrappedCommandsPCD.ItemInPP("C9"))
+    End Sub
+
+    ''' <summary>Read areas cover 1..Count once, in order, one per thread even when there are fewer commands than threads.</summary>
+    <Fact>
+    Public Sub CreateReadAreas_SplitsEvenlyAndAlwaysGivesOnePerThread()
+        Assert.Equal({"1-4", "5-7", "8-10"}, ClsReadArea.CreateReadAreas(10, 3).Select(Function(a) $"{a.StartIndex}-{a.EndIndex}"))
+        Assert.Equal({"1-1", "2-2", "3-2", "3-2"}, ClsReadArea.CreateReadAreas(2, 4).Select(Function(a) $"{a.StartIndex}-{a.EndIndex}"))
+    End Sub
+
+    ''' <summary>A UID finds its command after commands were inserted before it; the group written around new commands is found and deleted as a whole.</summary>
+    <Fact>
+    Public Sub UidAndGroup_FindCommandAfterInsertsAndDeleteWholeGroup()
+        Dim PP = NewProgram(OBTYPE.CIRCLE, OBTYPE.LINE)
+        Dim Cmds = PP.Commands
+        Dim Uid As New ClsUID(Cmds.Item(2))
+        Cmds.InsertionPointAfter(Cmds.Item(1))
+        Cmds.Add(OBTYPE.POINT, True)
+        Assert.Equal("C2", Uid.FindCommandAndPositionCursorBehindIt().ID)
+
+        Dim Cursor = Uid.CreateAndWriteGroupToPCD(Cmds.Item(3), "GRP")
+        Dim Vp As New ClsWrapperVectorPoint(New Common.Math.WAI.Point(1, 2, 3), New Common.Math.WAI.Vektor3(0, 0, 1), "")
+        Vp.SchreibeVektorpunkt(Cursor, "P1")
+        Vp.SchreibeVektorpunkt(Cursor, "P2")
+        Assert.Equal("PC_GROUPEND", Uid.Group.CloseGroupAndPositionCursonBehindEndGroupCommand().Type.ToString())
+        Assert.Equal({"C1", "", "C2", "GRP", "P1", "P2", ""}, Enumerable.Range(1, Cmds.Count).Select(Function(i) Cmds.Item(i).ID))
+        Assert.Equal("3", Cmds.Item("P1").GetText(ENUM_FIELD_TYPES.eFeatK_NomPosz, 0))
+
+        Dim Found As New ClsGroup(Uid, Cmds)
+        Assert.Equal("P2", Found.EndGroupUid.FindCommandAndPositionCursorAboveIt().ID)
+        Found.Delete()
+        Assert.Equal(3, Cmds.Count)
+    End Sub
+
+    ''' <summary>The prehit in force is the last MODAL_PREHITDIST before the command, 0 without one.</summary>
+    <Fact>
+    Public Sub GetCurrentPrehit_TakesLastPrehitBeforeTheCommand()
+        Dim PP = NewProgram(OBTYPE.CIRCLE, OBTYPE.MODAL_PREHITDIST, OBTYPE.LINE, OBTYPE.MODAL_PREHITDIST, OBTYPE.POINT)
+        PP.Commands.Item(2).PutText("2.5", ENUM_FIELD_TYPES.FLD_DISTANCE, 0)
+        PP.Commands.Item(4).PutText("4", ENUM_FIELD_TYPES.FLD_DISTANCE, 0)
+        Assert.Equal(0.0, New ClsCommandWrapper(PP.Commands.Item(1)).GetCurrentPrehit())
+        Assert.Equal(2.5, New ClsCommandWrapper(PP.Commands.Item(3)).GetCurrentPrehit())
+        Assert.Equal(4.0, New ClsCommandWrapper(PP.Commands.Item(5)).GetCurrentPrehit())
+    End Sub
+
+End Class
