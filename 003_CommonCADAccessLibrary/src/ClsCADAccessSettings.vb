@@ -260,7 +260,7 @@ Public Class ClsCADAccessSettings
     ''' This creates or overwrites the file. Exceptions are not caught here and go to the caller.
     ''' </summary>
     Public Sub XMLSerialize(ByVal Dateiname As String)
-        Dim wxs = New Xml.Serialization.XmlSerializer(GetType(ClsCADAccessSettings))
+        Dim wxs = New System.Xml.Serialization.XmlSerializer(GetType(ClsCADAccessSettings))
         Dim wsw As New IO.StreamWriter(Dateiname)
         wxs.Serialize(wsw, Me)
         wsw.Flush()
@@ -284,7 +284,7 @@ Public Class ClsCADAccessSettings
 
             Dim _Type As Type = GetType(ClsCADAccessSettings)
             Dim _Name As String = _Type.FullName
-            _XmlSerializer = New Xml.Serialization.XmlSerializer(_Type)
+            _XmlSerializer = New System.Xml.Serialization.XmlSerializer(_Type)
             _FileInfo = New IO.FileInfo(Dateiname)
             If _FileInfo.Exists Then
                 _StreamReader = New IO.StreamReader(Dateiname)

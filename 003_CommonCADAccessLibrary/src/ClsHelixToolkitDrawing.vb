@@ -18,7 +18,7 @@ Public Class ClsHelixToolkitDrawing
     ''' Erstellt eine Pfeil-Geometrie aus Zylinder und Kegel.
     ''' </summary>
     Public Shared Sub DrawVectorPointAsArrow(
-                                            VP As Common.Math.SOLLETIX.VectorPoint,
+                                            VP As Common.Math.WAI.VectorPoint,
                                             modelGroup As Model3DGroup,
                                             arrowLength As Double,
                                             sphereDiameter As Double,

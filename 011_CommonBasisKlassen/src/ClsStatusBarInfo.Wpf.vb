@@ -4,5 +4,16 @@ Partial Public Class ClsStatusBarInfo
     ''' Whether the status bar's progress part is shown (WPF, so .NET Framework only).
     ''' </summary>
     Public Property Visibility As System.Windows.Visibility
+    ''' <summary>The state of the status bar's first progress bar.</summary>
+    Public Property ProgressbarOne As ClsProgressbar
+End Class
+
+''' <summary>One progress bar's state as a report carries it.</summary>
+Public Class ClsProgressbar
+    Public Property Text As String
+    Public Property Visibility As System.Windows.Visibility
+    Public Property IsIndeterminate As Boolean
+    Public Property Maximum As Double
+    Public Property Value As Double
 End Class
 #End If

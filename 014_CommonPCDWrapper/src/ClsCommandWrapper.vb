@@ -35,10 +35,9 @@ Public Class ClsCommandWrapper
         End Get
     End Property
 
-    ''' <summary>The type as text (the stand-in has no description of its own).</summary>
     Public ReadOnly Property TypeDescription As String
         Get
-            Return Cmd.Type.ToString()
+            Return Cmd.TypeDescription
         End Get
     End Property
 
@@ -103,10 +102,9 @@ Public Class ClsCommandWrapper
             Return Cmd.BothArms
         End Get
     End Property
-    ' Late bound: the PCDLRN stand-in does not yet have Command.Skipped.
     Public ReadOnly Property Skipped As Boolean
         Get
-            Return CObj(Cmd).Skipped
+            Return Cmd.Skipped
         End Get
     End Property
 

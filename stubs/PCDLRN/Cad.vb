@@ -121,9 +121,10 @@ Public Class CadPointsOnSurface
         End Get
     End Property
 
+    ' 1-based, as the callers read it (1 to Count).
     Public ReadOnly Property Item(index As Integer) As CadPointOnSurface
         Get
-            Return L(index)
+            Return L(index - 1)
         End Get
     End Property
 End Class
@@ -135,15 +136,23 @@ End Class
 Public Class CadPolyLinesOnSurface
     Friend ReadOnly L As New List(Of CadPolyLineOnSurface)
 
+    Friend Sub New(model As CadModel)
+        Parent = model
+    End Sub
+
+    ' The CAD model that made the section.
+    Public ReadOnly Property Parent As CadModel
+
     Public ReadOnly Property Count As Integer
         Get
             Return L.Count
         End Get
     End Property
 
+    ' 1-based, as the callers read it (1 to Count).
     Public ReadOnly Property Item(index As Integer) As CadPolyLineOnSurface
         Get
-            Return L(index)
+            Return L(index - 1)
         End Get
     End Property
 End Class
@@ -192,19 +201,19 @@ Public Class CadModel
     End Function
 
     Public Function CADSlice(x As Double, y As Double, z As Double, i As Double, j As Double, k As Double, tolerance As Double) As CadPolyLinesOnSurface
-        Return New CadPolyLinesOnSurface()
+        Return New CadPolyLinesOnSurface(Me)
     End Function
 
     Public Function CADSliceEx(x As Double, y As Double, z As Double, i As Double, j As Double, k As Double, tolerance As Double, projectPoints As Boolean, sortPolylines As Boolean, cutoffDistance As Double, tessellation As Double) As CadPolyLinesOnSurface
-        Return New CadPolyLinesOnSurface()
+        Return New CadPolyLinesOnSurface(Me)
     End Function
 
     Public Function CadCollectionSlice(collection As ENUM_CAD_COLLECTIONS, x As Double, y As Double, z As Double, i As Double, j As Double, k As Double, tolerance As Double) As CadPolyLinesOnSurface
-        Return New CadPolyLinesOnSurface()
+        Return New CadPolyLinesOnSurface(Me)
     End Function
 
     Public Function CadCollectionSliceEx(collection As ENUM_CAD_COLLECTIONS, x As Double, y As Double, z As Double, i As Double, j As Double, k As Double,
                                          tolerance As Double, projectPoints As Boolean, sortPolylines As Boolean, cutoffDistance As Double, tessellation As Double) As CadPolyLinesOnSurface Implements ICadModel.CadCollectionSliceEx
-        Return New CadPolyLinesOnSurface()
+        Return New CadPolyLinesOnSurface(Me)
     End Function
 End Class

@@ -4,7 +4,7 @@
 Friend Class Rec
     Friend T As OBTYPE
     Friend Hi, Lo, Arm As Integer
-    Friend Marked, ShowIDOnCad As Boolean
+    Friend Marked, ShowIDOnCad, Skipped As Boolean
     Friend ReadOnly F As New Dictionary(Of String, String)
     Friend ReadOnly Toolkit As New Dictionary(Of String, Object)
     Friend Feat As FeatCmd, Dimn As DimensionCmd, Align As AlignCmnd, Move As MoveCmd
@@ -114,6 +114,23 @@ Public Class Command
         Set(value As Boolean)
             R.Marked = value
         End Set
+    End Property
+
+    ' Set when the command is marked to be skipped in execution.
+    Public Property Skipped As Boolean
+        Get
+            Return R.Skipped
+        End Get
+        Set(value As Boolean)
+            R.Skipped = value
+        End Set
+    End Property
+
+    ' The host describes each command in words; the stand-in gives the name of its type.
+    Public ReadOnly Property TypeDescription As String
+        Get
+            Return R.T.ToString()
+        End Get
     End Property
 
     Public Property ShowIDOnCad As Boolean

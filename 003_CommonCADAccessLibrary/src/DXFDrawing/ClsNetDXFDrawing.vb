@@ -12,14 +12,14 @@ Namespace DXFDrawing
     ''' </summary>
     Public Class ClsNetDXFDrawing
         Private Const ConstClassName = "ClsNetDXFDrawing"
-        Public Shared Sub DrawVectorPointAsArrow(VP As Common.Math.SOLLETIX.VectorPoint, doc As netDxf.DxfDocument, Optional color As netDxf.AciColor = Nothing)
+        Public Shared Sub DrawVectorPointAsArrow(VP As Common.Math.WAI.VectorPoint, doc As netDxf.DxfDocument, Optional color As netDxf.AciColor = Nothing)
             Dim MethodName As String = String.Format("{0}´- {1}", ConstClassName, "DrawVectorPointAsArrow")
             Try
                 If color Is Nothing Then
                     color = netDxf.AciColor.Yellow
                 End If
-                Dim Startpunkt As Common.Math.SOLLETIX.Point = VP.Point
-                Dim Vector As Common.Math.SOLLETIX.Vektor3 = VP.Vector
+                Dim Startpunkt As Common.Math.WAI.Point = VP.Point
+                Dim Vector As Common.Math.WAI.Vektor3 = VP.Vector
                 Dim pfeilLaenge As Double = 5
                 ' The vector is not normalized here, so the line is 5 times its magnitude long.
                 ' Start (10,0,0) with vector (0,0,1) ends at (10,0,5).

@@ -1,4 +1,5 @@
 Imports Common.Math.WAI
+Imports Point = Common.Math.WAI.Point
 Imports PCDLRN
 Imports Common.PCDWrapper
 Imports System.ComponentModel
@@ -631,7 +632,7 @@ Public Class AnalyzeCADSectionView
 
             For Each CadView As CADPointView In IntersectPointsOnCad
 
-                Dim Distance As Double = DistancePointPlane(CadView.Point, pl)
+                Dim Distance As Double = Point3.DistancePointPlane(CadView.Point, pl)
 
                 ' The strict comparison keeps the first point when distances tie.
                 If Distance > tempDistance Then

@@ -991,7 +991,7 @@ Public Class CADPointView
 
         Try
 
-            For i = CadPointViewList.Count - 1 To 0 Step -1
+            For i As Integer = CadPointViewList.Count - 1 To 0 Step -1
                 RevertedCADPoinViewList.Add(CadPointViewList(i))
             Next
 
@@ -1366,7 +1366,7 @@ Public Class CADPointView
             Dim CADResult As ENUM_CAD_RESULT
             Dim theCadHandle = CAD.GetEmptyCadHandle
 
-            For i = 1 To NumberOfHits + 1
+            For i As Integer = 1 To NumberOfHits + 1
 
                 CADResult = CAD.CADIntersectLine(DirectionPoint.X, DirectionPoint.Y, DirectionPoint.Z,
                        -MittelrpProjectedVector.I, -MittelrpProjectedVector.J, -MittelrpProjectedVector.K,
@@ -1468,7 +1468,7 @@ Public Class CADPointView
             Dim _PreHitList As New List(Of CADPointView)
 
 
-            For i = 1 To NumberOfHits + 1
+            For i As Integer = 1 To NumberOfHits + 1
 
                 Dim ComputedCADPoinView As CADPointView = Nothing
 
@@ -1627,7 +1627,7 @@ Public Class CADPointView
             Dim CADResult As ENUM_CAD_RESULT
             Dim theCadHandle = CAD.GetEmptyCadHandle
 
-            For i = 1 To NumberOfHits + 1
+            For i As Integer = 1 To NumberOfHits + 1
                 'find the line
                 preD = New CADPointView("PreDist_" & sId & i, DirectionPoint.X, DirectionPoint.Y, DirectionPoint.Z, -MittelrpProjectedVector.I, -MittelrpProjectedVector.J, -MittelrpProjectedVector.K, Me.Cmd) 'Schreibe einen neuen computepoint in die liste
                 _PreDistPointList.Add(preD)
@@ -1897,7 +1897,7 @@ Public Class CADPointView
             Dim RPRunoutPoint As Point = Nothing
 
             ' The loop runs exactly once.
-            For i = 1 To 1
+            For i As Integer = 1 To 1
 
                 'Search for the 1st TangentPoint to Cad
                 Result = CAD.CADIntersectLine(startRP.X, startRP.Y, startRP.Z, -NominalRunout.EdgeVector.I, -NominalRunout.EdgeVector.J, -NominalRunout.EdgeVector.K,

@@ -319,6 +319,8 @@ Namespace ViewModel
           i_AsyncWorker = Nothing
         Else
           'erfolgreich.
+          ' Delete works from this collection, so it gets the UIDs written by this run.
+          For Each _UID In WrittenCommandsList : WrittenCommandsObservableCollection.Add(_UID) : Next
           i_AsyncWorker = Nothing
         End If
       Catch ex As Exception
@@ -334,7 +336,7 @@ Namespace ViewModel
         If statusBarInfo IsNot Nothing Then
           statusBarInfo.PGBMaximum = 100
           statusBarInfo.Value = e.ProgressPercentage
-          Dim msg As Messages.UpdateStatusBarMessage = New Messages.UpdateStatusBarMessage(statusBarInfo)
+          Dim msg As BasisKlassen.Messages.UpdateStatusBarMessage = New BasisKlassen.Messages.UpdateStatusBarMessage(statusBarInfo)
           ' WeakReferenceMessenger holds recipients weakly, so only status bars still alive
           ' receive the update.
           WeakReferenceMessenger.Default.Send(msg)

@@ -116,7 +116,7 @@ Namespace ViewModel
             End Try
 
           End Sub,
-            Function(obj) Check_PCDRemoveCadPolyLinesOnSurfaceGroup)
+            Function(obj) HasCadPolyLinesOnSurface)
         End If
 
         Return _Command_PCDRemoveCadPolyLinesOnSurfaceGroup
@@ -170,7 +170,7 @@ Namespace ViewModel
                 Dim oPointDP2 As Common.Math.WAI.Point = VWContourPoint.DP2.ACTL.Point
                 Dim E As Common.Math.WAI.Vektor3 = (oPointRunout - oPointDP1).ToVector
                 'Winkel zwischen Vektor E zu DP1 nach Runout und DP1 Soll -> neuer Vektor DP1 neu
-                Dim giWinkel As Integer = CInt(Common.Math.WAI.Structures.Vektor3.WinkelZwischen(Common.Math.WAI.Structures.Point3.GetOrthoganalProjectedVector((oPointDP1 - oPointDP2).ToVector, E), E))
+                Dim giWinkel As Integer = CInt(Common.Math.WAI.Structures.Vektor3.WinkelZwischen(Common.Math.WAI.Structures.Vektor3.GetOrthoganalProjectedVector((oPointDP1 - oPointDP2).ToVector, E), E))
                 ' CInt rounds the angle to a whole number, so only angles that round to 0 drop the
                 ' point found at the feature location and force the CAD search below. 180 and
                 ' every other angle keep it.
@@ -488,7 +488,7 @@ Namespace ViewModel
       Get
         If _Command_WriteCountourPointHits Is Nothing Then
           _Command_WriteCountourPointHits = New BasisKlassen.RelayCommand.RelayCommand(
-             AddressOf WriteContourPointHits,
+             AddressOf Command_WriteContourPointHitsExecute,
              Function() True)
         End If
 
@@ -500,7 +500,7 @@ Namespace ViewModel
       Get
         If _Command_DeleteCommands Is Nothing Then
           _Command_DeleteCommands = New BasisKlassen.RelayCommand.RelayCommand(
-             AddressOf DeleteCommands,
+             AddressOf Command_DeleteCommandsExecute,
              Function() True)
         End If
 
@@ -517,7 +517,7 @@ Namespace ViewModel
       Get
         If _Command_ProcessSelectedCADOperation Is Nothing Then
           _Command_ProcessSelectedCADOperation = New BasisKlassen.RelayCommand.RelayCommand(
-                      AddressOf ProcessSelectedCADOperation,
+                      AddressOf Command_ProcessSelectedCADOperationExecute,
                       Function() True)
         End If
 

@@ -24,7 +24,7 @@ Partial Public Class CadAccessPlungedHoleViewModel
     Public ReadOnly Property Command_CADProjectPoint As RelayCommand.RelayCommand
         Get
             If _Command_CADProjectPoint Is Nothing Then
-                _Command_CADProjectPoint = New RelayCommand.RelayCommand(Sub() Command_ExecuteCADProjectPoint(), Function() True)
+                _Command_CADProjectPoint = New RelayCommand.RelayCommand(Sub() Command_CADProjectPointExecute(), Function() True)
             End If
             Return _Command_CADProjectPoint
         End Get
@@ -41,7 +41,7 @@ Partial Public Class CadAccessPlungedHoleViewModel
     Public ReadOnly Property Command_CADIntersectLine As RelayCommand.RelayCommand
         Get
             If _Command_CADIntersectPoint Is Nothing Then
-                _Command_CADIntersectPoint = New RelayCommand.RelayCommand(Sub() Command_ExecuteCADIntersectLine(), Function() True)
+                _Command_CADIntersectPoint = New RelayCommand.RelayCommand(Sub() CommandCADIntersectLineExecute(), Function() True)
             End If
             Return _Command_CADIntersectPoint
         End Get
@@ -54,7 +54,7 @@ Partial Public Class CadAccessPlungedHoleViewModel
     Public ReadOnly Property Command_CADSlice As RelayCommand.RelayCommand
         Get
             If _Command_CADSlice Is Nothing Then
-                _Command_CADSlice = New RelayCommand.RelayCommand(Sub() Command_ExecuteCADSlice(), Function() True)
+                _Command_CADSlice = New RelayCommand.RelayCommand(Sub() Command_CADSliceExecute(), Function() True)
             End If
             Return _Command_CADSlice
         End Get
@@ -67,7 +67,7 @@ Partial Public Class CadAccessPlungedHoleViewModel
     Public ReadOnly Property Command_CADSliceEx As RelayCommand.RelayCommand
         Get
             If _Command_CADSliceEx Is Nothing Then
-                _Command_CADSliceEx = New RelayCommand.RelayCommand(Sub() Command_ExecuteCADSliceEx(), Function() True)
+                _Command_CADSliceEx = New RelayCommand.RelayCommand(Sub() Command_CADSliceExExecute(), Function() True)
             End If
             Return _Command_CADSliceEx
         End Get
@@ -80,7 +80,7 @@ Partial Public Class CadAccessPlungedHoleViewModel
     Public ReadOnly Property Command_CADCollectionSlice As RelayCommand.RelayCommand
         Get
             If _Command_CADCollectionSlice Is Nothing Then
-                _Command_CADCollectionSlice = New RelayCommand.RelayCommand(Sub() Command_ExecuteCADCollectionSlice(), Function() True)
+                _Command_CADCollectionSlice = New RelayCommand.RelayCommand(Sub() Command_CADCollectionSliceExecute(), Function() True)
             End If
             Return _Command_CADCollectionSlice
         End Get
@@ -324,7 +324,7 @@ Partial Public Class CadAccessPlungedHoleViewModel
 
                 ' This section is added even when the list passed in is empty, so the review
                 ' always shows the fallback attempt.
-                Dim _analyzeCADSectionView As New AnalyzeCADSectionView("RunoutPointIntersectPoints", ESFCADPointFoundByDirectRefDiaList, _StartCADPointView.Cmd)
+                Dim _analyzeCADSectionView As New AnalyzeCADSectionView("RunoutPointIntersectPoints", ESFCADPointFoundByDirectRefDiaList, _StartCADPointView.Cmd, Double.NaN, Double.NaN)
                 _RunoutFromFeatureCADPointView.AnalyzeCADSectionViewList.Add(_analyzeCADSectionView)
                 _RunoutFromFeatureCADPointView.AnalyzeCADSectionObservableCollection = New ObservableCollection(Of AnalyzeCADSectionView)(_RunoutFromFeatureCADPointView.AnalyzeCADSectionViewList)
                 _RunoutFromFeatureCADPointView.AnalyzeCADSectionListCollectionView = TryCast(CollectionViewSource.GetDefaultView(_RunoutFromFeatureCADPointView.AnalyzeCADSectionObservableCollection), ListCollectionView)
@@ -439,7 +439,7 @@ Partial Public Class CadAccessPlungedHoleViewModel
             _RunoutFromFeatureCADPointView.AnalyzeCADSectionObservableCollection = New ObservableCollection(Of AnalyzeCADSectionView)(_RunoutFromFeatureCADPointView.AnalyzeCADSectionViewList)
             _RunoutFromFeatureCADPointView.AnalyzeCADSectionListCollectionView = TryCast(CollectionViewSource.GetDefaultView(_RunoutFromFeatureCADPointView.AnalyzeCADSectionObservableCollection), ListCollectionView)
 
-            Dim _analyzeCADSectionView_6 As New AnalyzeCADSectionView("RunoutPointIntersectPoints", _RunoutPointViews, _StartCADPointView.Cmd)
+            Dim _analyzeCADSectionView_6 As New AnalyzeCADSectionView("RunoutPointIntersectPoints", _RunoutPointViews, _StartCADPointView.Cmd, Double.NaN, Double.NaN)
             _RunoutFromFeatureCADPointView.AnalyzeCADSectionViewList.Add(_analyzeCADSectionView_6)
             _RunoutFromFeatureCADPointView.AnalyzeCADSectionObservableCollection = New ObservableCollection(Of AnalyzeCADSectionView)(_RunoutFromFeatureCADPointView.AnalyzeCADSectionViewList)
             _RunoutFromFeatureCADPointView.AnalyzeCADSectionListCollectionView = TryCast(CollectionViewSource.GetDefaultView(_RunoutFromFeatureCADPointView.AnalyzeCADSectionObservableCollection), ListCollectionView)

@@ -251,6 +251,13 @@ Namespace ViewModel
             End Try
         End Sub
 
+        ''' <summary>
+        ''' ReadESFFeature fetches the part program itself but reads the settings view first.
+        ''' </summary>
+        Private Function CanExecute() As Boolean
+            Return CADSettingsView IsNot Nothing
+        End Function
+
 #End Region
 
 
@@ -479,7 +486,7 @@ Namespace ViewModel
 
 #Region "INotifyPropertyChanged"
 
-        Protected Overridable Sub OnPropertyChanged(ByVal propertyName As String)
+        Protected Overridable Sub OnPropertyChanged(<System.Runtime.CompilerServices.CallerMemberName> Optional ByVal propertyName As String = Nothing)
             RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
         End Sub
 #End Region

@@ -261,7 +261,7 @@ Namespace ViewModel
                         CADSliceView.R1.RunoutPointFromFeatureView.EdgeVectorView.J = CType(PCDCmd.GetToolkitData("RUNOUTPNT1THEOEDGEVECTOR.Y"), Double)
                         CADSliceView.R1.RunoutPointFromFeatureView.EdgeVectorView.K = CType(PCDCmd.GetToolkitData("RUNOUTPNT1THEOEDGEVECTOR.Z"), Double)
 
-                        Diagnostics.Trace.WriteLine(String.Format("RunoutPoint = {0} EdgeVector {1}", (CADSliceView.R1.RunoutPointFromFeatureView.ToString & vbNewLine), (CADSliceView.R1.RunoutPointFromFeatureView.EdgeVectorView.ToString & vbNewLine)))
+                        System.Diagnostics.Trace.WriteLine(String.Format("RunoutPoint = {0} EdgeVector {1}", (CADSliceView.R1.RunoutPointFromFeatureView.ToString & vbNewLine), (CADSliceView.R1.RunoutPointFromFeatureView.EdgeVectorView.ToString & vbNewLine)))
 
                         CADSliceView.R1.RunoutPointFromFeatureView.PlaneVectorView.I = CType(PCDCmd.GetToolkitData("SliceCAD_Vector.X"), Double)
                         CADSliceView.R1.RunoutPointFromFeatureView.PlaneVectorView.J = CType(PCDCmd.GetToolkitData("SliceCAD_Vector.Y"), Double)
@@ -295,7 +295,7 @@ Namespace ViewModel
 
                             CADSliceView.R2.UpdateDeltaView()
 
-                            Diagnostics.Trace.WriteLine(aMSG)
+                            System.Diagnostics.Trace.WriteLine(aMSG)
 
                         End If
 

@@ -518,7 +518,7 @@ Namespace ViewModel
 
 
         Private Sub Command_CADCollectionSliceEx_Executed(sender As Object)
-            Command_CADCollectionSliceExExecute()
+            Command_ExecuteCADCollectionSliceEx()
         End Sub
 
     End Class

@@ -20,12 +20,7 @@ Partial Public Class CadAccessPlungedHoleViewModel
 	''' <summary>
 	''' CadCollectionSliceEx
 	''' </summary>
-	Public ReadOnly Property Command_CADCollectionSliceEx As Common.BasisKlassen.RelayCommand.RelayCommand
-		Get
-			' Each read of the property builds a new command. The lambda reads view model state
-			' when it runs, not when the command is created.
-			Return New Common.BasisKlassen.RelayCommand.RelayCommand(
-			Sub()
+	Private Sub Command_ExecuteCADCollectionSliceEx()
 				Dim lc As String = String.Format("{0} - {1}", "CadAccessViewModel", NameOf(Command_CADCollectionSliceEx))
 				Try
 					Guard.IsNotNull(PCDFeatureView, "PCDFeatureView")
@@ -92,7 +87,7 @@ Partial Public Class CadAccessPlungedHoleViewModel
 						End If
 						Me.SwitchCursor(Cursors.Wait)
 					End If
-					For Each loopCADCollection As PCDLRN.ENUM_CAD_COLLECTIONS In System.Enum.GetValues(Of PCDLRN.ENUM_CAD_COLLECTIONS)()
+					For Each loopCADCollection As PCDLRN.ENUM_CAD_COLLECTIONS In System.Enum.GetValues(GetType(PCDLRN.ENUM_CAD_COLLECTIONS))
 
 						myCadPolyLinesOnSurface = CType(Me.Cad, PCDLRN.ICadModel).CadCollectionSliceEx(loopCADCollection,
 							PCDFeatureView.X, PCDFeatureView.Y, PCDFeatureView.Z, sectionCutVector.I, sectionCutVector.J, sectionCutVector.K,
@@ -137,17 +132,12 @@ Partial Public Class CadAccessPlungedHoleViewModel
 					' Cancel, leaves the Arrow cursor.
 					Me.SwitchCursor(Cursors.Arrow)
 				End Try
-			End Sub)
-		End Get
-	End Property
+	End Sub
 
 	''' <summary>
 	''' CadCollectionsliceEx
 	''' </summary>
-	Public ReadOnly Property Command_CADModelFilename As Common.BasisKlassen.RelayCommand.RelayCommand
-		Get
-			Return New Common.BasisKlassen.RelayCommand.RelayCommand(
-				Sub()
+	Private Sub Command_ExecuteCADModelFilename()
 					' lc is used as the caption of the error message box, naming the command that
 					' failed.
 					Dim lc As String = String.Format("{0} - {1}", "CadAccessViewModel", NameOf(Command_CADModelFilename))
@@ -213,17 +203,12 @@ Partial Public Class CadAccessPlungedHoleViewModel
 					Catch ex As Exception
 						MessageBox.Show(ex.Message, lc, MessageBoxButton.OK, MessageBoxImage.Exclamation)
 					End Try
-				End Sub)
-		End Get
-	End Property
+	End Sub
 
 	''' <summary>
 	''' Create a circly pattern within the PP
 	''' </summary>
-	Public ReadOnly Property Command_CircleHitPattern As Common.BasisKlassen.RelayCommand.RelayCommand
-		Get
-			Return New Common.BasisKlassen.RelayCommand.RelayCommand(
-			Sub()
+	Private Sub Command_ExecuteCircleHitPattern()
 				Try
 					If (Me.PCDFeatureView Is Nothing) Then
 						Throw New Exception("Me.PCDFeatureView Is Nothing")
@@ -432,9 +417,7 @@ Partial Public Class CadAccessPlungedHoleViewModel
 				Catch ex As Exception
 					MessageBox.Show(ex.Message, "CADAccessViewModel - Command_CircleHitPattern()", MessageBoxButton.OK, MessageBoxImage.Exclamation)
 				End Try
-			End Sub)
-		End Get
-	End Property
+	End Sub
 
 End Class
 End Namespace

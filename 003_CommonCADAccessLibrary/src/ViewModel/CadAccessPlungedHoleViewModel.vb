@@ -25,7 +25,7 @@ Namespace ViewModel
         ''' constructor's Try. Creating this view model with no running WPF Application throws here,
         ''' before the message-box handler can catch anything.
         ''' </summary>
-        Private ReadOnly MyMainWindow As Window = Application.Current.MainWindow
+        Private ReadOnly MyMainWindow As Window = System.Windows.Application.Current.MainWindow
 
         Private _GroupIDCadPolyLinesOnSurface As String
         Private ReadOnly _PropertyId As String
@@ -261,12 +261,12 @@ Namespace ViewModel
         ''' there.
         ''' </summary>
         <DebuggerBrowsable(DebuggerBrowsableState.Never)>
-        Protected _CursorView As Windows.Input.Cursor
-        Property CursorView As Windows.Input.Cursor
+        Protected _CursorView As System.Windows.Input.Cursor
+        Property CursorView As System.Windows.Input.Cursor
             Get
                 Return _CursorView
             End Get
-            Set(ByVal value As Windows.Input.Cursor)
+            Set(ByVal value As System.Windows.Input.Cursor)
                 _CursorView = value
                 OnPropertyChanged()
             End Set
@@ -556,9 +556,9 @@ Namespace ViewModel
             End Set
         End Property
 
-        Protected _DispatcherTimer_ESFDialog As Windows.Threading.DispatcherTimer
+        Protected _DispatcherTimer_ESFDialog As System.Windows.Threading.DispatcherTimer
 
-        Property DispatcherTimer_ESFDialog() As Windows.Threading.DispatcherTimer
+        Property DispatcherTimer_ESFDialog() As System.Windows.Threading.DispatcherTimer
             Get
                 Return _DispatcherTimer_ESFDialog
             End Get
@@ -574,7 +574,7 @@ Namespace ViewModel
             Get
                 If _Command_ReadFeature Is Nothing Then
                     ' Always executable. No state is checked before ReadFeatureFromParent runs.
-                    _Command_ReadFeature = New RelayCommand(AddressOf ReadFeatureFromParent, Function() True)
+                    _Command_ReadFeature = New RelayCommand(AddressOf ReadFeature, Function() True)
                 End If
                 Return _Command_ReadFeature
             End Get
@@ -606,7 +606,7 @@ Namespace ViewModel
             Get
                 If _Command_ReadESFFeature Is Nothing Then
                     ' Unlike the other read commands, this one is gated by CanExecute.
-                    _Command_ReadESFFeature = New RelayCommand(AddressOf MatchESFWithCAD, AddressOf CanExecute)
+                    _Command_ReadESFFeature = New RelayCommand(AddressOf ReadESFFeature, AddressOf CanExecute)
                 End If
                 Return _Command_ReadESFFeature
             End Get

@@ -25,10 +25,6 @@ Namespace ViewModel
 
 #Region "Fields"
 
-        ''' <summary>
-        ''' A constant string used to represent the name of the class.
-        ''' </summary>
-        Private Const ConstClassName As String = "CadAccessViewModel"
 
 #End Region ' Fields
 
@@ -72,7 +68,7 @@ Namespace ViewModel
                 Dim NULLSchnittpunkteAufKreis As New List(Of Common.Math.WAI.Point)
                 Dim Strahlpunkte As New List(Of Common.Math.WAI.Point)
 
-                Dim FP_PCDLevel As PCDLRN.ENUM_PLANE_TYPE = GetPCDLevelAxisForVW(FP_Richtung)
+                Dim FP_PCDLevel As PCDLRN.ENUM_PLANE_TYPE = Structures.Vektor3.GetPCDLevelAxisForVW(FP_Richtung)
                 Dim CadToPCD As PCDLRN.DmisMatrix = CType(CreateObject("PCDLRN.DmisMatrix"), PCDLRN.DmisMatrix)
                 ' ToPCDCADCoordinates uses this matrix, built from the feature direction and
                 ' point, to map each local ring point into CAD coordinates.
@@ -114,7 +110,7 @@ Namespace ViewModel
                     End If
 
 
-                    p_Schnittpunkt = ToPCDCADCoordinates(p_Schnittpunkt, CadToPCD, FP_PCDLevel)
+                    p_Schnittpunkt = Structures.Point3.ToPCDCADCoordinates(p_Schnittpunkt, CadToPCD, FP_PCDLevel)
                     Dim l As New Common.Math.WAI.Line(p_Schnittpunkt, FP_Richtung)
                     Dim SchnittpunktAufKreis As New Common.Math.WAI.Point
                     SchnittpunktAufKreis = Common.Math.WAI.Structures.Point3.IntersectLinePlane(l, StrahlenEndePlane)
@@ -127,7 +123,7 @@ Namespace ViewModel
 
                     '1. Bestimmen des Strahlenanfangs
                     Dim p_Strahlenanfang As New Common.Math.WAI.Point()
-                    p_Strahlenanfang = ToPCDCADCoordinates(p, CadToPCD, FP_PCDLevel)
+                    p_Strahlenanfang = Structures.Point3.ToPCDCADCoordinates(p, CadToPCD, FP_PCDLevel)
                     Dim l_Strahlenanfang As New Common.Math.WAI.Line(p_Strahlenanfang, FP_Richtung)
 
                     Dim Hit As New Common.Math.WAI.Point

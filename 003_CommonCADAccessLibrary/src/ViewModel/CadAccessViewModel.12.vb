@@ -139,7 +139,7 @@ Namespace ViewModel
                                               Dim mAnzahlPunkte As Integer = 0
                                               '----- der folgende code dient nur dazu, die Anzahl der zurück gegebenen Punkte zu zählen
                                               Dim MyCount As Integer = mMyCadPolyLinesOnSurface.Count
-                                              Dim lngStartTime As Long = Environment.TickCount64
+                                              Dim lngStartTime As Long = Environment.TickCount
                                               Dim lngRunningTime As Long
 
                                               Dim i As Integer
@@ -150,7 +150,7 @@ Namespace ViewModel
                                               For i = 1 To MyCount
                                                 Dim mCadPolyLineOnSurface As PCDLRN.CadPolyLineOnSurface = mMyCadPolyLinesOnSurface.Item(i)
                                                 mAnzahlPunkte += mCadPolyLineOnSurface.CadPoints.Count
-                                                lngRunningTime = Environment.TickCount64
+                                                lngRunningTime = Environment.TickCount
                                                 ' The status bar is updated at most once every 100
                                                 ' ms, so large results don't flood the messenger.
                                                 If Not (lngRunningTime - lngStartTime < 100) Then

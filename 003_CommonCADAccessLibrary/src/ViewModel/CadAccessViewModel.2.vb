@@ -23,6 +23,22 @@ Namespace ViewModel
     Partial Public Class CadAccessViewModel
         Implements INotifyPropertyChanged
 #Region "private Fields"
+        Private _Command_FindCADSlicePointOnCAD As RelayCommand
+        Private _Command_ResetCADPointList As RelayCommand
+        Private _Command_ResetContourPointsList As RelayCommand
+        Private _Command_ResetCADPointsListForAllFeaturePoints As RelayCommand
+        Private _Command_ComputeHits As RelayCommand
+        Private _Command_UpdateFeature As RelayCommand
+        Private _Command_PreviewMouseRightButtonDown As RelayCommand
+        Private _Command_ComputeDistance As RelayCommand
+        Private _Command_ComputeDistanceToPointOnLine As RelayCommand
+        Private _Command_ComputeFinalMoves As RelayCommand
+        Private _Command_WriteCountourPointHits As RelayCommand
+        Private _Command_DeleteCommands As RelayCommand
+        Private _Command_ProcessSelectedCADOperation As RelayCommand
+        Private _Command_CADProjectPoint As RelayCommand
+        Private _Command_IntersectCADWithLine As RelayCommand
+        Private _Command_CADIntersectLine As RelayCommand
 
 #End Region
 
@@ -65,7 +81,7 @@ Namespace ViewModel
                                                                                            Dim vp1p2 As Vektor3 = (p1 - p2).ToVector
                                                                                            Dim vP1P2Orthogonal As Vektor3
 
-                                                                                           vP1P2Orthogonal = Structures.Point3.GetOrthoganalProjectedVector(vp1p2, v)
+                                                                                           vP1P2Orthogonal = Structures.Vektor3.GetOrthoganalProjectedVector(vp1p2, v)
 
                                                                                            ' CInt rounds the angle to the nearest whole degree.
                                                                                            ' Only a result of exactly 0 discards the pierced
@@ -182,7 +198,7 @@ Namespace ViewModel
                 If _Command_ResetCADPointList Is Nothing Then
                     ' Always executable, the same as every command here except
                     ' Command_ComputeFinalMoves.
-                    _Command_ResetCADPointList = New RelayCommand(Sub(x) Me.ResetContourPointsPresenter(),
+                    _Command_ResetCADPointList = New RelayCommand(Sub(x) Me.ResetCADPointList(),
                                                         Function(y) True)
                 End If
 
@@ -208,7 +224,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_ResetCADPointsListForAllFeaturePoints As RelayCommand
             Get
                 If _Command_ResetCADPointsListForAllFeaturePoints Is Nothing Then
-                    _Command_ResetCADPointsListForAllFeaturePoints = New RelayCommand(Sub(x) Me.ResetCADPointsListRelatedByFeaturePoint(),
+                    _Command_ResetCADPointsListForAllFeaturePoints = New RelayCommand(Sub(x) Me.ResetCADPointsListForAllFeaturePoints(),
                                                                               Function(y) True)
 
                 End If
@@ -384,7 +400,7 @@ Namespace ViewModel
                     ' Writing the results back is delegated entirely to CallMasterKontur. No
                     ' update status is checked here, so the button visibility set by
                     ' Command_ComputeHits is the only gate.
-                    _Command_UpdateFeature = New RelayCommand(Sub(obj) Me.CallMasterKontur(),
+                    _Command_UpdateFeature = New RelayCommand(Sub(obj) Me.ExecuteUpdateFeature(),
                                                        Function(y) True)
                 End If
 
@@ -428,7 +444,7 @@ Namespace ViewModel
             Get
                 If _Command_ComputeDistance Is Nothing Then
                     _Command_ComputeDistance = New RelayCommand(Sub(x)
-                                                                    Me.VektorZwischenCADPointGegenESFPoint()
+                                                                    Me.ExecuteComputeDistance()
                                                                 End Sub,
                                                        Function(y) True)
                 End If
@@ -458,8 +474,8 @@ Namespace ViewModel
         Public ReadOnly Property Command_ComputeFinalMoves As RelayCommand
             Get
                 If _Command_ComputeFinalMoves Is Nothing Then
-                    _Command_ComputeFinalMoves = New RelayCommand(Sub(x) Me.ComputeFinalPositionAndMoves(),
-                                                       Function(y) Me.CanDoComputeFinalMoves())
+                    _Command_ComputeFinalMoves = New RelayCommand(Sub(x) Me.ComputeFinalMoves(),
+                                                       Function(y) Me.CanComputeFinalMoves())
                 End If
                 Return _Command_ComputeFinalMoves
             End Get
@@ -471,7 +487,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_WriteCountourPointHits As RelayCommand
             Get
                 If _Command_WriteCountourPointHits Is Nothing Then
-                    _Command_WriteCountourPointHits = New RelayCommand(Sub(x) Me.WriteContourPointsHitsToDB(),
+                    _Command_WriteCountourPointHits = New RelayCommand(Sub(x) Me.Command_WriteContourPointHits(),
                                                                        Function() True)
                 End If
 
@@ -530,7 +546,7 @@ Namespace ViewModel
                                                                          ' TryCast passes Nothing when the parameter is not a
                                                                          ' Line, so IntersectCADWithLine receives Nothing
                                                                          ' rather than an exception being raised here.
-                                                                         Me.IntersectCADWithLine(TryCast(obj, Line))
+                                                                         Me.CADIntersectLine(TryCast(obj, Line))
                                                                      End Sub,
                                                                      Function() True)
                 End If
@@ -542,7 +558,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_CADIntersectLine As RelayCommand
             Get
                 If _Command_CADIntersectLine Is Nothing Then
-                    _Command_CADIntersectLine = New RelayCommand(Sub(obj) Me.CADIntersectLine(),
+                    _Command_CADIntersectLine = New RelayCommand(Sub(obj) Me.Command_CADIntersectLine_Execute(),
                                                                            Function() True)
                 End If
                 Return _Command_CADIntersectLine

@@ -17,10 +17,6 @@ Namespace ViewModel
     Partial Public Class CadAccessViewModel
         Implements System.ComponentModel.INotifyPropertyChanged
 
-        ''' <summary>
-        ''' Used as the first part of the message box titles in the commands below.
-        ''' </summary>
-        Private Const ConstClassName As String = "CadAccessViewModel"
 
 #Region "public properties command"
         Private _Command_CADIntersectPlane As RelayCommand.RelayCommand
@@ -36,6 +32,7 @@ Namespace ViewModel
                 If _Command_CADIntersectPlane Is Nothing Then
                     _Command_CADIntersectPlane = New RelayCommand.RelayCommand(
                                              Sub()
+                                                 Command_CADIntersectPlane_Execute()
                                              End Sub,
                                              Function() As Boolean
                                                  Return True
@@ -56,6 +53,7 @@ Namespace ViewModel
                 If _Command_CADSlice Is Nothing Then
                     _Command_CADSlice = New RelayCommand.RelayCommand(
                                              Sub()
+                                                 Command_CADSlice_Execute()
                                              End Sub,
                                              Function() As Boolean
                                                  Return True
@@ -76,6 +74,7 @@ Namespace ViewModel
                 If _Command_CADCollectionSlice Is Nothing Then
                     _Command_CADCollectionSlice = New RelayCommand.RelayCommand(
                                              Sub()
+                                                 Command_CADCollectionSlice_Execute()
 
                                              End Sub,
                                              Function() As Boolean
@@ -98,6 +97,7 @@ Namespace ViewModel
                 If _Command_CADCollectionSliceEx Is Nothing Then
                     _Command_CADCollectionSliceEx = New RelayCommand.RelayCommand(
                                              Sub()
+                                                 Command_CADCollectionSliceEx_Execute()
 
                                              End Sub,
                                              Function() As Boolean
@@ -120,6 +120,7 @@ Namespace ViewModel
                 If _Command_CADModelFilename Is Nothing Then
                     _Command_CADModelFilename = New RelayCommand.RelayCommand(
                                              Sub()
+                                                 Command_CADModelFilename_Execute()
 
                                              End Sub,
                                              Function() As Boolean
@@ -141,6 +142,7 @@ Namespace ViewModel
                 If _Command_CircleHitPattern Is Nothing Then
                     _Command_CircleHitPattern = New RelayCommand.RelayCommand(
                                              Sub()
+                                                 Command_CircleHitPatternToPCD()
                                              End Sub,
                                              Function() As Boolean
                                                  Return True
@@ -420,6 +422,7 @@ Namespace ViewModel
                 If _Command_WriteCadPoints Is Nothing Then
                     _Command_WriteCadPoints = New RelayCommand.RelayCommand(
                                              Sub()
+                                                 Command_WriteCadPointsToPCDRef()
 
                                              End Sub,
                                              Function() As Boolean
@@ -439,6 +442,7 @@ Namespace ViewModel
                 If _Command_WriteAllCadPoints Is Nothing Then
                     _Command_WriteAllCadPoints = New RelayCommand.RelayCommand(
                                              Sub()
+                                                 Command_WriteAllCadPointsToPCD()
 
                                              End Sub,
                                              Function() As Boolean

@@ -27,7 +27,6 @@ Namespace ViewModel
         Private _Command_WriteSelectedCadPointsToSTL As Common.BasisKlassen.RelayCommand.RelayCommand
         Private _Command_WriteAllCadPointsToSTL As Common.BasisKlassen.RelayCommand.RelayCommand
 
-        Private Const ConstClassName As String = "CadAccessViewModel"
 
         Public ReadOnly Property Command_WriteSelectedPointsOnAutoLineAsMoves As Common.BasisKlassen.RelayCommand.RelayCommand
             Get
@@ -247,7 +246,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_WriteAllCadPointsToSTL As Common.BasisKlassen.RelayCommand.RelayCommand
             Get
                 If _Command_WriteAllCadPointsToSTL Is Nothing Then
-                    _Command_WriteAllCadPointsToSTL = New Common.BasisKlassen.RelayCommand.RelayCommand(AddressOf WriteAllCadPointsToSTL, AddressOf CanWriteAllCadPointsToSTL)
+                    _Command_WriteAllCadPointsToSTL = New Common.BasisKlassen.RelayCommand.RelayCommand(AddressOf Command_WriteAllCadPointsToSTLFile, AddressOf CanWriteAllCadPointsToSTL)
                 End If
                 Return _Command_WriteAllCadPointsToSTL
             End Get
@@ -409,7 +408,6 @@ Namespace ViewModel
         Public Sub New()
         End Sub
 
-        Protected _UpdateStatus As ENUM_UPDATE_STATUS = Enumerations.ENUM_UPDATE_STATUS.UNKNOWN
         Protected _NewCADHits As Integer = 5
         <DebuggerBrowsable(DebuggerBrowsableState.Never)>
         Protected _UpdateButtonVisibility As Visibility = Visibility.Collapsed
@@ -429,13 +427,9 @@ Namespace ViewModel
         ''' start out consistent. A default changed in one field must be changed in its paired field
         ''' too. A name that does not exist gives an index of -1.
         ''' </summary>
-        Private _SelectedGeometryFilterIndex As Integer = Array.IndexOf([Enum].GetNames(GetType(PCDLRN.ENUM_CAD_GEOMETRY_FILTER_FLAGS)), "CAD_ALL_GEOMETRY")
         Protected _SelectedGeometryFilter As PCDLRN.ENUM_CAD_GEOMETRY_FILTER_FLAGS = PCDLRN.ENUM_CAD_GEOMETRY_FILTER_FLAGS.CAD_ALL_GEOMETRY
-        Private _SelectedCadVectorOptionIndex As Integer = Array.IndexOf([Enum].GetNames(GetType(PCDLRN.ENUM_CAD_VECTOR_OPTION)), "CAD_RETURN_NORMAL_TO_CURVES")
         Private _SelectedCadVectorOption As PCDLRN.ENUM_CAD_VECTOR_OPTION = PCDLRN.ENUM_CAD_VECTOR_OPTION.CAD_RETURN_NORMAL_TO_CURVES
-        Private _SelectedCadSurfaceBoundaryOptionIndex As Integer = Array.IndexOf([Enum].GetNames(GetType(PCDLRN.ENUM_CAD_SURFACE_BOUNDARY_OPTION)), "CAD_SURFACE_DEFAULT")
         Protected _SelectedCadSurfaceBoundaryOption As PCDLRN.ENUM_CAD_SURFACE_BOUNDARY_OPTION = PCDLRN.ENUM_CAD_SURFACE_BOUNDARY_OPTION.CAD_SURFACE_DEFAULT
-        Private _SelectedCadLineIntersectFlagIndex As Integer = Array.IndexOf([Enum].GetNames(GetType(PCDLRN.ENUM_CAD_LINE_INTERSECT_FLAGS)), "CAD_INTERSECT_CLOSEST_ORIGIN")
         Protected _SelectedCadLineIntersectFlag As PCDLRN.ENUM_CAD_LINE_INTERSECT_FLAGS = PCDLRN.ENUM_CAD_LINE_INTERSECT_FLAGS.CAD_INTERSECT_CLOSEST_ORIGIN
 #End Region
 

@@ -12,7 +12,7 @@ Imports Common.PCDWrapper
 Imports Common.ProcessINSFile
 Imports Common.WpfCustomControlLib
 Imports PCDLRN
-Imports CADPointView = Common.CADAccessLibrary.ViewModel.CadPolyLinesOnSurfaceView.CADPointView
+Imports CADPointView = Common.CADAccessLibrary.ViewModel.CADPointView
 Imports Point3D = System.Windows.Media.Media3D.Point3D
 
 Namespace ViewModel
@@ -21,7 +21,6 @@ Namespace ViewModel
 
 
 #Region "Private Fields and Objects"
-        Private Const ConstClassName As String = "CadAccessViewModel"
         Protected _SelectedCollectionViewGroup As CollectionViewGroup
         Private _Cad As PCDLRN.CadModel
         Private _cmdESF As PCDLRN.Command
@@ -99,6 +98,9 @@ Namespace ViewModel
 
 #Region "Constructor"
 
+        ' Held here, because the messenger keeps its recipients only weakly.
+        Private _MessageListener As ClsMessageListener
+
         ''' <summary>
         ''' Order matters here. PP must be assigned before the feature views are built, because they
         ''' receive it. Its setter also creates WActivePP on first assignment, and group creation
@@ -110,15 +112,16 @@ Namespace ViewModel
                 Try
                     ' The inner catch keeps a missing main window from stopping construction;
                     ' MyMainWindow then stays Nothing.
-                    MyMainWindow = Application.Current.MainWindow
+                    MyMainWindow = System.Windows.Application.Current.MainWindow
                 Catch ex As System.Exception
                 End Try
                 PP = _PartProgram
                 Cmds = _PartProgram.Commands
-                Dim mListener As ClsMessageListener = New ClsMessageListener
+                _MessageListener = New ClsMessageListener
+                Bootstrap.StlExportRegistration.Register()
                 CADSettingsView = _SettingsView
                 CadAccessSettings = CADSettingsView.CadAccessSettings
-                _Localize = TryCast(Application.Current.TryFindResource("AppLocalize"), Common.Localization.CSVConverterView.ViewModel.LocalizeCSV)
+                _Localize = TryCast(System.Windows.Application.Current.TryFindResource("AppLocalize"), Common.Localization.CSVConverterView.ViewModel.LocalizeCSV)
                 ' The timer is created disabled with a 100 ms interval. The tick handler switches
                 ' it off again, so each enable yields a single tick.
                 Start_DispatcherTimer_ESFDialog(New TimeSpan(0, 0, 0, 0, 100))

@@ -18,7 +18,6 @@ Namespace ViewModel
 #Region "Constants and Fields"
 
 
-        Const ConstClassName As String = "CadAccessViewModel"
 #End Region
 
 

@@ -41,7 +41,6 @@ Namespace ViewModel
 
 #Region "private fields"
 
-        Private Const ConstClassName = "CadAccessViewModel"
 #End Region
 
 #Region "Properties"
@@ -162,6 +161,13 @@ Namespace ViewModel
                 SwitchCursor(Cursors.Arrow)
             End Try
         End Sub
+
+        ''' <summary>
+        ''' ReadFeature reads the current command of PP, so it can run only when a part program is set.
+        ''' </summary>
+        Private Function CanReadPCDFeature() As Boolean
+            Return PP IsNot Nothing
+        End Function
 
         Private Sub ReadESFFeature(obj As Object)
             Const MethodName As String = ConstClassName & " - " & "Command_ReadESFFeature"
@@ -348,6 +354,13 @@ Namespace ViewModel
             Finally
             End Try
         End Sub
+
+        ''' <summary>
+        ''' ReadESFFeature fetches the part program itself but reads the settings view first.
+        ''' </summary>
+        Private Function CanAbgleichPCDFeature() As Boolean
+            Return CADSettingsView IsNot Nothing
+        End Function
 
         Private Function IsGroupCadPolyLinesOnSurfacePresent() As Boolean
             Return IsGroupCadPolyLinesOnSurfacePresentAlready

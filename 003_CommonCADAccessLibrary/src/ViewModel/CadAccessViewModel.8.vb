@@ -35,7 +35,6 @@ Namespace ViewModel
 Partial Public Class CadAccessViewModel
     Implements INotifyPropertyChanged
 
-    Private Const ConstClassName As String = "CadAccessViewModel"
 
 #Region "Functions"
 

@@ -25,7 +25,6 @@ Namespace ViewModel
 Partial Public Class CadAccessViewModel
     Implements INotifyPropertyChanged
 
-    Private Const ConstClassName As String = "CadAccessViewModel"
 
     Private Sub ComputeDistanceToPointOnLine()
         Dim Method = $"{ConstClassName} - {NameOf(Command_ComputeDistanceToPointOnLine)}"

@@ -27,10 +27,10 @@ Namespace ViewModel
 					_Command_ShowSettings =
 						New Common.BasisKlassen.RelayCommand.RelayCommand(
 							Sub()
-								ShowSettingsView()
+								ShowSettings()
 							End Sub,
 							Function()
-								Return CanShowSettingsView()
+								Return CanShowSettings()
 							End Function)
 				End If
 				Return _Command_ShowSettings
@@ -44,7 +44,7 @@ Namespace ViewModel
 					_Command_ReadFeature =
 						New Common.BasisKlassen.RelayCommand.RelayCommand(
 							Sub()
-								ReadPCDFeature()
+								ReadFeature()
 							End Sub,
 							Function()
 								Return CanReadPCDFeature() ' BEWARE! When this results always in True, you end in an endless loop...
@@ -90,7 +90,7 @@ Namespace ViewModel
 					' rather than lambdas.
 					_Command_ReadESFFeature =
 						New Common.BasisKlassen.RelayCommand.RelayCommand(
-							AddressOf AbgleichESFMitCAD,
+							AddressOf ReadESFFeature,
 							AddressOf CanAbgleichPCDFeature
 							)
 				End If
@@ -205,7 +205,7 @@ Namespace ViewModel
 								End Try
 							End Sub,
 							Function()
-								Return CanPCDRemoveCadPolyLinesOnSurfaceGroup()
+								Return IsGroupCadPolyLinesOnSurfacePresent()
 							End Function)
 				End If
 				Return _Command_PCDRemoveCadPolyLinesOnSurfaceGroup

@@ -116,7 +116,7 @@ Public Class CadPolyLineOnSurfaceView
 		''' </summary>
 		Private Sub ReportProgress(statusBarInfo As ClsStatusBarInfo)
 			If statusBarInfo Is Nothing Then Return
-			Dim message As New Messages.UpdateStatusBarMessage(statusBarInfo)
+			Dim message As New BasisKlassen.Messages.UpdateStatusBarMessage(statusBarInfo)
 			WeakReferenceMessenger.Default.Send(message)
 		End Sub
 
@@ -177,11 +177,11 @@ Public Class CadPolyLineOnSurfaceView
 							cmd1.ID = Name
 							parent.InsertionPointAfter(cmd1)
 
-							Dim lastReportTime As Long = Environment.TickCount64
+							Dim lastReportTime As Long = Environment.TickCount
 							For cadPointIndex = 0 To ListOfCADPointView.Count - 1
 								cancellationToken.ThrowIfCancellationRequested()
 								Dim cadPoint = ListOfCADPointView(cadPointIndex)
-								Dim currentTimeMs As Long = Environment.TickCount64
+								Dim currentTimeMs As Long = Environment.TickCount
 								If (currentTimeMs - lastReportTime) >= ProgressReportIntervalMs Then
 									' For example, index 49 of 200 points gives (49 + 1) / 200 *
 									' 100 = 25. The last point always reports 100 if an interval
@@ -220,17 +220,18 @@ Public Class CadPolyLineOnSurfaceView
 				' Get the number of CAD Points once before creating the CAD point views.
 				'---------------------------------------------------------
 				Dim cadPointsCount As Integer = CadPolyLineOnSurface.CadPoints.Count
+				CadPointCount = cadPointsCount
 				Dim progress As New Progress(Of ClsStatusBarInfo)(AddressOf Me.ReportProgress)
 				Dim ListOfCADPointView As List(Of CADPointView)
 				ListOfCADPointView = Await Task.Run(
 						Function()
 							Dim result As New List(Of CADPointView)
-							Dim lastReportTime As Long = Environment.TickCount64
+							Dim lastReportTime As Long = Environment.TickCount
 							' The loop runs from 1 to the count. The same index appears in the
 							' point name, for example list index 3, point 1 gives "PL3_PNT1".
 							For cadPointIndex As Integer = 1 To cadPointsCount
 								cancellationToken.ThrowIfCancellationRequested()
-								Dim currentTimeMs As Long = Environment.TickCount64
+								Dim currentTimeMs As Long = Environment.TickCount
 								If (currentTimeMs - lastReportTime) >= ProgressReportIntervalMs Then
 									DirectCast(progress, IProgress(Of ClsStatusBarInfo)).Report(New ClsStatusBarInfo() With {.Message = "Creating CAD Points ...", .IsIndeterminate = False,
 									 .PGBMaximum = 100, .Value = CInt(cadPointIndex / cadPointsCount * 100), .Visibility = Windows.Visibility.Visible})

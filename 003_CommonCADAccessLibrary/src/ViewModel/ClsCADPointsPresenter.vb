@@ -3,7 +3,7 @@ Imports System.ComponentModel
 Imports System.Windows.Data
 Imports Common.BasisKlassen
 Imports Common.CADAccessLibrary.DataClasses
-Imports Common.Helper.nRelayCommand
+Imports RelayCommand = Common.BasisKlassen.RelayCommand.RelayCommand
 Imports Common.Math.WAI
 Imports Common.Math.WAI.Structures
 Imports Common.PCDWrapper
@@ -44,6 +44,8 @@ Namespace ViewModel
             Dim strMethodeName As String = $"{ConstClassName} - Sub New()"
             Try
                 Me.WCadPolyLinesOnSurface = _WCadPolyLinesOnSurface
+                ' The filtered views below are built from the items of this collection.
+                For Each wCadPoint In _WCadPolyLinesOnSurface.AllCADPoints : Me.Add(wCadPoint) : Next
             Catch ex As Exception
                 MessageBox.Show(ex.Message, strMethodeName, MessageBoxButton.OK, MessageBoxImage.Exclamation)
             End Try

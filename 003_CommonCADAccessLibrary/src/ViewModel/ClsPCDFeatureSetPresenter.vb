@@ -48,7 +48,7 @@ Namespace ViewModel
         Public Property MoveLineDownPresenter As PCDFeatureView
         Public Property FinalMoveLinePresenter As PCDFeatureView
         Public Property PFRetractCFPrehitLinePresenter As PCDFeatureView
-        Public Property CutVector As Math.SOLLETIX.Vektor3
+        Public Property CutVector As Math.WAI.Vektor3
 
         ''' <summary>
         ''' Returns True only when every step succeeded. On failure the reason is shown to the user
@@ -78,10 +78,10 @@ Namespace ViewModel
                 ' operands swap, so keep the final move line first. When SCP_MOVELINEUP exists,
                 ' the next statement replaces this result, so the prehit line must still be
                 ' present even though its vector is then not used.
-                Me.CutVector = Math.SOLLETIX.Structures.Vektor3.Cross(Me.FinalMoveLinePresenter.Vector, Me.PFRetractCFPrehitLinePresenter.Vector)
+                Me.CutVector = Math.WAI.Structures.Vektor3.Cross(Me.FinalMoveLinePresenter.Vector, Me.PFRetractCFPrehitLinePresenter.Vector)
 
                 'nur wenn dieser Cmd vorhanden Cutvector neu bestimmen
-                If Not Me.MoveLineUpPresenter Is Nothing Then Me.CutVector = Math.SOLLETIX.Structures.Vektor3.Cross(Me.FinalMoveLinePresenter.Vector, Me.MoveLineUpPresenter.Vector)
+                If Not Me.MoveLineUpPresenter Is Nothing Then Me.CutVector = Math.WAI.Structures.Vektor3.Cross(Me.FinalMoveLinePresenter.Vector, Me.MoveLineUpPresenter.Vector)
 
                 'Collectionview instanziieren
                 Me.ObservableCollectionPCDFeaturePresenter = New ObservableCollection(Of PCDFeatureView)(PCDFeatureViewList)

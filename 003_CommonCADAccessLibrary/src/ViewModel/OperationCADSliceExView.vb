@@ -69,7 +69,7 @@ Namespace ViewModel
             End Get
             Set(ByVal value As Boolean)
                 CADAccessSettings.ProjectPoints = value
-                ' No file write happens here; only the shared settings object changes.
+                CADAccessSettings.XMLSerialize(SettingsReader.FilePath)
                 OnPropertyChanged(NameOf(ProjectPoints))
             End Set
         End Property
@@ -80,7 +80,7 @@ Namespace ViewModel
             End Get
             Set(ByVal value As Boolean)
                 CADAccessSettings.SortPolylines = value
-                ' Same as ProjectPoints: this setter does not write the file.
+                CADAccessSettings.XMLSerialize(SettingsReader.FilePath)
                 OnPropertyChanged(NameOf(SortPolylines))
             End Set
         End Property

@@ -150,7 +150,7 @@ Public Class PCDFeatureView
 
 			If CadSettingsView IsNot Nothing AndAlso CadSettingsView.CadAccessSettings IsNot Nothing Then
 
-				Me.CadSettingsView.CadAccessSettings.PCDFeature.ID = value
+				If TypeOf PCDFeature Is ClsPCDFeatureSet Then PCDFeature.ID = value Else Me.CadSettingsView.CadAccessSettings.PCDFeature.ID = value
 				If CadSettingsView.SettingsReader IsNot Nothing Then
 					Me.CadSettingsView.CadAccessSettings.XMLSerialize(CadSettingsView.SettingsReader.FilePath)
 				End If
@@ -318,10 +318,10 @@ Public Class PCDFeatureView
 	Protected _K2 As Double
 	Public Property K2 As Double
 		Get
-			Return _K2
+			Return PCDFeature.K2
 		End Get
 		Set(ByVal value As Double)
-			_K2 = value
+			PCDFeature.K2 = value
 			OnPropertyChanged("K2")
 		End Set
 	End Property
@@ -529,7 +529,7 @@ Public Class PCDFeatureView
 		If e.NewVector IsNot Nothing AndAlso CadSettingsView IsNot Nothing AndAlso CadSettingsView.CadAccessSettings IsNot Nothing Then
 
 			Me.PCDFeature.EdgeVektor = e.NewVector
-			CadSettingsView.CadAccessSettings.PCDFeature = PCDFeature
+			If TypeOf PCDFeature Is ClsPCDFeatureSet Then CadSettingsView.CadAccessSettings.PCDFeatureSet = PCDFeature Else CadSettingsView.CadAccessSettings.PCDFeature = PCDFeature
 			If CadSettingsView.SettingsReader IsNot Nothing Then
 				CadSettingsView.CadAccessSettings.XMLSerialize(CadSettingsView.SettingsReader.FilePath)
 
@@ -542,7 +542,7 @@ Public Class PCDFeatureView
 		If e.NewVector IsNot Nothing AndAlso CadSettingsView IsNot Nothing AndAlso CadSettingsView.CadAccessSettings IsNot Nothing Then
 
 			Me.PCDFeature.SurfaceVektor = e.NewVector
-			CadSettingsView.CadAccessSettings.PCDFeature = PCDFeature
+			If TypeOf PCDFeature Is ClsPCDFeatureSet Then CadSettingsView.CadAccessSettings.PCDFeatureSet = PCDFeature Else CadSettingsView.CadAccessSettings.PCDFeature = PCDFeature
 			If CadSettingsView.SettingsReader IsNot Nothing Then
 				CadSettingsView.CadAccessSettings.XMLSerialize(CadSettingsView.SettingsReader.FilePath)
 
@@ -554,7 +554,7 @@ Public Class PCDFeatureView
 
 		If e.ChangedProperty IsNot Nothing AndAlso CadSettingsView IsNot Nothing AndAlso CadSettingsView.CadAccessSettings IsNot Nothing Then
 
-			CadSettingsView.CadAccessSettings.PCDFeature = PCDFeature
+			If TypeOf PCDFeature Is ClsPCDFeatureSet Then CadSettingsView.CadAccessSettings.PCDFeatureSet = PCDFeature Else CadSettingsView.CadAccessSettings.PCDFeature = PCDFeature
 			If CadSettingsView.SettingsReader IsNot Nothing Then
 				CadSettingsView.CadAccessSettings.XMLSerialize(CadSettingsView.SettingsReader.FilePath)
 

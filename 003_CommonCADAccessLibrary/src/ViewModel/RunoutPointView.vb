@@ -37,10 +37,10 @@ Public Class RunoutPointView
     ''' </summary>
     Protected _DistanceToPlane As Double = Double.NaN
 
-    Private _Command_WritePointWithSurfaceVector As Common.Helper.nRelayCommand.RelayCommand
-    Private _Command_WritePointWithEdgeVector As Common.Helper.nRelayCommand.RelayCommand
-    Private _Command_WritePointWithPlaneVector As Common.Helper.nRelayCommand.RelayCommand
-    Private _Command_WriteEdgePoint As Common.Helper.nRelayCommand.RelayCommand
+    Private _Command_WritePointWithSurfaceVector As Common.BasisKlassen.RelayCommand.RelayCommand
+    Private _Command_WritePointWithEdgeVector As Common.BasisKlassen.RelayCommand.RelayCommand
+    Private _Command_WritePointWithPlaneVector As Common.BasisKlassen.RelayCommand.RelayCommand
+    Private _Command_WriteEdgePoint As Common.BasisKlassen.RelayCommand.RelayCommand
 
     ' Declare the event
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
@@ -297,12 +297,12 @@ Public Class RunoutPointView
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property Command_WritePointWithSurfaceVector() As Common.Helper.nRelayCommand.RelayCommand
+    Public ReadOnly Property Command_WritePointWithSurfaceVector() As Common.BasisKlassen.RelayCommand.RelayCommand
         Get
             ' Created once on first access and then reused. CanExecute always returns True, so a
             ' bound control is never disabled, even without a command.
             If Me._Command_WritePointWithSurfaceVector Is Nothing Then
-                Me._Command_WritePointWithSurfaceVector = New Common.Helper.nRelayCommand.RelayCommand(Sub(obj)
+                Me._Command_WritePointWithSurfaceVector = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(obj)
                                                                                                            ' Order matters. The parent collection is taken from
                                                                                                            ' the current command, the command is found again
                                                                                                            ' under the stored UID, and only then is the
@@ -350,11 +350,11 @@ Public Class RunoutPointView
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property Command_WritePointWithEdgeVector() As Common.Helper.nRelayCommand.RelayCommand
+    Public ReadOnly Property Command_WritePointWithEdgeVector() As Common.BasisKlassen.RelayCommand.RelayCommand
         Get
             ' Same steps as the surface command, but with the edge vector as the direction.
             If Me._Command_WritePointWithEdgeVector Is Nothing Then
-                Me._Command_WritePointWithEdgeVector = New Common.Helper.nRelayCommand.RelayCommand(Sub(obj)
+                Me._Command_WritePointWithEdgeVector = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(obj)
                                                                                                          Try
 
 
@@ -394,11 +394,11 @@ Public Class RunoutPointView
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property Command_WritePointWithPlaneVector() As Common.Helper.nRelayCommand.RelayCommand
+    Public ReadOnly Property Command_WritePointWithPlaneVector() As Common.BasisKlassen.RelayCommand.RelayCommand
         Get
             ' Same steps as the surface command, but with the plane vector as the direction.
             If Me._Command_WritePointWithPlaneVector Is Nothing Then
-                Me._Command_WritePointWithPlaneVector = New Common.Helper.nRelayCommand.RelayCommand(Sub(obj)
+                Me._Command_WritePointWithPlaneVector = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(obj)
                                                                                                           Try
 
 
@@ -418,7 +418,7 @@ Public Class RunoutPointView
                                                                                                               myCommands.InsertionPointAfter(Me.cmdESF)
 
                                                                                                               '4. Punkt schreiben
-                                                                                                              Write.AddAVectorPointtoThePP("EDGE_" & Me.Name, Me.Point.X, Me.Point.Y, Me.Point.Z, Me.PlaneVectorView.I, Me.PlaneVectorView.J, Me.PlaneVectorView.K, Me.cmdESF)
+                                                                                                              Write.AddAVectorPointtoThePP("PLANE_" & Me.Name, Me.Point.X, Me.Point.Y, Me.Point.Z, Me.PlaneVectorView.I, Me.PlaneVectorView.J, Me.PlaneVectorView.K, Me.cmdESF)
                                                                                                           Catch ex As Exception
                                                                                                               MessageBox.Show(ex.Message, "RunoutPointView - Command_WritePointWithPlaneVector()", MessageBoxButton.OK, MessageBoxImage.Warning)
                                                                                                           End Try
@@ -437,13 +437,13 @@ Public Class RunoutPointView
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property Command_WriteEdgePoint() As Common.Helper.nRelayCommand.RelayCommand
+    Public ReadOnly Property Command_WriteEdgePoint() As Common.BasisKlassen.RelayCommand.RelayCommand
         Get
             ' Unlike the vector-point commands, this passes the whole RunoutPoint object rather
             ' than the view's X, Y and Z. Coordinates edited on the view are therefore not what
             ' gets written here.
             If Me._Command_WriteEdgePoint Is Nothing Then
-                Me._Command_WriteEdgePoint = New Common.Helper.nRelayCommand.RelayCommand(Sub(obj)
+                Me._Command_WriteEdgePoint = New Common.BasisKlassen.RelayCommand.RelayCommand(Sub(obj)
                                                                                               Try
 
 

@@ -37,9 +37,9 @@ Public Class VectorPointView
     Protected _JFromCAD As Double
     Protected _KFromCAD As Double
 
-    Private _Command_XYZFile As Helper.nRelayCommand.RelayCommand
-    Private _Command_VectorPoint As Helper.nRelayCommand.RelayCommand
-    Private _Command_UpdateFeature As Helper.nRelayCommand.RelayCommand
+    Private _Command_XYZFile As BasisKlassen.RelayCommand.RelayCommand
+    Private _Command_VectorPoint As BasisKlassen.RelayCommand.RelayCommand
+    Private _Command_UpdateFeature As BasisKlassen.RelayCommand.RelayCommand
 
 #End Region 'Properties
 
@@ -226,10 +226,10 @@ Public Class VectorPointView
     ''' <summary>
     ''' Created on first read and then reused, so bindings always get the same command instance.
     ''' </summary>
-    Public ReadOnly Property Command_XYZFile As Helper.nRelayCommand.RelayCommand
+    Public ReadOnly Property Command_XYZFile As BasisKlassen.RelayCommand.RelayCommand
         Get
             If _Command_XYZFile Is Nothing Then
-                _Command_XYZFile = New Helper.nRelayCommand.RelayCommand(
+                _Command_XYZFile = New BasisKlassen.RelayCommand.RelayCommand(
                             Sub(param)
 
                                 Try
@@ -279,10 +279,10 @@ Public Class VectorPointView
         End Get
     End Property
 
-    Public ReadOnly Property Command_VectorPoint As Helper.nRelayCommand.RelayCommand
+    Public ReadOnly Property Command_VectorPoint As BasisKlassen.RelayCommand.RelayCommand
         Get
             If _Command_VectorPoint Is Nothing Then
-                _Command_VectorPoint = New Helper.nRelayCommand.RelayCommand(
+                _Command_VectorPoint = New BasisKlassen.RelayCommand.RelayCommand(
                             Sub(param)
 
                                 Try
@@ -318,10 +318,10 @@ Public Class VectorPointView
         End Get
     End Property
 
-    Public ReadOnly Property Command_UpdateFeature As Helper.nRelayCommand.RelayCommand
+    Public ReadOnly Property Command_UpdateFeature As BasisKlassen.RelayCommand.RelayCommand
         Get
             If _Command_UpdateFeature Is Nothing Then
-                _Command_UpdateFeature = New Helper.nRelayCommand.RelayCommand(
+                _Command_UpdateFeature = New BasisKlassen.RelayCommand.RelayCommand(
                             Sub(param)
                                 Try
                                     If Cmd Is Nothing OrElse UID Is Nothing Then Return

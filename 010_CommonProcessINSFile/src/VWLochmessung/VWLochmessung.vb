@@ -131,8 +131,7 @@ Namespace VWLochmessung
         End Sub
 
         Public Sub WriteMove(ByRef cmd As PCDLRN.Command)
-            ' Common.Math's Point.ToLocalCoordinates(cmd).WriteMoveCommand(cmd), as the writers of 007 call it.
-            CObj(Point).ToLocalCoordinates(cmd).WriteMoveCommand(cmd)
+            Point.ToLocalCoordinates(cmd).WriteMoveCommand(cmd)
         End Sub
     End Class
 

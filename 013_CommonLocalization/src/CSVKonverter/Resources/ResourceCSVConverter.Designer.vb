@@ -68,6 +68,42 @@ Namespace CSVKonverter.Resources
             End Get
         End Property
 
+        Public Shared ReadOnly Property Activity_Ready() As String
+            Get
+                Return ResourceManager.GetString("Activity_Ready", resourceCulture)
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property Activity_WritingAutomationCommandsFor() As String
+            Get
+                Return ResourceManager.GetString("Activity_WritingAutomationCommandsFor", resourceCulture)
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property Activity_AutoInsertMovesFromCSVConverter() As String
+            Get
+                Return ResourceManager.GetString("Activity_AutoInsertMovesFromCSVConverter", resourceCulture)
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property Caption_ErrorDuringImport() As String
+            Get
+                Return ResourceManager.GetString("Caption_ErrorDuringImport", resourceCulture)
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property Error_FeatureCannotBeWritten() As String
+            Get
+                Return ResourceManager.GetString("Error_FeatureCannotBeWritten", resourceCulture)
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property Question_DoYouWantToContinue() As String
+            Get
+                Return ResourceManager.GetString("Question_DoYouWantToContinue", resourceCulture)
+            End Get
+        End Property
+
     End Class
 
 End Namespace
