@@ -89,4 +89,21 @@ Public Class CommonMathTests
         Assert.Equal(AXIS_TYPE.XP_AXIS, Vektor3.GetPCDOriginAxisForVW(Vektor3.Cross(New Vektor3(0, 1, 0), New Vektor3(0, 0, 1))))
     End Sub
 
+    ''' <summary>A CAD point goes into part coordinates by the current alignment's CAD-to-part matrix (unchanged before any), and the move lands behind the command.</summary>
+    <Fact>
+    Public Sub ToLocalCoordinates_ByCurrentAlignment_AndMoveWrittenBehind()
+        Dim cmds = New PCDLRN.Application().PartPrograms.Add("T").Commands
+        Dim cmd = cmds.Add(PCDLRN.OBTYPE.COMMENT)
+        Assert.Equal("1.0000 2.0000 3.0000", New Point(1, 2, 3).ToLocalCoordinates(cmd).ToString())
+        cmd = cmds.Add(PCDLRN.OBTYPE.START_ALIGN)
+        cmd.AlignmentCommand.CadToPartMatrix.Offset = Point3.CreatePointData(New Point(10, 0, 0))
+        Dim local = New Point(1, 2, 3).ToLocalCoordinates(cmd)
+        Assert.Equal("11.0000 2.0000 3.0000", local.ToString())
+        AssertVector(0, 0, 1, New Vektor3(0, 0, 1).ToLocalCoordinates(cmd))
+        local.WriteMoveCommand(cmd)
+        Assert.Equal(PCDLRN.OBTYPE.MOVEPT, cmd.Type)
+        Assert.Equal(3, cmds.IndexOf(cmd))
+        Assert.Equal(11.0, cmd.MoveCommand.XYZ.X, 9)
+    End Sub
+
 End Class

@@ -12,6 +12,10 @@ Namespace WAI
 			If Cmd.FeatureCommand.GetData(Pd, FDATA_TYPES.DATA_XYZ, FDATA_DATASET.DS_NOMINAL, FDATA_COORDSYS.PART) Then XYZ(Pd.X, Pd.Y, Pd.Z)
 		End Sub
 
+		Public Sub New(ByVal Pd As PointData)
+			Me.New(Pd.X, Pd.Y, Pd.Z)
+		End Sub
+
 		Public Function ToPCDPointData() As PointData
 			Return Point3.CreatePointData(Me)
 		End Function

@@ -121,6 +121,43 @@ Namespace WAI
 			Me.New(New Point(x, y, z), New Vektor3(i, j, k))
 		End Sub
 
+		' The coordinates and components one by one.
+		Public ReadOnly Property X As Double
+			Get
+				Return Point.X
+			End Get
+		End Property
+
+		Public ReadOnly Property Y As Double
+			Get
+				Return Point.Y
+			End Get
+		End Property
+
+		Public ReadOnly Property Z As Double
+			Get
+				Return Point.Z
+			End Get
+		End Property
+
+		Public ReadOnly Property I As Double
+			Get
+				Return Vector.I
+			End Get
+		End Property
+
+		Public ReadOnly Property J As Double
+			Get
+				Return Vector.J
+			End Get
+		End Property
+
+		Public ReadOnly Property K As Double
+			Get
+				Return Vector.K
+			End Get
+		End Property
+
 	End Class
 
 	''' <summary>

@@ -1,6 +1,7 @@
 Imports System.Windows
 Imports Common.Math
 Imports Common.Math.WAI
+Imports Point = Common.Math.WAI.Point
 Imports Common.ProcessThePPCommands
 Imports Common.PCDWrapper
 Imports PCDLRN

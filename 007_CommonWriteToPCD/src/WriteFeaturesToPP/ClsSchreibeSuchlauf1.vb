@@ -55,10 +55,10 @@ Namespace WriteFeaturesToPP
                 '---------------------------------------------------------------------------------
                 Dim cmds As PCDLRN.Commands = cmd.Parent
 
-                Dim PrehitCMD As PCDLRN.Command = Schreibe_DMISLikeToPP.GetCurrentPrehit(cmd)
+                Dim PrehitCMD As Double = Schreibe_DMISLikeToPP.GetCurrentPrehit(cmd)
                 Dim sMethod As String = curCSVFeature.GetMessStrategyName()
                 Dim csvFeatureCommandsWriter As New ClsWritePCDCommandsFromCSVFeature(curCSVFeature, curCSVFeature.AsyncBackgroundWorker)
-                Dim cc As New oWriteAlignmentCommandsForVW(curCSVFeature)
+                Dim cc As New ClsWriteAlignment(curCSVFeature)
 
                 ' The UID of the search-run-2 IF block is kept so that, at the end, the cursor can
                 ' be put back behind that block. Everything written in between goes wherever the
@@ -377,7 +377,7 @@ Namespace WriteFeaturesToPP
                 '---------------------------------------------------------------------------------
                 Dim cmds As PCDLRN.Commands = cmd.Parent
 
-                Dim PrehitCMD As PCDLRN.Command = Schreibe_DMISLikeToPP.GetCurrentPrehit(cmd)
+                Dim PrehitCMD As Double = Schreibe_DMISLikeToPP.GetCurrentPrehit(cmd)
                 ' The vector chosen here is written both as the approach direction and as the
                 ' vector of the defined position.
                 Dim vPlaneNormalVector As New WAI.Vektor3
@@ -614,7 +614,7 @@ Namespace WriteFeaturesToPP
             Catch ex As Exception
                 ' Unlike the two functions above, errors here go through the shared exception
                 ' message routine.
-                Call GenericExeptionMessage(ex, "Schreibe_Suchlauf1_VariableSL1")
+                Call ClsWriteFeaturesToPP.GenericExeptionMessage(ex, "Schreibe_Suchlauf1_VariableSL1")
             End Try
         End Sub
 

@@ -92,7 +92,7 @@ Namespace WriteFeaturesToPP
                                                                                                                                                           x.IsAlreadyPresentInPP = False AndAlso
                                                                                                                                                           x.IsVectorPointAlreadyPresentInPP = False).ToList
 
-                Dim findWKS As Boolean = Common.WriteToPCD.WriteFeaturesToPP.Schreibe_DMISLikeToPP.SchreibeAusrichtung.WKSIfNotYetPresent(cmd, "WKS", CSVFeaturesToWrite.CSVSettings.Firma)
+                Common.WriteToPCD.WriteFeaturesToPP.Schreibe_DMISLikeToPP.SchreibeAusrichtung.WKSIfNotYetPresent(cmd, "WKS", CSVFeaturesToWrite.CSVSettings.Firma)
 
                 If AddFeaturesInMarkedIndexOrder Then
                     Local_CSVFeaturesAndOperationToWrite = Local_CSVFeaturesAndOperationToWrite.OrderBy(Function(x) x.IndexInMarkedItems).ToList

@@ -1,4 +1,5 @@
 Imports Common.Math.WAI
+Imports PCDLRN
 
 Imports System.Windows
 Imports Common.CommonEnumerations

@@ -123,7 +123,7 @@ Namespace WriteFeaturesToPP
         ''' does this only for DCC features.
         ''' </summary>
         Public Sub SchreibeAutoElement_ParameterFürCSVFeature(ByVal curCSVFeature As ClsCSVFeature)
-            Dim text As String = $"{NameOf(WriteToPCD.WriteFeaturesToPP)} - {NameOf(SchreibeAutoElement_ParameterFürCSVFeature)}"
+            Dim text As String = $"{NameOf(Common.WriteToPCD.WriteFeaturesToPP)} - {NameOf(SchreibeAutoElement_ParameterFürCSVFeature)}"
             Try
 
                 ' This exception is caught below and shown to the operator, so the caller never
@@ -264,7 +264,7 @@ Namespace WriteFeaturesToPP
         Public Sub SchreibeAutoElement_Parameter(ByVal elPMP As PMPFeature)
             Dim NewPT As PCDLRN.PointData
             Dim cfeat As PCDLRN.FeatCmd
-            Dim text As String = $"{NameOf(WriteToPCD.WriteFeaturesToPP)} - {NameOf(SchreibeAutoElement_Parameter)}"
+            Dim text As String = $"{NameOf(Common.WriteToPCD.WriteFeaturesToPP)} - {NameOf(SchreibeAutoElement_Parameter)}"
 
             Try
 

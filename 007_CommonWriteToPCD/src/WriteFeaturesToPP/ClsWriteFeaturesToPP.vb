@@ -73,6 +73,7 @@ Public Partial Class ClsWriteFeaturesToPP
 
             'AssignObjects
             myAUDIPlanProperties = curAudiPlanProperties
+            myVALVIVIAPlanProperties = curAudiPlanProperties
 
             Try
                 ' Any failure reaching the active program is replaced by this generic message. The

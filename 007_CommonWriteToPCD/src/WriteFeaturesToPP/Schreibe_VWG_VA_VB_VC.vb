@@ -3,6 +3,7 @@ Option Explicit On
 Imports System.Windows
 Imports PCDLRN
 Imports Common.Math.WAI
+Imports Point = Common.Math.WAI.Point
 Imports Common.ProcessINSFile.ProcessINSFile
 Imports Common.WriteToPCD.NS_WritePCDCommandsFromOPR
 Imports Common.WriteToPCD.WriteAusrichtungNS

@@ -57,7 +57,7 @@ Partial Public Module ProcessINSFile
         Public Property IsBerechnungsElement As Boolean
         Public Property IsAbstandDeltaA As Boolean
         ''' <summary>The commands written for the operation in the last run.</summary>
-        Public Property RecentAddedCommandsList As New List(Of PCDLRN.Command) Implements ICSVFeature.RecentAddedCommandsList
+        Public Property RecentAddedCommandsList As New ObjectModel.ObservableCollection(Of Common.PCDWrapper.ClsCommandWrapper) Implements ICSVFeature.RecentAddedCommandsList
     End Class
 
     Partial Public Class CSV_SET
@@ -109,7 +109,17 @@ Partial Public Module ProcessINSFile
     End Class
 
     Partial Public Class ClsCSVFeature
-        Public Property IDFullNameInPP As String
+        Private _IDFullNameInPP As String
+        ''' <summary>The full ID the feature is written under (its ID until one is set); with cmds, its name when a command of that program carries it.</summary>
+        Public Property IDFullNameInPP(Optional ByVal cmds As PCDLRN.Commands = Nothing) As String
+            Get
+                If cmds IsNot Nothing AndAlso cmds.Item(CSVFeatureName) IsNot Nothing Then Return CSVFeatureName
+                Return If(_IDFullNameInPP, ID)
+            End Get
+            Set(value As String)
+                _IDFullNameInPP = value
+            End Set
+        End Property
         Public Property IDInAttachPP As String
         Public Property CSVInputLine As String
         Public Property CSVSettings As oCSVSettings
@@ -145,7 +155,7 @@ Partial Public Module ProcessINSFile
         Public Property AsyncBackgroundWorker As System.ComponentModel.BackgroundWorker
         ''' <summary>The elements measured while the feature was written, by role ("Istebene1", "Lesepunkt", "KreisSuchlauf1").</summary>
         Public Property GemesseneElementeDictionary As New Dictionary(Of String, Object)
-        Public Property RecentAddedCommandsList As New List(Of PCDLRN.Command) Implements ICSVFeature.RecentAddedCommandsList
+        Public Property RecentAddedCommandsList As New ObjectModel.ObservableCollection(Of Common.PCDWrapper.ClsCommandWrapper) Implements ICSVFeature.RecentAddedCommandsList
 
         Public ReadOnly Property DirectionOfCheck As String
             Get
@@ -229,8 +239,7 @@ Partial Public Module ProcessINSFile
 
         ''' <summary>The ID the feature has in the part program: its name when a command carries it, else the full name it was written under.</summary>
         Public Function Get_CurrentIDFromPartProgram(ByVal cmds As PCDLRN.Commands) As String
-            If cmds.Item(CSVFeatureName) IsNot Nothing Then Return CSVFeatureName
-            Return IDFullNameInPP
+            Return IDFullNameInPP(cmds)
         End Function
 
         ''' <summary>The strategy of a standard part feature (VWG_L*), as for any feature the one given in the file or from the method code.</summary>
@@ -240,6 +249,70 @@ Partial Public Module ProcessINSFile
 
         Public Function Clone() As Object
             Return MemberwiseClone()
+        End Function
+    End Class
+
+    ''' <summary>The alignment data of a feature: the coordinate system its nominals are given in.</summary>
+    Public Class ClsAlignmentMatrix
+        ''' <summary>CAD-to-part matrix of the nominal feature's coordinate system; Nothing leaves the coordinates as they are.</summary>
+        Public Property NominalFeatureKS As PCDLRN.DmisMatrix
+    End Class
+
+    Public Class ClsBMWAttributes
+        Public Property FeatureAttributes As Dictionary(Of String, String)
+    End Class
+
+    ''' <summary>The element of the IPP-DMS database a feature stands for.</summary>
+    Public Class ClsIppDmsFeature
+        Public Property IPESingle As IppDMSServiceLibraryNS.IppDmsNS.IPE_Single
+        Public Property IPELine As IppDMSServiceLibraryNS.IppDmsNS.IPE_Line
+    End Class
+
+    ''' <summary>Writers that work from the feature alone (curCSVFeature.Schreibe.Feature).</summary>
+    Public Class ClsSchreibe
+        Public ReadOnly Property Feature As New ClsSchreibeFeature
+    End Class
+
+    Public Class ClsSchreibeFeature
+        ''' <summary>Writes a constructed feature of ObType named ID from the input features behind cmd; cmd is then the new command.</summary>
+        Public Function ConstFeature(ByRef cmd As PCDLRN.Command, ByVal ObType As PCDLRN.OBTYPE, ByVal InputFeatures As List(Of String), ByVal ID As String) As PCDLRN.Command
+            Dim cmds As PCDLRN.Commands = cmd.Parent
+            cmds.InsertionPointAfter(cmd)
+            cmd = cmds.Add(ObType, True)
+            cmd.ID = ID
+            cmd.FeatureCommand.AddInputFeatures(InputFeatures.ToArray)
+            Return cmd
+        End Function
+    End Class
+
+    Partial Public Class ClsCSVFeature
+        Public Property AlignmentMatrix As New ClsAlignmentMatrix
+        Public Property AlnAxis As PMPAlnAxis
+        Public Property BMWAttributes As ClsBMWAttributes
+        Public Property IppDmsFeature As ClsIppDmsFeature
+        Public ReadOnly Property Schreibe As New ClsSchreibe
+
+        ''' <summary>The number of steps of the VW norm sequence (the last ENUM_SCHRITT), the maximum of its progress bar.</summary>
+        Public Function GetStepsForVWNorm() As Integer
+            Return [Enum].GetValues(GetType(ENUM_SCHRITT)).Cast(Of Integer).Max
+        End Function
+
+        ''' <summary>The height of the standard part set in the feature (cap nut H2); 0 without one.</summary>
+        Public Function Get_NormteilLänge() As Double
+            Return If(Normteil?.Hutmutter?.H2, 0)
+        End Function
+
+        ''' <summary>The feature's orient vector (I1, J1, K1) turned by Angle degrees about its vector, as point data (I, J, K).</summary>
+        Public Shared Function GetRotatedVectorForHexagon(ByVal Feature As ClsCSVFeature, ByVal Angle As Double) As PCDLRN.PointData
+            Dim k As Vektor3 = Vektor3.Normalize(Feature.Vector), v As Vektor3 = Feature.OrientVector
+            Dim a As Double = Angle * System.Math.PI / 180
+            Return (System.Math.Cos(a) * v + System.Math.Sin(a) * Vektor3.Cross(k, v) + ((1 - System.Math.Cos(a)) * Vektor3.Dot(k, v)) * k).ToPCDPointData
+        End Function
+
+        ''' <summary>The feature's VW hole hit pattern (CAD coordinates); an empty one for the feature when none was computed yet.</summary>
+        Public Function Berechne_AlleVWLochPunkteInCADReference(ByVal Cmd As Common.PCDWrapper.ClsCommandWrapper) As ClsVWLochMessung
+            If Hitpattern.VWLochMessung Is Nothing Then Hitpattern.VWLochMessung = New ClsVWLochMessung With {.Feature = Me}
+            Return Hitpattern.VWLochMessung
         End Function
     End Class
 

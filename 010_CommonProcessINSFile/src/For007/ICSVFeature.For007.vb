@@ -7,7 +7,7 @@ Partial Public Module ProcessINSFile
         Property IndexInMarkedItems As Integer
         Property IsSelectedAsAlignmentOrEinstellpunkt As Boolean
         Property IsFeatureSupported As Boolean
-        Property RecentAddedCommandsList As List(Of PCDLRN.Command)
+        Property RecentAddedCommandsList As ObjectModel.ObservableCollection(Of Common.PCDWrapper.ClsCommandWrapper)
         Property IsAlreadyPresentInPP As Boolean
         Property IsMarkedForWriteIt As Boolean
         Property IsVectorPointAlreadyPresentInPP As Boolean

@@ -6,6 +6,13 @@ Partial Public Module ProcessINSFile
         Public Property X As Boolean
         Public Property Y As Boolean
         Public Property Z As Boolean
+
+        ''' <summary>True when the feature fixes at least one axis of the reference point system (RPS).</summary>
+        Public ReadOnly Property IsRPSFeature As Boolean
+            Get
+                Return X OrElse Y OrElse Z
+            End Get
+        End Property
     End Class
 
     ''' <summary>The RPS role of a plan feature, parsed from its token (H, F, h, f with the axes x/y/z).</summary>

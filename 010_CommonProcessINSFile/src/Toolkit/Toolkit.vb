@@ -52,12 +52,27 @@ Partial Public Module ProcessINSFile
         Public Property ACTL As VectorPoint
         Public Property Skip As Boolean
         Public Property ChangeManagerLocationDimensionCommand As New ClsChangeManagerLocationDimensionCommand
+        ''' <summary>The toolkit command the point was read from and its VW code.</summary>
+        Public Property PCDCmd As PCDLRN.Command
+        Public Property MP As String
+        ''' <summary>The distance of the point from the edge (kept under name &amp; ".DISTANCE").</summary>
+        Public Property Distance As Double
+        ''' <summary>Which defining point (e.g. "DP3") the point is searched as.</summary>
+        Public Property DesiredPoint As String
+
+        ''' <summary>The nominal point and vector.</summary>
+        Public ReadOnly Property THEO As VectorPoint
+            Get
+                Return NOM
+            End Get
+        End Property
 
         ''' <summary>The feature kept under name in the command; Nothing when the command has none.</summary>
         Public Shared Function Read(ByVal cmd As PCDLRN.Command, ByVal name As String) As ClsVWFeature
             Dim nom = VP(cmd, name)
             If nom Is Nothing Then Return Nothing
-            Return New ClsVWFeature With {.ID = name, .NOM = nom, .ACTL = VP(cmd, name & ".ACTL"), .Skip = Text(cmd, name & ".SKIP") = "1"}
+            Return New ClsVWFeature With {.ID = name, .NOM = nom, .ACTL = VP(cmd, name & ".ACTL"), .Skip = Text(cmd, name & ".SKIP") = "1",
+                .PCDCmd = cmd, .MP = Text(cmd, "VWMP"), .Distance = Num(cmd, name & ".DISTANCE")}
         End Function
     End Class
 
@@ -153,6 +168,17 @@ Partial Public Module ProcessINSFile
         Public Property IsReadFromAutomationReturnsZero As Boolean
         Public Property IsRunoutpointFromAutomationIncorrect As Boolean
 
+        ''' <summary>The plane through the runout point normal to its edge vector; a point's distance from it is its distance from the edge.</summary>
+        Public ReadOnly Property SectionCutPlane As Plane
+            Get
+                Return New Plane(Point, EdgeVector, Name)
+            End Get
+        End Property
+
+        Public Function GetSectionCutPlane() As Plane
+            Return SectionCutPlane
+        End Function
+
         ''' <summary>Kept as "X;Y;Z;PI;PJ;PK;SI;SJ;SK;EI;EJ;EK".</summary>
         Friend Shared Function Read(ByVal cmd As PCDLRN.Command, ByVal name As String) As oRunoutPoint
             Dim n = Nums(cmd, name)
@@ -179,13 +205,21 @@ Partial Public Module ProcessINSFile
         Public Property R1RunoutPoint As oRunoutPoint
         Public Property R2RunoutPoint As oRunoutPoint
         Public Property SliceCADPlane As Vektor3
-        ''' <summary>The internal contour points (a host wraps them in a collection view).</summary>
-        Public Property InternalPointsView As New List(Of ClsVWFeature)
+        ''' <summary>The internal contour points.</summary>
+        Public Property InternalPoints As New List(Of ClsVWFeature)
+#If NETFRAMEWORK Then
+        ''' <summary>A collection view of InternalPoints for the views (WPF, so .NET Framework only).</summary>
+        Public ReadOnly Property InternalPointsView As System.Windows.Data.ListCollectionView
+            Get
+                Return New System.Windows.Data.ListCollectionView(InternalPoints)
+            End Get
+        End Property
+#End If
 
         Public Sub New()
         End Sub
 
-        Public Sub New(ByVal MP As String, ByVal Settings As oCSVSettings)
+        Public Sub New(ByVal MP As String, Optional ByVal Settings As oCSVSettings = Nothing)
             Me.MP = MP
         End Sub
 
@@ -207,12 +241,12 @@ Partial Public Module ProcessINSFile
             R2RunoutPoint = oRunoutPoint.Read(cmd, "R2")
             Dim s = Nums(cmd, "SliceCADPlane")
             SliceCADPlane = If(s Is Nothing, Nothing, New Vektor3(s(0), s(1), s(2)))
-            InternalPointsView.Clear()
+            InternalPoints.Clear()
             Dim i = 1
             Do
                 Dim f = ClsVWFeature.Read(cmd, "IP" & i)
                 If f Is Nothing Then Exit Do
-                InternalPointsView.Add(f)
+                InternalPoints.Add(f)
                 i += 1
             Loop
         End Sub

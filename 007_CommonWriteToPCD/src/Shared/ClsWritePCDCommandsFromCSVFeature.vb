@@ -1,0 +1,266 @@
+Imports System.ComponentModel
+Imports PCDLRN
+Imports Common.Math.WAI
+Imports Common.ProcessINSFile.ProcessINSFile
+Imports Common.ProcessINSFile.VWLochmessung
+Imports Common.WriteToPCD.NS_WritePCDCommandsFromOPR
+Imports Common.WriteToPCD.WriteFeaturesToPP
+Imports Common.WriteToPCD.WriteFeaturesToPP.Schreibe_DMISLikeToPP
+
+Namespace NS_WritePCDCommandsFromCSVFeature
+
+''' <summary>
+''' The building blocks for one CSV feature (J4): the writers of NS_WritePCDCommandsFromOPR,
+''' the measured features per VW 10126 and the label, comment, dimension and tracefield.
+''' </summary>
+Public Class ClsWritePCDCommandsFromCSVFeature
+
+    Public ReadOnly Property CSVFeature As ClsCSVFeature
+    Public ReadOnly Property AsyncWorker As BackgroundWorker
+    Public ReadOnly Property SchreibeMove As oMove
+    Public ReadOnly Property SchreibeProjection As oProjektion
+    Public ReadOnly Property SchreibePlane As clsWritePlane
+    Public ReadOnly Property SchreibeSuchlauf As clsWriteSuchlaufCommandsForVW
+    Public ReadOnly Property SchreibeVWAusrichtung As ClsWriteAlignment
+    Public ReadOnly Property SchreibeConstGerade As oConstLine
+    Public ReadOnly Property SchreibeConstPlane As oConstPlane
+    Public ReadOnly Property SchreibeConstPunkt As oConstPunkt
+    Public ReadOnly Property SchreibeGenericFeature As ClsSchreibeGenericFeature
+    Public ReadOnly Property SchreibeMeasCircle As ClsSchreibeMeasCircle
+    Public ReadOnly Property SchreibeLangloch As ClsSchreibeLangloch
+    Public ReadOnly Property SchreibeRechteckloch As ClsSchreibeRechteckloch
+    Public ReadOnly Property SchreibeHexagon As ClsSchreibeHexagon
+
+    Public Sub New(curCSVFeature As ClsCSVFeature, curAsyncWorker As BackgroundWorker)
+        CSVFeature = curCSVFeature
+        AsyncWorker = curAsyncWorker
+        SchreibeMove = New oMove(curCSVFeature)
+        SchreibeProjection = New oProjektion(curCSVFeature)
+        SchreibePlane = New clsWritePlane(curCSVFeature)
+        SchreibeSuchlauf = New clsWriteSuchlaufCommandsForVW(curCSVFeature, Me)
+        SchreibeVWAusrichtung = New ClsWriteAlignment(curCSVFeature)
+        SchreibeConstGerade = New oConstLine(curCSVFeature)
+        SchreibeConstPlane = New oConstPlane(curCSVFeature)
+        SchreibeConstPunkt = New oConstPunkt(curCSVFeature)
+        SchreibeGenericFeature = New ClsSchreibeGenericFeature(curCSVFeature)
+        SchreibeMeasCircle = New ClsSchreibeMeasCircle(curCSVFeature)
+        SchreibeLangloch = New ClsSchreibeLangloch(curCSVFeature)
+        SchreibeRechteckloch = New ClsSchreibeRechteckloch(curCSVFeature)
+        SchreibeHexagon = New ClsSchreibeHexagon(curCSVFeature)
+    End Sub
+
+    Public Function Schreibe_AutoFeature(ByRef cmd As Command) As Command
+        Dim p As Point = CSVFeature.Point
+        Dim v As Vektor3 = CSVFeature.Vector
+        Return Schreibe_AutoVectorFeature(CSVFeature, cmd, p.X, p.Y, p.Z, v.I, v.J, v.K, String.Empty, CSVFeature.CSVFeatureName)
+    End Function
+
+    Public Function Schreibe_FeatureLabel(ByRef cmd As Command) As Command
+        cmd = New oLabel(CSVFeature).SchreibeLabels(cmd)
+        Return cmd
+    End Function
+
+    ''' <summary>A framed comment with the CSV input line of the feature.</summary>
+    Public Function Schreibe_FeatureComment(ByRef cmd As Command) As Command
+        NewCmd(cmd, OBTYPE.CO_COMMENT, CSVFeature.ArmAssignment)
+        cmd.CommentCommand.CommentType = ENUM_PCD_COMMENT_TYPES.RECTANGULAR_FRAME
+        cmd.CommentCommand.SetLine(1, Common.ProcessThePPCommands.SharedPattern.SharedStrings.CSVFidesLineIndicator & " " & CSVFeature.CSVInputLine)
+        Return Done(cmd)
+    End Function
+
+    Public Function Schreibe_DimensionComment(ByRef cmd As Command) As Command
+        Return Schreibe_KommentarNoReport(cmd, "$$ MERKMAL " & CSVFeature.CSVFeatureName, CSVFeature.ArmAssignment)
+    End Function
+
+    ''' <summary>A tracefield carrying the feature name into the report.</summary>
+    Public Function Schreibe_Tracefield(ByRef cmd As Command) As Command
+        NewCmd(cmd, OBTYPE.CO_TRACEFIELD, CSVFeature.ArmAssignment)
+        cmd.PutText("CSV_FEATURE", ENUM_FIELD_TYPES.TEXT_FIELD_NAME, 0)
+        cmd.PutText(CSVFeature.CSVFeatureName, ENUM_FIELD_TYPES.FIELD_TEXT3, 0)
+        Return Done(cmd)
+    End Function
+
+    ''' <summary>Location dimension (start, X/Y/Z, end) of the feature; cmd ends on the end command.</summary>
+    Public Function Schreibe_Dimension(ByRef cmd As Command) As Command
+        Return LocationDimension(cmd, "DIM_" & CSVFeature.CSVFeatureName, {OBTYPE.DIMENSION_X_LOCATION, OBTYPE.DIMENSION_Y_LOCATION, OBTYPE.DIMENSION_Z_LOCATION}, ENUM_DIM_OUTPUTTYPE.DIM_BOTH)
+    End Function
+
+    Public Function Schreibe_DimensionIppDMS(ByRef cmd As Command) As Command
+        Return Schreibe_Dimension(cmd)
+    End Function
+
+    ''' <summary>A radius/tangential location dimension with no output; the start command is returned.</summary>
+    Public Function Schreibe_RTDimensionToOutputNone(ByRef cmd As Command) As Command
+        Dim cmdStart As Command = Nothing
+        LocationDimension(cmd, "RT_" & CSVFeature.CSVFeatureName, {OBTYPE.DIMENSION_RT_LOCATION}, Nothing, cmdStart)
+        Return cmdStart
+    End Function
+
+    Public Function Schreibe_ProfileDimensionsFürFRM(ByRef cmd As Command) As Command
+        NewCmd(cmd, OBTYPE.obTCFORMDIFF, CSVFeature.ArmAssignment)
+        cmd.PutText("FRM_" & CSVFeature.CSVFeatureName, ENUM_FIELD_TYPES.ID, 0)
+        cmd.PutText(CSVFeature.CSVFeatureName, ENUM_FIELD_TYPES.REF_ID, 1)
+        Return Done(cmd)
+    End Function
+
+    Private Function LocationDimension(ByRef cmd As Command, sID As String, axes As OBTYPE(), OutputType As ENUM_DIM_OUTPUTTYPE, Optional ByRef cmdStart As Command = Nothing) As Command
+        Dim arm As ENUM_ARMASSIGNMENT = CSVFeature.ArmAssignment
+        cmdStart = NewCmd(cmd, OBTYPE.DIMENSION_START_LOCATION, arm)
+        cmd.PutText(sID, ENUM_FIELD_TYPES.ID, 0)
+        cmd.PutText(CSVFeature.CSVFeatureName, ENUM_FIELD_TYPES.REF_ID, 1)
+        If OutputType <> 0 Then cmd.SetToggleString(CInt(OutputType), ENUM_FIELD_TYPES.FIELD_TOGGLES6, 0)
+        Done(cmd)
+        For Each ax As OBTYPE In axes
+            NewCmd(cmd, ax, arm)
+            Done(cmd)
+        Next
+        NewCmd(cmd, OBTYPE.DIMENSION_END_LOCATION, arm)
+        Return Done(cmd)
+    End Function
+
+End Class
+
+''' <summary>Common part of the measured holes: hits as vector points, then the fitted feature.</summary>
+Public MustInherit Class ClsSchreibeMessungBase
+    Protected ReadOnly CSVFeature As ClsCSVFeature
+
+    Public Sub New(curCSVFeature As ClsCSVFeature)
+        CSVFeature = curCSVFeature
+    End Sub
+
+    Protected Function HitsAsPoints(ByRef cmd As Command, hits As ClsVWHits) As List(Of String)
+        Dim ids As New List(Of String)
+        For Each h As ClsVWHit In hits
+            ids.Add(ClsSharedSchreibeFeature.ContactVectorPoint(cmd, h.VP.ToLocalCoordinates(cmd), CSVFeature.ArmAssignment, h.ID).ID)
+        Next
+        Return ids
+    End Function
+
+    ''' <summary>Measures the feature hits and fits the feature type; the feature takes sID or the CSV name.</summary>
+    Protected Function Messung(ByRef cmd As Command, obType As OBTYPE, Optional sID As String = Nothing) As String
+        Dim ids As List(Of String) = HitsAsPoints(cmd, CSVFeature.Hitpattern.VWLochMessung.FeatHits)
+        Schreibe_CONST_FEATURE(cmd, obType, ids, CSVFeature.ArmAssignment, If(sID, CSVFeature.CSVFeatureName), CSVFeature, Nothing, True)
+        Return cmd.ID
+    End Function
+
+    ''' <summary>Pre-alignment per VW 10126: the position hits give a feature whose centre becomes the origin.</summary>
+    Protected Function Vorausrichtung(ByRef cmd As Command, obType As OBTYPE) As String
+        Dim ids As List(Of String) = HitsAsPoints(cmd, CSVFeature.Hitpattern.VWLochMessung.LagebestHits)
+        Dim sFeat As String = Schreibe_CONST_FEATURE(cmd, obType, ids, CSVFeature.ArmAssignment, GetID.GetNextID(CSVFeature, GetID.ENUM_GETNEXTID_TYPE.CIRCLE), CSVFeature, Nothing, False).ID
+        Dim hit As New ClsVWHit(CSVFeature.Point, CSVFeature.Vector, sFeat)
+        Return Module_AusrichtungTransOffset_VW_HIT.Schreibe_AusrichtungTransOffset_VW_HIT(cmd, CSVFeature, hit, Module_AusrichtungTransOffset_VW_HIT.TRANS_OFFSET_MODE.CIRCLE_MODE)
+    End Function
+
+    Protected Function BestFit(ByRef cmd As Command, obType As OBTYPE, ids As List(Of String)) As Command
+        Return Schreibe_CONST_FEATURE(cmd, obType, ids, CSVFeature.ArmAssignment, CSVFeature.CSVFeatureName, CSVFeature, Nothing, True)
+    End Function
+End Class
+
+Public Class ClsSchreibeMeasCircle
+    Inherits ClsSchreibeMessungBase
+    Public Sub New(curCSVFeature As ClsCSVFeature)
+        MyBase.New(curCSVFeature)
+    End Sub
+    Public Function MessungNachVW10126(ByRef cmd As Command) As String
+        Return Messung(cmd, OBTYPE.CONCIRCLE)
+    End Function
+    Public Function MessungNachVW10126HK(ByRef cmd As Command) As String
+        Return Messung(cmd, OBTYPE.CONCIRCLE)
+    End Function
+    Public Function MessungNachVW10126MitEinzelpunkten(ByRef cmd As Command) As String
+        Return Messung(cmd, OBTYPE.CONCIRCLE, GetID.GetNextID(CSVFeature, GetID.ENUM_GETNEXTID_TYPE.CIRCLE))
+    End Function
+    Public Function VorausrichtungNachVW10126(ByRef cmd As Command) As String
+        Return Vorausrichtung(cmd, OBTYPE.CONCIRCLE)
+    End Function
+    Public Function VorausrichtungNachVW10126GA(ByRef cmd As Command) As String
+        Return Vorausrichtung(cmd, OBTYPE.CONCIRCLE)
+    End Function
+    Public Function VorausrichtungNachVW10126GK(ByRef cmd As Command) As String
+        Return Vorausrichtung(cmd, OBTYPE.CONCIRCLE)
+    End Function
+    Public Function VorausrichtungNachVW10126HA(ByRef cmd As Command) As String
+        Return Vorausrichtung(cmd, OBTYPE.CONCIRCLE)
+    End Function
+    Public Function VorausrichtungNachVW10126HK(ByRef cmd As Command) As String
+        Return Vorausrichtung(cmd, OBTYPE.CONCIRCLE)
+    End Function
+End Class
+
+Public Class ClsSchreibeLangloch
+    Inherits ClsSchreibeMessungBase
+    Public Sub New(curCSVFeature As ClsCSVFeature)
+        MyBase.New(curCSVFeature)
+    End Sub
+    Public Function BestFitRoundSlot(ByRef cmd As Command, ids As List(Of String)) As Command
+        Return BestFit(cmd, OBTYPE.CONROUND_SLOT, ids)
+    End Function
+    Public Function MessungNachVW10126DG(ByRef cmd As Command) As String
+        Return Messung(cmd, OBTYPE.CONROUND_SLOT)
+    End Function
+    Public Function MessungNachVW10126DH(ByRef cmd As Command) As String
+        Return Messung(cmd, OBTYPE.CONROUND_SLOT, GetID.GetNextID(CSVFeature, GetID.ENUM_GETNEXTID_TYPE.SLOT))
+    End Function
+    Public Function MessungNachVW10126DK(ByRef cmd As Command) As String
+        Return Messung(cmd, OBTYPE.CONROUND_SLOT)
+    End Function
+    Public Function VorausrichtungLanglochNachVW10126MitVierPunkten(ByRef cmd As Command) As String
+        Return Vorausrichtung(cmd, OBTYPE.CONROUND_SLOT)
+    End Function
+End Class
+
+Public Class ClsSchreibeRechteckloch
+    Inherits ClsSchreibeMessungBase
+    Public Sub New(curCSVFeature As ClsCSVFeature)
+        MyBase.New(curCSVFeature)
+    End Sub
+    Public Function BestFitSquareSlot(ByRef cmd As Command, ids As List(Of String)) As Command
+        Return BestFit(cmd, OBTYPE.CONSQUARE_SLOT, ids)
+    End Function
+    Public Function MessungNachVW10126(ByRef cmd As Command) As String
+        Return Messung(cmd, OBTYPE.CONSQUARE_SLOT)
+    End Function
+    Public Function MessungNachVW10126EK(ByRef cmd As Command) As String
+        Return Messung(cmd, OBTYPE.CONSQUARE_SLOT)
+    End Function
+    Public Function VorausrichtungNachVW10126(ByRef cmd As Command) As String
+        Return Vorausrichtung(cmd, OBTYPE.CONSQUARE_SLOT)
+    End Function
+    ''' <summary>Projects the measured rectangular hole into the measured plane 1.</summary>
+    Public Function ProjektionAufIstebene1(ByRef cmd As Command, sFeatureID As String, sPlaneID As String) As String
+        Schreibe_CONST_FEATURE(cmd, OBTYPE.CONSQUARE_SLOT, New List(Of String) From {sFeatureID, sPlaneID}, CSVFeature.ArmAssignment, CSVFeature.CSVFeatureName, CSVFeature, Nothing, True)
+        Return cmd.ID
+    End Function
+End Class
+
+Public Class ClsSchreibeHexagon
+    Inherits ClsSchreibeMessungBase
+    Public Sub New(curCSVFeature As ClsCSVFeature)
+        MyBase.New(curCSVFeature)
+    End Sub
+    ''' <summary>Hexagon (GK): its six flank hits fitted as a circle of the inscribed diameter.</summary>
+    Public Function MessungNachVW10126GK(ByRef cmd As Command) As String
+        Return Messung(cmd, OBTYPE.CONCIRCLE)
+    End Function
+End Class
+
+''' <summary>Generic planes through the feature centre, in the nominal hole direction or the plane direction.</summary>
+Public Class ClsSchreibeGenericFeature
+    Private ReadOnly CSVFeature As ClsCSVFeature
+
+    Public Sub New(curCSVFeature As ClsCSVFeature)
+        CSVFeature = curCSVFeature
+    End Sub
+
+    Public Function EbeneInSollLochrichtung(ByRef cmd As Command, sID As String) As Command
+        Initialize_GlobalObjects(CSVFeature, cmd)
+        Return Schreibe_CONST_FEATURE_2(cmd, OBTYPE.CO_FEATURE, m_FeatureCenter.ToLocalCoordinates(cmd), m_FeatureNormalVector.ToLocalCoordinates(cmd), New List(Of String), CSVFeature.ArmAssignment, If(sID, GetID.GetNextID(CSVFeature, GetID.ENUM_GETNEXTID_TYPE.PLANE)), CSVFeature, Nothing, False)
+    End Function
+
+    Public Function EbeneInRichtungEbene(ByRef cmd As Command) As String
+        Initialize_GlobalObjects(CSVFeature, cmd)
+        Return Schreibe_CONST_FEATURE_2(cmd, OBTYPE.CO_FEATURE, m_FeatureCenter.ToLocalCoordinates(cmd), m_PlaneNormalVector.ToLocalCoordinates(cmd), New List(Of String), CSVFeature.ArmAssignment, GetID.GetNextID(CSVFeature, GetID.ENUM_GETNEXTID_TYPE.PLANE), CSVFeature, Nothing, False).ID
+    End Function
+End Class
+
+End Namespace

@@ -1,0 +1,220 @@
+Imports PCDLRN
+Imports Common.BasisKlassen
+Imports Common.Math.WAI
+Imports Common.PCDWrapper
+Imports Common.ProcessINSFile.ProcessINSFile
+Imports Common.ProcessINSFile.VWLochmessung
+Imports Common.WriteToPCD.NS_WritePCDCommandsFromOPR
+Imports CSVConverter.Viewmodel.Base
+
+Namespace WriteFeaturesToPP
+
+''' <summary>Unique IDs for the commands a feature adds, and the ID of the current alignment.</summary>
+Public Module GetID
+
+    Public Enum ENUM_GETNEXTID_TYPE
+        AUSRICHTUNG
+        CIRCLE
+        LINE
+        PLANE
+        POINT
+        SLOT
+    End Enum
+
+    Private ReadOnly Prefix As New Dictionary(Of ENUM_GETNEXTID_TYPE, String) From {
+        {ENUM_GETNEXTID_TYPE.AUSRICHTUNG, "A_"}, {ENUM_GETNEXTID_TYPE.CIRCLE, "KR_"}, {ENUM_GETNEXTID_TYPE.LINE, "LN_"},
+        {ENUM_GETNEXTID_TYPE.PLANE, "PL_"}, {ENUM_GETNEXTID_TYPE.POINT, "PT_"}, {ENUM_GETNEXTID_TYPE.SLOT, "LL_"}}
+
+    Private Function CmdsOf(curCSVFeature As ClsCSVFeature) As Commands
+        Return If(m_Cmds, curCSVFeature.Cmds)
+    End Function
+
+    ''' <summary>Prefix, feature ID and the first counter not yet used as an ID in the part program.</summary>
+    Public Function GetNextID(curCSVFeature As ClsCSVFeature, IDType As ENUM_GETNEXTID_TYPE) As String
+        Dim cmds As Commands = CmdsOf(curCSVFeature)
+        Dim n As Integer = 1
+        Dim sID As String
+        Do
+            sID = String.Format("{0}{1}_{2}", Prefix(IDType), curCSVFeature.ID, n)
+            n += 1
+        Loop While cmds IsNot Nothing AndAlso cmds.Item(sID) IsNot Nothing
+        Return sID
+    End Function
+
+    Public Function GetCurrentAlignmentID(curCSVFeature As ClsCSVFeature) As String
+        Dim aln As Command = CmdsOf(curCSVFeature).CurrentAlignment
+        Return If(aln Is Nothing, String.Empty, aln.ID)
+    End Function
+
+End Module
+
+''' <summary>One field value for a command: the field, its index and the text.</summary>
+Public Class PutTextItem
+    Public Property Index As Integer
+    Public Property Field As ENUM_FIELD_TYPES
+    Public Property Text As String
+
+    Public Sub New(_Index As Integer, _Field As ENUM_FIELD_TYPES, _Text As String)
+        Index = _Index
+        Field = _Field
+        Text = _Text
+    End Sub
+End Class
+
+''' <summary>Writers used by several strategies: midpoint, contact point, measured plane, IPD feature, cap nut.</summary>
+Public Class ClsSharedSchreibeFeature
+
+    Public Shared Function CONST_MID_POINT(ByRef cmd As Command, pt As Point, vec As Vektor3, sID1 As String, sID2 As String, sName As String, arm As ENUM_ARMASSIGNMENT) As Command
+        Return Schreibe_CONST_FEATURE_2(cmd, OBTYPE.CONPOINT_MID, pt, vec, New List(Of String) From {sID1, sID2}, arm, sName, Nothing, Nothing, True)
+    End Function
+
+    ''' <summary>A measured vector point at vp (part coordinates).</summary>
+    Public Shared Function ContactVectorPoint(ByRef cmd As Command, vp As VectorPoint, arm As ENUM_ARMASSIGNMENT, sID As String) As Command
+        NewCmd(cmd, OBTYPE.AUTO_VECTOR_POINT, arm)
+        If Not String.IsNullOrEmpty(sID) Then cmd.PutText(sID, ENUM_FIELD_TYPES.ID, 0)
+        cmd.FeatureCommand.PutPoint(FPOINT_TYPES.FPTYP_POINT, FDATA_DATASET.FDATA_THEO, vp.Point.X, vp.Point.Y, vp.Point.Z)
+        cmd.FeatureCommand.PutVector(FVECTOR_TYPES.FVECTOR_VECTOR, FDATA_DATASET.FDATA_THEO, vp.Vector.I, vp.Vector.J, vp.Vector.K)
+        Return Done(cmd)
+    End Function
+
+    ''' <summary>The plane on top of the hole from its surface hits; returns the plane ID.</summary>
+    Public Shared Function Messung_Ebene(ByRef cmd As Command, curCSVFeature As ClsCSVFeature) As String
+        Dim arm As ENUM_ARMASSIGNMENT = curCSVFeature.ArmAssignment
+        Dim ids As New List(Of String)
+        For Each h As ClsVWHit In curCSVFeature.Hitpattern.VWLochMessung.GetIstebene1HitsFlipDependent
+            ids.Add(ContactVectorPoint(cmd, h.VP.ToLocalCoordinates(cmd), arm, GetNextID(curCSVFeature, ENUM_GETNEXTID_TYPE.POINT)).ID)
+        Next
+        Schreibe_CONST_FEATURE(cmd, OBTYPE.VIRT_OBJ_BEST_FIT_PLANE, ids, arm, GetNextID(curCSVFeature, ENUM_GETNEXTID_TYPE.PLANE), curCSVFeature, Nothing, False)
+        Return cmd.ID
+    End Function
+
+    ''' <summary>An auto feature of the given type at the nominal point and vector of the feature.</summary>
+    Public Shared Function Schreibe_FeatureWithIPDefaults(curCSVFeature As ClsCSVFeature, obType As OBTYPE, ByRef cmd As Command) As Command
+        NewCmd(cmd, obType, curCSVFeature.ArmAssignment)
+        cmd.PutText(curCSVFeature.CSVFeatureName, ENUM_FIELD_TYPES.ID, 0)
+        Dim p As Point = curCSVFeature.Point
+        Dim v As Vektor3 = curCSVFeature.Vector
+        cmd.FeatureCommand.PutPoint(FPOINT_TYPES.FPTYP_POINT, FDATA_DATASET.FDATA_THEO, p.X, p.Y, p.Z)
+        cmd.FeatureCommand.PutVector(FVECTOR_TYPES.FVECTOR_VECTOR, FDATA_DATASET.FDATA_THEO, v.I, v.J, v.K)
+        Return Done(cmd)
+    End Function
+
+    ''' <summary>Cap nut: a cylinder of the standard part's height along the feature vector.</summary>
+    Public Shared Function Schreibe_VWG_Hutmutter(ByRef cmd As Command, curCSVFeature As ClsCSVFeature) As Command
+        Schreibe_FeatureWithIPDefaults(curCSVFeature, OBTYPE.PTYP_CYLINDER, cmd)
+        cmd.FeatureCommand.Depth = curCSVFeature.Normteil.Hutmutter.H2
+        Return Done(cmd)
+    End Function
+End Class
+
+Public Module Module_WriteMoves
+    ''' <summary>Move to the approach point of a hit, dOffset along its vector.</summary>
+    Public Function Move_ToApproachHit_ByOffset(ByRef cmd As Command, curCSVFeature As ClsCSVFeature, vp As VectorPoint, dOffset As Double) As Command
+        NewCmd(cmd, OBTYPE.PCD_ESTUP_MOVE, curCSVFeature.ArmAssignment)
+        cmd.MoveCommand.XYZ = (vp.Point + vp.Vector * dOffset).ToLocalCoordinates(cmd).ToPCDPointData
+        Return Done(cmd)
+    End Function
+End Module
+
+Public Module Module_AusrichtungTransOffset_VW_HIT
+    Public Enum TRANS_OFFSET_MODE
+        CIRCLE_MODE
+        HIT_MODE
+    End Enum
+
+    ''' <summary>
+    ''' Moves the origin into the hit: CIRCLE_MODE translates the two axes across the hole
+    ''' direction, HIT_MODE only the axis along it.
+    ''' </summary>
+    Public Function Schreibe_AusrichtungTransOffset_VW_HIT(ByRef cmd As Command, curCSVFeature As ClsCSVFeature, hit As ClsVWHit, mode As TRANS_OFFSET_MODE) As String
+        Dim arm As ENUM_ARMASSIGNMENT = curCSVFeature.ArmAssignment
+        Dim sID As String = GetNextID(curCSVFeature, ENUM_GETNEXTID_TYPE.AUSRICHTUNG)
+        Dim level As Integer = Schreibe_DMISLikeToPP_AxisToggle(hit.Vector)
+        Dim cur As Command = cmd.Parent.CurrentAlignment
+        NewCmd(cmd, OBTYPE.START_ALIGN, arm)
+        cmd.PutText(sID, ENUM_FIELD_TYPES.ID, 0)
+        If cur IsNot Nothing Then cmd.PutText(cur.ID, ENUM_FIELD_TYPES.REF_ID, 1)
+        Done(cmd)
+        For Each t As Integer In {2, 3, 1}
+            If (mode = TRANS_OFFSET_MODE.CIRCLE_MODE) = (t = level) Then Continue For
+            NewCmd(cmd, OBTYPE.TRANS_ALIGN, arm)
+            cmd.SetToggleString(t, ENUM_FIELD_TYPES.FIELD_TOGGLES17, 0)
+            cmd.PutText(hit.ID, ENUM_FIELD_TYPES.REF_ID, 0)
+            Done(cmd)
+        Next
+        NewCmd(cmd, OBTYPE.END_ALIGN, arm)
+        Done(cmd)
+        Return sID
+    End Function
+
+    Private Function Schreibe_DMISLikeToPP_AxisToggle(v As Vektor3) As Integer
+        Dim a As Double() = {System.Math.Abs(v.K), System.Math.Abs(v.I), System.Math.Abs(v.J)}
+        Return Array.IndexOf(a, a.Max) + 1
+    End Function
+End Module
+
+Public Module Module_Ausrichtung_Lochnebenachse
+    ''' <summary>Rotates the secondary axis onto the nominal orient direction of the hole.</summary>
+    Public Function Schreibe_Ausrichtung_Lochnebenachse(ByRef cmd As Command, curCSVFeature As ClsCSVFeature) As String
+        Return New ClsWriteAlignment(curCSVFeature).EindrehenAufSollLochrichtungNebenachse(cmd)
+    End Function
+End Module
+
+''' <summary>Pre-alignment of a hole from its position hits: a circle from the hits, origin in its centre.</summary>
+Public Class ClsVorausrichtungÜberLochmessung
+    Public Function Schreibe_Ausrichtung_VorausrichtungÜberLochmessung(ByRef cmd As Command, curCSVFeature As ClsCSVFeature, hits As ClsVWHits) As String
+        Dim ids As New List(Of String)
+        For Each h As ClsVWHit In hits
+            ids.Add(ClsSharedSchreibeFeature.ContactVectorPoint(cmd, h.VP.ToLocalCoordinates(cmd), curCSVFeature.ArmAssignment, GetNextID(curCSVFeature, ENUM_GETNEXTID_TYPE.POINT)).ID)
+        Next
+        Dim sCircle As String = Schreibe_ConstructedCircle_Festfit3D(cmd, GetNextID(curCSVFeature, ENUM_GETNEXTID_TYPE.CIRCLE), curCSVFeature, ids)
+        Dim hit As New ClsVWHit(curCSVFeature.Point, curCSVFeature.Vector, sCircle)
+        Return Schreibe_AusrichtungTransOffset_VW_HIT(cmd, curCSVFeature, hit, TRANS_OFFSET_MODE.CIRCLE_MODE)
+    End Function
+End Class
+
+''' <summary>VW standard parts (VWG_L*): variable, auto feature, then the quality criterion.</summary>
+Public Class ClsSchreibeStandardpart
+    Public Function Schreibe_VWG_Standardpart(ByRef cmd As Command, curCSVFeature As ClsCSVFeature) As Boolean
+        Schreibe_Variable_VWGStandardPart(cmd, curCSVFeature)
+        ClsSharedSchreibeFeature.Schreibe_FeatureWithIPDefaults(curCSVFeature, OBTYPE.PTYP_CYLINDER, cmd)
+        Schreibe_ZugehörendesQualitätskriteriumFürCSVFeature(cmd, curCSVFeature, Nothing, ENUM_DIM_OUTPUTTYPE.PIA_DO_DIST, Nothing)
+        Return True
+    End Function
+End Class
+
+''' <summary>Writes one CSV feature through its measuring principle (J1 → J2).</summary>
+Public Class ClsSchreibeCSVFeature
+    Public Function Schreibe_CSVFeature(item As ViewModelBase_Feature, curCSVFeature As ClsCSVFeature, ByRef cmd As Command, IsReplace As Boolean, StatusbarInfo As ClsStatusBarInfo, progress As IProgress(Of ClsStatusBarInfo)) As Boolean
+        Dim wrapper As New ClsCommandWrapper(cmd, Nothing)
+        Dim bRet As Boolean = New ClsMessprinzipInEinzelschritten(progress).InEinzelschritten(cmd, curCSVFeature, wrapper, m_AsyncWorker)
+        item.IsFeatureCouldNotBeWritten = Not bRet
+        Return bRet
+    End Function
+End Class
+
+''' <summary>Writes one operation (OPR) by its operation type (J1 → J3).</summary>
+Public Class ClsSchreibeOPR
+    Public Function Schreibe_OPR(item As ViewModelBase_Feature, curOPR As CSV_OPR, ByRef cmd As Command, IsReplace As Boolean, StatusbarInfo As ClsStatusBarInfo, progress As IProgress(Of ClsStatusBarInfo)) As Boolean
+        Dim nBefore As Integer = cmd.Parent.Count
+        ClsWriteFeaturesToPP.Write_AvoidanceMove(cmd, curOPR, ENUM_AUTOMOVE.BeforeStart)
+        Dim sName As String = curOPR.Name
+        Select Case True
+            Case curOPR.OperationType = "PIT" : ClsWriteFeaturesToPP.Schreibe_PitchPunkt(cmd, curOPR)
+            Case curOPR.OperationType = "FRM" : ClsWriteFeaturesToPP.Schreibe_FRMFeatureForIXVIVAN(cmd, curOPR)
+            Case sName.Contains("_VA") : ClsWriteFeaturesToPP.Schreibe_VA_AlsGenericFeature(cmd, curOPR)
+            Case sName.Contains("_VB") : ClsWriteFeaturesToPP.Schreibe_VB(cmd, curOPR)
+            Case sName.Contains("_VE") : ClsWriteFeaturesToPP.Schreibe_VE(cmd, curOPR)
+            Case sName.Contains("_VH") : ClsWriteFeaturesToPP.Schreibe_VH(cmd, curOPR)
+            Case curOPR.OperationType = "DIST" AndAlso curOPR.CSVFeature?.CSVSettings?.Firma = Common.CommonEnumerations.ENUM_COMPANIES.IXVIVAN
+                ClsWriteFeaturesToPP.Schreibe_DistanceDimensionIXVIVAN(cmd, curOPR)
+            Case Else : ClsWriteFeaturesToPP.Schreibe_VA_VB_VC(cmd, curOPR)
+        End Select
+        ClsWriteFeaturesToPP.Write_AvoidanceMove(cmd, curOPR, ENUM_AUTOMOVE.AfterEnd)
+        Dim bRet As Boolean = cmd.Parent.Count > nBefore
+        item.IsFeatureCouldNotBeWritten = Not bRet
+        Return bRet
+    End Function
+End Class
+
+End Namespace
