@@ -11,9 +11,10 @@ Module Program
             Case "001" : Example001.Run(rest)
             Case "002" : Example002.Run(rest)
             Case "008" : Example008.Run(rest)
+            Case "003" : Example003.Run(rest)
             Case "006" : Example006.Run(rest)
             Case Else
-                Console.WriteLine("Usage: Examples <part> [arguments]   parts: 001 002 006 008")
+                Console.WriteLine("Usage: Examples <part> [arguments]   parts: 001 002 003 006 008")
         End Select
     End Sub
 

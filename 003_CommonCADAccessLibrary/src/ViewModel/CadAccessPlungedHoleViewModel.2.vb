@@ -105,8 +105,6 @@ Namespace ViewModel
               UidGroupCADPolyLinesOnSurface.Group.Delete()
               UidGroupCADPolyLinesOnSurface = Nothing
 
-              Stop
-
               SwitchCursor(Cursors.Arrow)
 
             Catch ex As Exception

@@ -197,7 +197,6 @@ Namespace ViewModel
 									' use it again.
 									uidGroupCADPolyLinesOnSurface.Group.Delete()
 									uidGroupCADPolyLinesOnSurface = Nothing
-									Stop
 									SwitchCursor(Cursors.Arrow)
 								Catch exc As Exception
 									SwitchCursor(Cursors.Arrow)

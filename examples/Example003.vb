@@ -1,0 +1,64 @@
+Imports System.IO
+Imports Common.BasisKlassen
+Imports Common.CADAccessLibrary.ViewModel
+Imports Common.Localization.CSVConverterView.ViewModel
+Imports Common.PCDWrapper
+
+''' <summary>
+''' 003: does the host's part for the CAD access library (the WPF application with the resources
+''' AppPcd, AppLocalize, AppStatusBar and AppCursor, and the settings view model), then creates the
+''' view model over a part program of the measuring program stand-in, reads a feature, slices the
+''' CAD model at it, writes the points into the part program, prints what was written and exports
+''' the points to STL and DXF. Last it creates the plunged-hole view model and reads the feature.
+''' </summary>
+Module Example003
+
+    Public Sub Run(args As String())
+        Dim host As New System.Windows.Application()
+        Dim pcd As New PCDLRN.Application()
+        Dim pp As PCDLRN.PartProgram = pcd.PartPrograms.Add("Example003")
+        host.Resources("AppPcd") = pcd
+        host.Resources("AppLocalize") = New LocalizeCSV()
+        host.Resources("AppStatusBar") = New Common.Presentation.StatusBarViewModel.ClsStatusBarPresenter()
+        host.Resources("AppCursor") = System.Windows.Input.Cursors.Arrow
+
+        ' The feature to work on: a vector point at (10, 20, 0) pointing up.
+        Dim feature As PCDLRN.Command = pp.Commands.Add(PCDLRN.OBTYPE.eMeasPointVectorCmd, True)
+        feature.ID = "PNT1"
+        For Each f In {(PCDLRN.ENUM_FIELD_TYPES.eFeatK_NomPosX, "10"), (PCDLRN.ENUM_FIELD_TYPES.eFeatK_NomPosY, "20"), (PCDLRN.ENUM_FIELD_TYPES.eFeatK_NomPosz, "0"),
+                       (PCDLRN.ENUM_FIELD_TYPES.eFeatK_NomI, "0"), (PCDLRN.ENUM_FIELD_TYPES.eFeatK_NomJ, "0"), (PCDLRN.ENUM_FIELD_TYPES.eFeatK_NomK, "1")}
+            feature.PutText(f.Item2, f.Item1, 0)
+        Next
+        pp.Commands.InsertionPointAfter(feature)
+
+        Dim settings As New CadAccessSettingsViewModel(5, 10.0, 1.0, False)
+        Dim vm As New CadAccessViewModel(settings, pp)
+        vm.Command_ReadFeature.Execute(Nothing)
+        Console.WriteLine($"Feature read: {vm.PCDFeatureView.Name} at ({vm.PCDFeatureView.X}, {vm.PCDFeatureView.Y}, {vm.PCDFeatureView.Z})")
+
+        vm.CurrentView = New OperationCADSliceView(settings)
+        vm.Command_CADSlice.Execute(Nothing)
+        Dim before As Integer = pp.Commands.Count
+        vm.Command_WriteCadPolyLinesOnSurface.Execute(Nothing)
+        For n As Integer = before + 1 To pp.Commands.Count
+            Console.WriteLine($"Written: {pp.Commands.Item(n).ID}")
+        Next
+
+        Dim points As New List(Of ClsWrapperCadPointOnSurface)
+        For Each polyLine As ClsWrapperCADPolyLineOnSurface In vm.CadPolyLinesOnSurfaceListCollectionView
+            points.AddRange(polyLine.WCadPoints)
+        Next
+        Console.WriteLine($"{points.Count} CAD points")
+        vm.Command_WriteSelectedCadPointsToSTL.Execute(points)
+        vm.Command_WriteSelectedCadPointsToDXF.Execute(points)
+        Dim documents As String = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
+        For Each file In Directory.GetFiles(documents, "SelectedPoints_*.stl").Concat(Directory.GetFiles(documents, "*_AutoCad2013.dxf"))
+            Console.WriteLine($"Exported: {file}")
+        Next
+
+        Dim plungedHole As New CadAccessPlungedHoleViewModel(settings, New Common.ProcessINSFile.ProcessINSFile.ClsCSVFeature(), pp)
+        plungedHole.Command_ReadFeature.Execute(Nothing)
+        Console.WriteLine($"Plunged hole feature read: {plungedHole.PCDFeatureView?.Name}")
+    End Sub
+
+End Module
