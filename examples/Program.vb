@@ -10,11 +10,13 @@ Module Program
         Select Case part
             Case "001" : Example001.Run(rest)
             Case "002" : Example002.Run(rest)
-            Case "008" : Example008.Run(rest)
             Case "003" : Example003.Run(rest)
+            Case "004" : Example004.Run(rest)
             Case "006" : Example006.Run(rest)
+            Case "007" : Example007.Run(rest)
+            Case "008" : Example008.Run(rest)
             Case Else
-                Console.WriteLine("Usage: Examples <part> [arguments]   parts: 001 002 003 006 008")
+                Console.WriteLine("Usage: Examples <part> [arguments]   parts: 001 002 003 004 006 007 008")
         End Select
     End Sub
 

@@ -38,7 +38,7 @@ Public Class Converter_AlignmentTypeToVisibility
 
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_PPToIsChecked - ConvertBack()")
+        Throw New NotImplementedException("Converter_PPToIsChecked - ConvertBack()")
     End Function
 
 End Class
@@ -63,7 +63,7 @@ Public Class Converter_Test
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_PPToIsChecked - ConvertBack()")
+        Throw New NotImplementedException("Converter_PPToIsChecked - ConvertBack()")
     End Function
 
 End Class
@@ -104,7 +104,7 @@ Public Class Converter_Arm1AssignmentToVisibility
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_Arm1AssignmentToVisibility - ConvertBack()")
+        Throw New NotImplementedException("Converter_Arm1AssignmentToVisibility - ConvertBack()")
     End Function
 
 
@@ -145,7 +145,7 @@ Public Class Converter_Arm2AssignmentToVisibility
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_Arm2AssignmentToVisibility - ConvertBack()")
+        Throw New NotImplementedException("Converter_Arm2AssignmentToVisibility - ConvertBack()")
     End Function
 
 
@@ -160,7 +160,7 @@ Public Class Converter_ArmAssignmentToBackColorBrush
     Implements IValueConverter
 
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
-        Dim rValue As Object = Drawing.Brushes.Transparent
+        Dim rValue As Object = Media.Brushes.Transparent
         Try
 
             If value Is Nothing Then
@@ -172,15 +172,15 @@ Public Class Converter_ArmAssignmentToBackColorBrush
             ' The order of the checks decides precedence: MasterArm wins over SlaveArm, and
             ' both win over BothArms. A command reporting MasterArm and BothArms gets Tomato.
             If curCmd.MasterArm Then
-                rValue = Drawing.Brushes.Tomato
+                rValue = Media.Brushes.Tomato
                 Exit Try
             End If
             If curCmd.SlaveArm Then
-                rValue = Drawing.Brushes.LightGreen
+                rValue = Media.Brushes.LightGreen
                 Exit Try
             End If
             If curCmd.BothArms Then
-                rValue = Drawing.Brushes.LightGoldenrodYellow
+                rValue = Media.Brushes.LightGoldenrodYellow
             End If
 
         Catch ex As Exception
@@ -191,7 +191,7 @@ Public Class Converter_ArmAssignmentToBackColorBrush
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_ArmAssignmentToBackColor - ConvertBack()")
+        Throw New NotImplementedException("Converter_ArmAssignmentToBackColor - ConvertBack()")
     End Function
 
 
@@ -324,7 +324,7 @@ Public Class Converter_CommandTypeToVisibility
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_PPToIsChecked - ConvertBack()")
+        Throw New NotImplementedException("Converter_PPToIsChecked - ConvertBack()")
     End Function
 
 End Class
@@ -356,7 +356,7 @@ Public Class Converter_ERuleToVisibility
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_ERuleToVisibility - ConvertBack()")
+        Throw New NotImplementedException("Converter_ERuleToVisibility - ConvertBack()")
     End Function
 
 
@@ -382,7 +382,7 @@ Public Class Converter_PCDCommandToImage
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.ConvertBack
-        Return New NotImplementedException(String.Format("{0} - {1}", NameOf(Converter_PCDCommandToImage), NameOf(ConvertBack)))
+        Throw New NotImplementedException(String.Format("{0} - {1}", NameOf(Converter_PCDCommandToImage), NameOf(ConvertBack)))
     End Function
 
 End Class
@@ -414,7 +414,7 @@ Public Class Converter_IsDimensionToVisibility
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_IsDimensionToVisibility - ConvertBack()")
+        Throw New NotImplementedException("Converter_IsDimensionToVisibility - ConvertBack()")
     End Function
 
 End Class
@@ -440,7 +440,7 @@ Public Class Converter_IsNothingToVisibility
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_IsNothingToVisibility - ConvertBack()")
+        Throw New NotImplementedException("Converter_IsNothingToVisibility - ConvertBack()")
     End Function
 
 
@@ -478,7 +478,7 @@ Public Class Converter_ObtypeTo_SlotVector_Visibility
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_ObtypeTo_SlotVector_Visibility - ConvertBack()")
+        Throw New NotImplementedException("Converter_ObtypeTo_SlotVector_Visibility - ConvertBack()")
     End Function
 
 End Class
@@ -532,7 +532,7 @@ Public Class Converter_ViewModelToImage
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.ConvertBack
-        Return New NotImplementedException(String.Format("{0} - {1}", NameOf(Converter_ViewModelToImage), NameOf(ConvertBack)))
+        Throw New NotImplementedException(String.Format("{0} - {1}", NameOf(Converter_ViewModelToImage), NameOf(ConvertBack)))
     End Function
 
 End Class

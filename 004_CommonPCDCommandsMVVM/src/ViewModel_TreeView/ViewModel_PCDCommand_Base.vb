@@ -2,6 +2,7 @@ Imports System.Windows
 Imports System.Windows.Media
 Imports Common.PCDWrapper
 Imports PCDLRN
+Imports Application = System.Windows.Application
 
 Namespace ViewModel_TreeView
 

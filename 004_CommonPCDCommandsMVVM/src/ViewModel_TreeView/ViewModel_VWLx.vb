@@ -21,7 +21,7 @@ Namespace ViewModel_TreeView
 
         Sub New(PCDCmd As PCDLRN.Command, parent As ViewModel_TreeView_Base)
 
-            MyBase.New(PCDCmd, parent, True)
+            MyBase.New(New Common.PCDWrapper.ClsCommandWrapper(PCDCmd, Nothing), parent, True)
 
             Try
                 ' The command is stored only after this read succeeds. If the read throws, _PCDCmd

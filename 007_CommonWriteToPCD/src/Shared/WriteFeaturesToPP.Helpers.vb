@@ -202,6 +202,12 @@ Public Class ClsSchreibeOPR
         Select Case True
             Case curOPR.OperationType = "PIT" : ClsWriteFeaturesToPP.Schreibe_PitchPunkt(cmd, curOPR)
             Case curOPR.OperationType = "FRM" : ClsWriteFeaturesToPP.Schreibe_FRMFeatureForIXVIVAN(cmd, curOPR)
+            Case curOPR.OperationType = "VWG_EDGE"
+                ' One contour point a pair, each measured relative to the one before.
+                Dim sRmeas As String = String.Empty
+                For Each p As oPair In curOPR.Pairs
+                    ClsWriteFeaturesToPP.SchreibeAutoSurfaceFeatureForVWContourPoint(cmd, sRmeas, p, curOPR.ArmAssignment)
+                Next
             Case sName.Contains("_VA") : ClsWriteFeaturesToPP.Schreibe_VA_AlsGenericFeature(cmd, curOPR)
             Case sName.Contains("_VB") : ClsWriteFeaturesToPP.Schreibe_VB(cmd, curOPR)
             Case sName.Contains("_VE") : ClsWriteFeaturesToPP.Schreibe_VE(cmd, curOPR)

@@ -140,6 +140,7 @@ Namespace WriteFeaturesToPP
 
                     Dim CSVFeature_or_CSVOperation As ClsCSVFeature = Feature_or_Operation.GetCSVFeature
                     Dim WriteMode As New ClsWriteMode(CSVFeature_or_CSVOperation, cmd)
+                    CSVFeature_or_CSVOperation.IsWrittenAs = WriteMode
 
                     item.IsFeatureCouldNotBeWritten = False
 

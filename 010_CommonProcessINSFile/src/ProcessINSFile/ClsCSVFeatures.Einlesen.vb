@@ -59,7 +59,7 @@ Partial Public Module ProcessINSFile
                             .I2 = Field(13), .J2 = Field(14), .K2 = Field(15),
                             .Var1 = Field(16), .Var2 = Field(17), .Thick = Field(18), .Attr1 = Field(19),
                             .RoleName = Field(20), .Orient = Field(21), .IsMarkedForFlipVector = Field(22) = "1",
-                            .ParentCSV_SET = currentSet, .Parent = CSVFeatures}
+                            .ParentCSV_SET = currentSet, .Parent = CSVFeatures, .CSVSettings = _CSVSettings}
                         aFeature.I = Flip(aFeature.IUnflipped, aFeature.IsMarkedForFlipVector)
                         aFeature.J = Flip(aFeature.JUnflipped, aFeature.IsMarkedForFlipVector)
                         aFeature.K = Flip(aFeature.KUnflipped, aFeature.IsMarkedForFlipVector)
@@ -81,6 +81,8 @@ Partial Public Module ProcessINSFile
                         Dim aOPR As New CSV_OPR With {.ID = Field(1), .Name = Field(1), .OperationType = Field(2), .CSVFullFileName = sFileName}
                         For index = 3 To f.Length - 1
                             aOPR.FeatureInExecutionOrder.Add(Feature(index))
+                            aOPR.Features.Add(Field(index))
+                            aOPR.Pairs.Add(New oPair With {.RoleName = Feature(index).RoleName, .FeatureName = Field(index), .CSVFeature = Feature(index)})
                         Next
                         If aOPR.FeatureInExecutionOrder.Count = 0 Then Throw New FormatException($"{sFileName}, line {lineNumber}: operation without features")
                         aOPR.CSVFeature = aOPR.FeatureInExecutionOrder(0)

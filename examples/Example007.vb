@@ -1,0 +1,66 @@
+Imports System.Collections.ObjectModel
+Imports System.IO
+Imports System.Threading
+Imports Common.PCDWrapper
+Imports Common.ProcessINSFile
+Imports Common.WriteToPCD.WriteFeaturesToPP
+Imports CSVConverter.Viewmodel.Base
+
+''' <summary>
+''' 007: connects to the measuring program (its stand-in), opens a new part program, reads one
+''' feature and one operation from a CSV file (default data\sample.csv: HOLE_7 and EDGE_1) and
+''' writes them into the part program; then prints each command in it with ID, type and fields.
+''' Arguments: [CSV file] [feature name] [operation name].
+''' </summary>
+Module Example007
+
+    Public Sub Run(args As String())
+        Dim csvFile = If(args.Length > 0, args(0), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "sample.csv"))
+        Dim featureName = If(args.Length > 1, args(1), "HOLE_7")
+        Dim operationName = If(args.Length > 2, args(2), "EDGE_1")
+
+        ' The writer looks up its texts in the resources of the running WPF application.
+        Dim app As New Application With {.ShutdownMode = ShutdownMode.OnExplicitShutdown}
+        app.Resources("AppLocalize") = New Common.Localization.CSVConverterView.ViewModel.LocalizeCSV
+
+        Dim isRunning, isUserActive As Boolean
+        Dim errorText As String = Nothing
+        Dim pcd As PCDLRN.Application = Common.PCDConnect.PCDConnect.Get_PCDMISInstanceIfPossibleAndMangeAllErrors(isRunning, isUserActive, errorText)
+        If pcd Is Nothing Then
+            Console.WriteLine("No measuring program: " & errorText)
+            Return
+        End If
+        Dim pp As PCDLRN.PartProgram = pcd.PartPrograms.Add(Path.Combine(Path.GetTempPath(), "Example007.PRG"))
+
+        ' A new part program starts with its startup alignment; the writer begins behind it.
+        Dim cmd As PCDLRN.Command = pp.Commands.Add(PCDLRN.OBTYPE.START_ALIGN, True)
+        cmd.ID = "STARTUP"
+        cmd = pp.Commands.Add(PCDLRN.OBTYPE.END_ALIGN, True)
+
+        Dim all As New ClsCSVFeatures
+        all.Einlesen_CSVDatei(csvFile, all, New oCSVSettings With {.CreateDimensions = True}, ENUM_OPERATION.Import, Nothing, Nothing)
+        all.Create_TheExecutionOrderedLists(CancellationToken.None, Nothing)
+        Dim items As New List(Of ViewModelBase_Feature)
+        For Each f In all.AllCSVFeaturesAndOperationsInExecutionOrder.Where(Function(x) x.ID = featureName OrElse x.ID = operationName)
+            f.IsMarkedForWriteIt = True
+            items.Add(New ViewModelBase_Feature With {.FeatureOrOperation = f, .ID = f.ID, .IsMarkedForWriteIt = True})
+        Next
+
+        Dim recent As ObservableCollection(Of ClsCommandWrapper) = Nothing
+        Dim writer As New ClsWriteFeaturesToPP(cmd, all, New ClsPPsWrapper(pcd.PartPrograms), Nothing)
+        writer.Schreibe_CSVFeaturesInsMessprogramm(items, all, cmd, False, True, False, recent)
+
+        For Each item In items
+            Console.WriteLine($"{item.ID}: {If(item.IsFeatureCouldNotBeWritten, "not written", "written")}")
+        Next
+        Dim fields = [Enum].GetValues(GetType(PCDLRN.ENUM_FIELD_TYPES)).Cast(Of PCDLRN.ENUM_FIELD_TYPES).Distinct().ToList()
+        For i As Integer = 1 To pp.Commands.Count
+            Dim c As PCDLRN.Command = pp.Commands.Item(i)
+            Dim texts = From f In fields From n In Enumerable.Range(0, 3) Let t = c.GetText(f, n)
+                        Where t <> "" AndAlso f <> PCDLRN.ENUM_FIELD_TYPES.ID Select $"{f}[{n}]={t}"
+            Dim move = If(c.IsMove AndAlso c.MoveCommand.XYZ IsNot Nothing, $" XYZ=({c.MoveCommand.XYZ.X}, {c.MoveCommand.XYZ.Y}, {c.MoveCommand.XYZ.Z})", "")
+            Console.WriteLine($"{i,3} {c.ID,-16} {c.TypeDescription,-28} {String.Join(", ", texts)}{move}")
+        Next
+    End Sub
+
+End Module
