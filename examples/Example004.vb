@@ -42,6 +42,7 @@ Module Example004
     End Sub
 
     Private Sub Print(node As ViewModel_TreeView_Base, indent As String)
+        If node.HasDummyChild Then Return ' not loaded yet: only the lazy-loading placeholder
         For Each child In node.Children
             Console.WriteLine("{0}{1} {2}", indent, child.GetType().Name, TryCast(child, ViewModel_PCDCommand_Base)?.ID)
             Print(child, indent & "  ")

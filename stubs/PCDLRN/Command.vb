@@ -445,13 +445,14 @@ Public Class FeatCmd
         Return True
     End Function
 
+    ' One nominal, as in the host: the point (FPTYP_POINT) is the DATA_XYZ data, the normal vector (FVTYP_NORMAL) the DATA_IJK data; other kinds are kept apart.
     Public Function PutVector(type As FVECTOR_TYPES, dataSet As FDATA_DATASET, i As Double, j As Double, k As Double) As Boolean
-        Data("V" & CInt(type) & "/" & CInt(dataSet)) = {i, j, k}
+        Data(If(type = FVECTOR_TYPES.FVTYP_NORMAL, CStr(CInt(FDATA_TYPES.DATA_IJK)), "V" & CInt(type)) & "/" & CInt(dataSet)) = {0, 0, 0, i, j, k}
         Return True
     End Function
 
     Public Function PutPoint(type As FPOINT_TYPES, dataSet As FDATA_DATASET, x As Double, y As Double, z As Double) As Boolean
-        Data("P" & CInt(type) & "/" & CInt(dataSet)) = {x, y, z}
+        Data(If(type = FPOINT_TYPES.FPTYP_POINT, CStr(CInt(FDATA_TYPES.DATA_XYZ)), "P" & CInt(type)) & "/" & CInt(dataSet)) = {x, y, z, 0, 0, 0}
         Return True
     End Function
 

@@ -389,7 +389,8 @@ Public Enum FVECTOR_TYPES
     vector_Feature = 1
 End Enum
 Public Enum OBTYPE
-    ACTIVE_TIP = 1001
+    ' Numbers the writers add by literal: Add(60) is a tip command, 104 the hits of the measured plane 207, 192 the manual read point.
+    ACTIVE_TIP = 60
     ALIGNEND = 1055
     ALIGNMENT_CMD = 1002
     ALIGNMENT_LOC_ROT = 1003
@@ -405,7 +406,7 @@ Public Enum OBTYPE
     AlignTransoffAlign = 1125
     Auto_Adjust_Cone = 1007
     Aux_Pt_OBTYPE = 1008
-    BASICHIT = 1009
+    BASICHIT = 104
     BASICPOINT = 1010
     BCIRC = 1011
     BOLT_HOLE_PATTERN = 1012
@@ -470,7 +471,7 @@ Public Enum OBTYPE
     LABELCMD = 1064
     LEVEL_ALIGN = 1065
     LINE = 1066
-    MEASUREDPLANE = 1067
+    MEASUREDPLANE = 207
     MODAL_CHECKDIST = 1068
     MODAL_PRB_TYPE = 1069
     MODAL_PREHITDIST = 1070
@@ -510,7 +511,7 @@ Public Enum OBTYPE
     PCD_FEAT_POSITION_SLOT = 1101
     PC_GROUP = 1102
     PC_GROUPEND = 1103
-    POINT = 1104
+    POINT = 192
     PROBE_IDENTIFICATION = 1105
     PTYP_CYLINDER = 1106
     PTYP_FORMLINK = 1107

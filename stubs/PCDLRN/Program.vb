@@ -126,6 +126,8 @@ Public Class Commands
         Dim r As New Rec With {.T = type, .Hi = Hi, .Lo = LastUid, .Arm = CInt(Parent.CurrentArm)}
         L.Insert(If(Ip Is Nothing, L.Count, L.IndexOf(Ip) + 1), r)
         Ip = r
+        ' A new tip command starts with the tip in force before it.
+        If type = OBTYPE.ACTIVE_TIP Then r.Tip = New ActiveTipCmd With {.TipID = If(L.Take(L.IndexOf(r)).LastOrDefault(Function(p) p.Tip IsNot Nothing)?.Tip.TipID, "")}
         Return H(r)
     End Function
 

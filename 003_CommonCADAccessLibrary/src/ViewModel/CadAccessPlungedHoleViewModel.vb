@@ -522,7 +522,7 @@ Namespace ViewModel
                         CurrentView = New OperationCADSliceView(CADSettingsView)
                     Case ENUM_CAD_OPERATION.CadCollectionSlice
                         CurrentView = New OperationCADCollectionSliceView(CADSettingsView)
-                    Case ENUM_CAD_OPERATION.CadCollectionSliceEx
+                    Case ENUM_CAD_OPERATION.CadCollectionSliceEx, ENUM_CAD_OPERATION.CADModelFilename
                         CurrentView = New OperationCADCollectionSliceExView(CADSettingsView)
                     Case ENUM_CAD_OPERATION.CADSliceEx
                         CurrentView = New OperationCADSliceExView(CADSettingsView)
@@ -638,6 +638,7 @@ Namespace ViewModel
                 Dim Cmd As Command = PP.Commands.Item(_GroupIDCadPolyLinesOnSurface)
                 If Not Cmd Is Nothing Then
                     UidGroupCADPolyLinesOnSurface = New Common.PCDWrapper.ClsUID(Cmd)
+                    UidGroupCADPolyLinesOnSurface.Group = New Common.PCDWrapper.ClsGroup(UidGroupCADPolyLinesOnSurface, PP.Commands) ' the remove command deletes through it
                 End If
 
 

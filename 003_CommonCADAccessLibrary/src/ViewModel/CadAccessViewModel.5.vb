@@ -129,9 +129,9 @@ Namespace ViewModel
                 ' pushes the settings view's CADHits and MaxCadSearch into the shared settings.
                 CADHits = _SettingsView.CADHits
                 MaxCadSearch = _SettingsView.MaxCadSearch
-                ' ProjectedPointView and PCDFeatureView are separate instances built from the same
-                ' stored feature.
-                _ProjectedPointView = New PCDFeatureView(CADSettingsView, PP, CADSettingsView.CadAccessSettings.PCDFeature)
+                ' ProjectedPointView gets a feature of its own (as in the plunged-hole view model): the projection
+                ' writes its result into it, which must not move or rename the stored feature.
+                _ProjectedPointView = New PCDFeatureView()
                 PCDFeatureView = New PCDFeatureView(CADSettingsView, PP, CADSettingsView.CadAccessSettings.PCDFeature)
                 ' Without a stored feature set, PCDFeatureSetPresenter stays Nothing. A saved type
                 ' of "ClsPCDFeatureSet" then sets CurrentPCDFeatureView to Nothing.
@@ -808,7 +808,7 @@ Namespace ViewModel
                         CurrentView = New OperationCADSliceView(CADSettingsView)
                     Case ENUM_CAD_OPERATION.CadCollectionSlice
                         CurrentView = New OperationCADCollectionSliceView(CADSettingsView)
-                    Case ENUM_CAD_OPERATION.CadCollectionSliceEx
+                    Case ENUM_CAD_OPERATION.CadCollectionSliceEx, ENUM_CAD_OPERATION.CADModelFilename
                         CurrentView = New OperationCADCollectionSliceExView(CADSettingsView)
                     Case ENUM_CAD_OPERATION.CADSliceEx
                         CurrentView = New OperationCADSliceExView(CADSettingsView)

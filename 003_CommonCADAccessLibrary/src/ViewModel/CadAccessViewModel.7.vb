@@ -508,6 +508,7 @@ Namespace ViewModel
                     Dim CmdGroupCADPolyLinesOnSurface = PP.Commands.Item(_GroupIDCadPolyLinesOnSurface)
                     If CmdGroupCADPolyLinesOnSurface IsNot Nothing Then
                         uidGroupCADPolyLinesOnSurface = New ClsUID(CmdGroupCADPolyLinesOnSurface)
+                        uidGroupCADPolyLinesOnSurface.Group = New ClsGroup(uidGroupCADPolyLinesOnSurface, PP.Commands) ' the remove command deletes through it
                     End If
                 End If
             Catch ex As Exception

@@ -1,5 +1,6 @@
 Imports System.Windows
 Imports System.Windows.Controls.Primitives
+Imports PCDLRN
 
 Namespace DataProvider
 

@@ -1,3 +1,4 @@
+Imports PCDLRN
 Imports Common.ProcessINSFile.ProcessINSFile
 Imports Common.ProcessINSFile.VWLochmessung.ClsVWSurfaceHits
 Imports Common.ProcessINSFile.VWLochmessung

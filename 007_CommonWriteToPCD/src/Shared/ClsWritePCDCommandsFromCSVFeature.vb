@@ -151,8 +151,14 @@ Public MustInherit Class ClsSchreibeMessungBase
         Return Module_AusrichtungTransOffset_VW_HIT.Schreibe_AusrichtungTransOffset_VW_HIT(cmd, CSVFeature, hit, Module_AusrichtungTransOffset_VW_HIT.TRANS_OFFSET_MODE.CIRCLE_MODE)
     End Function
 
+    ''' <summary>Blue holes (*K): the VW edge points are measured; the caller builds the feature from their IDs.</summary>
+    Protected Function MessungEdgePoints(ByRef cmd As Command) As String
+        Schreibe_VWEdgePointMessung_DMISLike(cmd, CSVFeature)
+        Return cmd.ID
+    End Function
+
     Protected Function BestFit(ByRef cmd As Command, obType As OBTYPE, ids As List(Of String)) As Command
-        Return Schreibe_CONST_FEATURE(cmd, obType, ids, CSVFeature.ArmAssignment, CSVFeature.CSVFeatureName, CSVFeature, Nothing, True)
+        Return Schreibe_CONST_FEATURE(cmd, obType, ids, CSVFeature.ArmAssignment, GetID.GetNextID(CSVFeature, GetID.ENUM_GETNEXTID_TYPE.SLOT), CSVFeature, Nothing, True)
     End Function
 End Class
 
@@ -165,7 +171,7 @@ Public Class ClsSchreibeMeasCircle
         Return Messung(cmd, OBTYPE.CONCIRCLE)
     End Function
     Public Function MessungNachVW10126HK(ByRef cmd As Command) As String
-        Return Messung(cmd, OBTYPE.CONCIRCLE)
+        Return MessungEdgePoints(cmd)
     End Function
     Public Function MessungNachVW10126MitEinzelpunkten(ByRef cmd As Command) As String
         Return Messung(cmd, OBTYPE.CONCIRCLE, GetID.GetNextID(CSVFeature, GetID.ENUM_GETNEXTID_TYPE.CIRCLE))
@@ -202,7 +208,7 @@ Public Class ClsSchreibeLangloch
         Return Messung(cmd, OBTYPE.CONROUND_SLOT, GetID.GetNextID(CSVFeature, GetID.ENUM_GETNEXTID_TYPE.SLOT))
     End Function
     Public Function MessungNachVW10126DK(ByRef cmd As Command) As String
-        Return Messung(cmd, OBTYPE.CONROUND_SLOT)
+        Return MessungEdgePoints(cmd)
     End Function
     Public Function VorausrichtungLanglochNachVW10126MitVierPunkten(ByRef cmd As Command) As String
         Return Vorausrichtung(cmd, OBTYPE.CONROUND_SLOT)
@@ -221,7 +227,7 @@ Public Class ClsSchreibeRechteckloch
         Return Messung(cmd, OBTYPE.CONSQUARE_SLOT)
     End Function
     Public Function MessungNachVW10126EK(ByRef cmd As Command) As String
-        Return Messung(cmd, OBTYPE.CONSQUARE_SLOT)
+        Return MessungEdgePoints(cmd)
     End Function
     Public Function VorausrichtungNachVW10126(ByRef cmd As Command) As String
         Return Vorausrichtung(cmd, OBTYPE.CONSQUARE_SLOT)
@@ -238,9 +244,9 @@ Public Class ClsSchreibeHexagon
     Public Sub New(curCSVFeature As ClsCSVFeature)
         MyBase.New(curCSVFeature)
     End Sub
-    ''' <summary>Hexagon (GK): its six flank hits fitted as a circle of the inscribed diameter.</summary>
+    ''' <summary>Hexagon (GK): its edge points; the circle is fitted from their projections by the caller.</summary>
     Public Function MessungNachVW10126GK(ByRef cmd As Command) As String
-        Return Messung(cmd, OBTYPE.CONCIRCLE)
+        Return MessungEdgePoints(cmd)
     End Function
 End Class
 

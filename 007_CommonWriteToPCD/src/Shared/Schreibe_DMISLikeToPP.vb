@@ -95,16 +95,8 @@ Public Module Schreibe_DMISLikeToPP
     End Function
 
     Private Function PutXYZ(cmd As Command, pt As Point, vec As Vektor3) As Command
-        If pt IsNot Nothing Then
-            cmd.PutText(Inv(pt.X), ENUM_FIELD_TYPES.THEO_X, 0)
-            cmd.PutText(Inv(pt.Y), ENUM_FIELD_TYPES.THEO_Y, 0)
-            cmd.PutText(Inv(pt.Z), ENUM_FIELD_TYPES.THEO_Z, 0)
-        End If
-        If vec IsNot Nothing Then
-            cmd.PutText(Inv(vec.I), ENUM_FIELD_TYPES.THEO_I, 0)
-            cmd.PutText(Inv(vec.J), ENUM_FIELD_TYPES.THEO_J, 0)
-            cmd.PutText(Inv(vec.K), ENUM_FIELD_TYPES.THEO_K, 0)
-        End If
+        If pt IsNot Nothing Then cmd.FeatureCommand.PutData(pt.ToPCDPointData, FDATA_TYPES.DATA_XYZ, FDATA_DATASET.DS_NOMINAL, FDATA_COORDSYS.CS_USE_PARENT)
+        If vec IsNot Nothing Then cmd.FeatureCommand.PutData(vec.ToPCDPointData, FDATA_TYPES.DATA_IJK, FDATA_DATASET.DS_NOMINAL, FDATA_COORDSYS.CS_USE_PARENT)
         Return cmd
     End Function
 
@@ -471,6 +463,7 @@ Public Module Schreibe_DMISLikeToPP
     ''' <summary>Adds a constructed feature of the given type from the input IDs; items fill further fields.</summary>
     Public Function Schreibe_CONST_FEATURE(ByRef cmd As Command, obType As OBTYPE, sInputIDs As List(Of String), arm As ENUM_ARMASSIGNMENT, sID As String, curCSVFeature As ClsCSVFeature, PutTextItems As List(Of PutTextItem), IsShowIDOnCad As Boolean) As Command
         Try
+            If String.IsNullOrEmpty(sID) AndAlso curCSVFeature IsNot Nothing Then sID = GetID.GetNextID(curCSVFeature, GetID.ENUM_GETNEXTID_TYPE.POINT)
             NewCmd(cmd, obType, arm)
             If Not String.IsNullOrEmpty(sID) Then cmd.PutText(sID, ENUM_FIELD_TYPES.ID, 0)
             If cmd.FeatureCommand IsNot Nothing AndAlso sInputIDs IsNot Nothing Then cmd.FeatureCommand.AddInputFeatures(sInputIDs.ToArray)
@@ -591,10 +584,11 @@ Public Module Schreibe_DMISLikeToPP
         Return Done(cmd)
     End Function
 
-    ''' <summary>Measures the hole edge points of a blue hole as vector points; their IDs are kept on the edge points.</summary>
+    ''' <summary>Measures the hole edge points of a blue hole (surface hit, then hole hit) as vector points under the IDs kept on the edge points.</summary>
     Public Function Schreibe_VWEdgePointMessung_DMISLike(ByRef cmd As Command, curCSVFeature As ClsCSVFeature) As List(Of String)
         Dim ids As New List(Of String)
         For Each p As ClsVWEdgePoint In m_VW_PointsForFeatureMeasurement
+            If p.HitOnSurface IsNot Nothing Then ClsSharedSchreibeFeature.ContactVectorPoint(cmd, Transform_VectorPointForward_CADToPart(m_CadToPartDMISMatrix, p.HitOnSurface.VP), curCSVFeature.ArmAssignment, p.HitOnSurface.ID)
             Dim vp As VectorPoint = Transform_VectorPointForward_CADToPart(m_CadToPartDMISMatrix, p.HitOnFeature.VP)
             Dim c As Command = ClsSharedSchreibeFeature.ContactVectorPoint(cmd, vp, curCSVFeature.ArmAssignment, p.HitOnFeature.ID)
             ids.Add(c.ID)
@@ -642,6 +636,7 @@ Public Module Schreibe_DMISLikeToPP
             If curCSVFeature.CSVSettings IsNot Nothing AndAlso Not curCSVFeature.CSVSettings.CreateDimensions Then Return cmd
             If String.IsNullOrEmpty(sFeatureID) Then sFeatureID = curCSVFeature.CSVFeatureName
             NewCmd(cmd, OBTYPE.DIMENSION_START_LOCATION, curCSVFeature.ArmAssignment)
+            If VWFeature IsNot Nothing Then VWFeature.ChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION = cmd
             cmd.PutText("DIM_" & sFeatureID, ENUM_FIELD_TYPES.ID, 0)
             cmd.PutText(sFeatureID, ENUM_FIELD_TYPES.REF_ID, 1)
             cmd.SetToggleString(CInt(OutputType), ENUM_FIELD_TYPES.FIELD_TOGGLES6, 0)

@@ -309,9 +309,9 @@ Partial Public Module ProcessINSFile
             Return (System.Math.Cos(a) * v + System.Math.Sin(a) * Vektor3.Cross(k, v) + ((1 - System.Math.Cos(a)) * Vektor3.Dot(k, v)) * k).ToPCDPointData
         End Function
 
-        ''' <summary>The feature's VW hole hit pattern (CAD coordinates); an empty one for the feature when none was computed yet.</summary>
+        ''' <summary>The feature's VW hole hit pattern (CAD coordinates), computed once (ClsVWLochMessung.Berechne).</summary>
         Public Function Berechne_AlleVWLochPunkteInCADReference(ByVal Cmd As Common.PCDWrapper.ClsCommandWrapper) As ClsVWLochMessung
-            If Hitpattern.VWLochMessung Is Nothing Then Hitpattern.VWLochMessung = New ClsVWLochMessung With {.Feature = Me}
+            If Hitpattern.VWLochMessung Is Nothing Then Hitpattern.VWLochMessung = ClsVWLochMessung.Berechne(Me)
             Return Hitpattern.VWLochMessung
         End Function
     End Class

@@ -16,7 +16,7 @@ Partial Public Module ProcessINSFile
     Partial Public Class ClsCSVFeature
         Public Property IndexInMarkedItems As Integer Implements ICSVFeature.IndexInMarkedItems
         Public Property IsSelectedAsAlignmentOrEinstellpunkt As Boolean Implements ICSVFeature.IsSelectedAsAlignmentOrEinstellpunkt
-        Public Property IsWrittenAs As ClsWriteMode
+        Public Property IsWrittenAs As New ClsWriteMode(Nothing, Nothing)
 
         Public Function GetCSVFeature() As ClsCSVFeature Implements ICSVFeature.GetCSVFeature
             Return Me

@@ -56,7 +56,7 @@ Partial Public Module ProcessINSFile
         ''' Sets the measuring program's feature kind of a feature from its CSV type, and the image
         ''' shown for it.
         ''' </summary>
-        Public Sub FindPCDTypeAndAssignAssociatedImage(feature As ClsCSVFeature)
+        Public Shared Sub FindPCDTypeAndAssignAssociatedImage(feature As ClsCSVFeature)
             Select Case feature.CSVFeatureType
                 Case "PT" : feature.PCDType = "POINT"
                 Case "CIR" : feature.PCDType = "CIRCLE"

@@ -185,6 +185,44 @@ Namespace VWLochmessung
         ''' <summary>IDs of the hits projected into the nominal plane, filled by the writers.</summary>
         Public Property ProjectedPointsOnPlaneID As New List(Of String)
 
+        ''' <summary>
+        ''' The nominal hit pattern of a round hole (PCDType CIRCLE) as the writers' steps describe it, in CAD
+        ''' coordinates, with the unflipped vector N: point 1 (VAP) on the surface 5 mm from the hole edge, points 2 to 5
+        ''' (Istebene 1, the alignment hits) on the surface 3 mm from the edge, points 6 to 9 on the hole wall at the
+        ''' measuring depth, probed towards the hole axis; moves at the auto-move distance above the center and the
+        ''' VAP (below them for the flipped side). Hits are named Name_P&lt;n&gt;. Other shapes get an empty pattern.
+        ''' </summary>
+        Public Shared Function Berechne(ByVal F As ClsCSVFeature) As ClsVWLochMessung
+            Dim m As New ClsVWLochMessung With {.Feature = F, .MP = New ClsMP With {.VWEdgePoints = New ClsVWEdgePoints With {.Feature = F}}}
+            m.MP.Moves = New ClsFeatureMoves With {.Feature = F}
+            If F.PCDType <> "CIRCLE" Then Return m
+            Dim C As Point = F.Point, N As Vektor3 = Vektor3.Normalize(F.UnflippedVector), R As Double = ClsCSVFeatures.ToDouble(F.Var1) / 2
+            Dim U As Vektor3 = Vektor3.GetOrthoganalProjectedVectorToPlane(F.OrientVector, N, True)
+            If Double.IsNaN(U.Lenght) Then U = Vektor3.GetOrthoganalProjectedVectorToPlane(If(System.Math.Abs(N.I) < 0.9, New Vektor3(1, 0, 0), New Vektor3(0, 1, 0)), N, True)
+            Dim W As Vektor3 = Vektor3.Cross(N, U)
+            Dim Radial = Function(q As Double) System.Math.Cos(q * System.Math.PI / 2) * U + System.Math.Sin(q * System.Math.PI / 2) * W
+            Dim Name = Function(i As Integer) $"{F.CSVFeatureName}_P{i}"
+            m.VapHits.Add(New ClsVWHit(C + (R + 5) * Radial(0), N, Name(1)))
+            m.Istebene1Hits.Vektor = N
+            For a As Integer = 0 To 3
+                m.Istebene1Hits.Add(New ClsVWHit(C + (R + 3) * Radial(a), N, Name(2 + a)))
+                m.FeatHits.Add(New ClsVWHit(C + R * Radial(a) - F.MeasureDepth * N, -Radial(a), Name(6 + a)))
+            Next
+            m.AlignHits.AddRange(m.Istebene1Hits)
+            m.PlaneOnTopHits.AddRange(m.Istebene1Hits)
+            m.PlaneOnTopHits.Vektor = N
+            m.FeatHitsAtMeasureDepth.AddRange(m.FeatHits)
+            Dim d As Double = F.AutoMoveDistance
+            With m.MP.Moves
+                .CentralMoveToApproachFeature = C + d * N
+                .CentralMoveToApproachFeatureFlipped = C - d * N
+                .MoveToApproachVap = New ClsMove(m.VapHits(0).Point + d * N)
+                .MoveToApproachVapFlipped = New ClsMove(m.VapHits(0).Point - d * N)
+            End With
+            m.MoveToApproachVAP = m.MP.Moves.MoveToApproachVap
+            Return m
+        End Function
+
         Public Function GetIstebene1HitsFlipDependent() As ClsVWSurfaceHits
             Dim res As New ClsVWSurfaceHits With {.Vektor = If(IsFlipped(Feature) AndAlso Istebene1Hits.Vektor IsNot Nothing, -Istebene1Hits.Vektor, Istebene1Hits.Vektor)}
             res.AddRange(Istebene1Hits.FlipDependent(IsFlipped(Feature)))
