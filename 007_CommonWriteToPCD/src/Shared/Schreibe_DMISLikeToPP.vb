@@ -679,9 +679,11 @@ Public Module Schreibe_DMISLikeToPP
 #End Region
 
 #Region "Copies of part program commands (part 004)"
-    Private Function CopyCmd(cmdAfter As Command, src As Command, arm As ENUM_ARMASSIGNMENT) As Command
-        Dim c As Command = cmdAfter
-        NewCmd(c, src.Type, arm)
+    ''' <summary>Adds at the insertion point (the caller sets it after cmdAfter; Done moves it on), so a run of copies keeps its order.</summary>
+    Friend Function CopyCmd(cmdAfter As Command, src As Command, arm As ENUM_ARMASSIGNMENT, Optional obType As OBTYPE? = Nothing) As Command
+        Dim c As Command = cmdAfter.Parent.Add(If(obType, src.Type), True)
+        Sub_AssignArm(c, arm, False)
+        c.Marked = True
         c.ID = src.ID
         For Each f As ENUM_FIELD_TYPES In {ENUM_FIELD_TYPES.REF_ID, ENUM_FIELD_TYPES.THEO_X, ENUM_FIELD_TYPES.THEO_Y, ENUM_FIELD_TYPES.THEO_Z, ENUM_FIELD_TYPES.THEO_I, ENUM_FIELD_TYPES.THEO_J, ENUM_FIELD_TYPES.THEO_K, ENUM_FIELD_TYPES.FLD_DISTANCE, ENUM_FIELD_TYPES.FIELD_TEXT3}
             Dim s As String = src.GetText(f, 0)

@@ -30,12 +30,10 @@ End Namespace
 Public Module Write_CommentCommands
     ''' <summary>A copy of the comment src after cmdAfter.</summary>
     Public Function Schreibe_SET_COMMENT(cmdAfter As Command, src As Command, arm As ENUM_ARMASSIGNMENT) As Command
-        Dim c As Command = cmdAfter
-        NewCmd(c, OBTYPE.CO_COMMENT, arm)
-        c.ID = src.ID
+        Dim c As Command = CopyCmd(cmdAfter, src, arm, OBTYPE.CO_COMMENT)
         c.CommentCommand.CommentType = src.CommentCommand.CommentType
         c.PutText(src.GetText(ENUM_FIELD_TYPES.PCDFIELD_COMMENT, 0), ENUM_FIELD_TYPES.PCDFIELD_COMMENT, 0)
-        Return Done(c)
+        Return c
     End Function
 End Module
 
