@@ -78,12 +78,12 @@ Namespace ViewModel
                 ' I/J/K. Only types 270/612 set D.
                 Select Case CInt(cmd.Type)
                     Case 276, 604
-                        PCDFeatureView.EdgevectorView = New VectorView() With {
+                        PCDFeatureView.EdgevectorView = New VectorView(New Vektor3()) With {
                             .I = CDbl(cmd.GetFieldValue(CType(112, PCDLRN.ENUM_FIELD_TYPES), 0)),
                             .J = CDbl(cmd.GetFieldValue(CType(113, PCDLRN.ENUM_FIELD_TYPES), 0)),
                             .K = CDbl(cmd.GetFieldValue(CType(114, PCDLRN.ENUM_FIELD_TYPES), 0))}
                     Case 277, 614
-                        PCDFeatureView.EdgevectorView = New VectorView() With {
+                        PCDFeatureView.EdgevectorView = New VectorView(New Vektor3()) With {
                             .I = CDbl(cmd.GetFieldValue(CType(337, PCDLRN.ENUM_FIELD_TYPES), 0)),
                             .J = CDbl(cmd.GetFieldValue(CType(338, PCDLRN.ENUM_FIELD_TYPES), 0)),
                             .K = CDbl(cmd.GetFieldValue(CType(339, PCDLRN.ENUM_FIELD_TYPES), 0))}
@@ -93,7 +93,7 @@ Namespace ViewModel
 
                 Select Case CInt(cmd.Type)
                     Case 277, 614
-                        PCDFeatureView.SurfacevectorView = New VectorView() With {
+                        PCDFeatureView.SurfacevectorView = New VectorView(New Vektor3()) With {
                             .I = CDbl(cmd.GetFieldValue(CType(16, PCDLRN.ENUM_FIELD_TYPES), 0)),
                             .J = CDbl(cmd.GetFieldValue(CType(17, PCDLRN.ENUM_FIELD_TYPES), 0)),
                             .K = CDbl(cmd.GetFieldValue(CType(18, PCDLRN.ENUM_FIELD_TYPES), 0))}

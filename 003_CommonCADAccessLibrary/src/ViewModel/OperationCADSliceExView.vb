@@ -69,7 +69,7 @@ Namespace ViewModel
             End Get
             Set(ByVal value As Boolean)
                 CADAccessSettings.ProjectPoints = value
-                CADAccessSettings.XMLSerialize(SettingsReader.FilePath)
+                ' No file write happens here; only the shared settings object changes.
                 OnPropertyChanged(NameOf(ProjectPoints))
             End Set
         End Property
@@ -80,7 +80,7 @@ Namespace ViewModel
             End Get
             Set(ByVal value As Boolean)
                 CADAccessSettings.SortPolylines = value
-                CADAccessSettings.XMLSerialize(SettingsReader.FilePath)
+                ' Same as ProjectPoints: this setter does not write the file.
                 OnPropertyChanged(NameOf(SortPolylines))
             End Set
         End Property
