@@ -84,16 +84,8 @@ Namespace WAI
 			Return New Point(p.X - v.I, p.Y - v.J, p.Z - v.K)
 		End Operator
 
-		Public Shared Operator -(ByVal p As Point) As Point
-			Return New Point(-p.X, -p.Y, -p.Z)
-		End Operator
-
 		Public Shared Operator *(ByVal d As Double, ByVal p As Point) As Point
 			Return New Point(d * p.X, d * p.Y, d * p.Z)
-		End Operator
-
-		Public Shared Operator *(ByVal p As Point, ByVal d As Double) As Point
-			Return d * p
 		End Operator
 
 #End Region 'Operators

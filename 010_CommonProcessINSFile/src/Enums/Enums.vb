@@ -156,13 +156,11 @@ Partial Public Module ProcessINSFile
         Schritt66 = 66
     End Enum
 
-    ''' <summary>Where an avoidance move is written around a feature (CABEFORE = BeforeStart, CAAFTER = AfterEnd).</summary>
+    ''' <summary>Where an avoidance move is written around a feature.</summary>
     Public Enum ENUM_AUTOMOVE
         None = 0
         BeforeStart = 1
-        CABEFORE = 1
         AfterEnd = 2
-        CAAFTER = 2
         BeforeLaseCutAfterStart = 3
     End Enum
 

@@ -18,10 +18,6 @@ Namespace VWLochmessung
         Public Property VP As VectorPoint
         Public Property MoveToApproachHit As ClsMove
 
-        Public Sub New()
-            VP = New VectorPoint
-        End Sub
-
         Public Sub New(ByVal Point As Point, ByVal Vector As Vektor3, Optional ByVal ID As String = "")
             VP = New VectorPoint(Point, Vector)
             Me.ID = ID
@@ -93,12 +89,6 @@ Namespace VWLochmessung
 
         Public Property Feature As ClsCSVFeature
 
-        Public ReadOnly Property FeatureHitsList As List(Of ClsVWHit)
-            Get
-                Return Me.Select(Function(e) e.HitOnFeature).ToList
-            End Get
-        End Property
-
         Public ReadOnly Property FeatureHitsIDList As List(Of String)
             Get
                 Return Me.Select(Function(e) e.HitOnFeatureID).ToList
@@ -122,9 +112,6 @@ Namespace VWLochmessung
     ''' <summary>A move to a point (CAD coordinates), written in the current alignment.</summary>
     Public Class ClsMove
         Public Property Point As Point
-
-        Public Sub New()
-        End Sub
 
         Public Sub New(ByVal Point As Point)
             Me.Point = Point
