@@ -173,28 +173,65 @@ Namespace VWLochmessung
         Public Property ProjectedPointsOnPlaneID As New List(Of String)
 
         ''' <summary>
-        ''' The nominal hit pattern of a round hole (PCDType CIRCLE) as the writers' steps describe it, in CAD
-        ''' coordinates, with the unflipped vector N: point 1 (VAP) on the surface 5 mm from the hole edge, points 2 to 5
-        ''' (Istebene 1, the alignment hits) on the surface 3 mm from the edge, points 6 to 9 on the hole wall at the
-        ''' measuring depth, probed towards the hole axis; moves at the auto-move distance above the center and the
-        ''' VAP (below them for the flipped side). Hits are named Name_P&lt;n&gt;. Other shapes get an empty pattern.
+        ''' The nominal hit pattern of a hole as the writers' steps describe it, in CAD coordinates, with the unflipped
+        ''' vector N, U the main axis (I1 J1 K1, else any axis across N) and W = N x U: point 1 (VAP) on the surface 5 mm
+        ''' from the edge along U, points 2 to 5 (Istebene 1, the alignment hits) on the surface 3 mm from the edge along
+        ''' U, W, -U and -W, then the hits on the hole wall at the measuring depth, probed towards the inside: a round hole
+        ''' (CIRCLE, diameter Var1) at 0, 90, 180 and 270 degrees; a polygon (POLYGON, six sides, inscribed diameter Var1,
+        ''' a corner along U) in the middle of each side; a round slot (SLOT, length Var1, width Var2) three on each end
+        ''' half circle at 20, 90 and 160 degrees; a rectangular hole (SLOT, Attr1 FLAT, length Var1, width Var2) in the
+        ''' middle of each short side and two on each long side at a quarter of the length. For each wall hit an edge
+        ''' point (a surface hit 3 mm outside, then the wall hit) and a position hit (LagebestHits); a rectangular hole
+        ''' (ClsEK) keeps the wall hits of its edge points, and those of its short sides, for the calculation. Moves at
+        ''' the auto-move distance above the center and the VAP (below them for the flipped side). Hits are named
+        ''' Name_P&lt;n&gt;, numbered in this order. Other kinds get an empty pattern.
         ''' </summary>
         Public Shared Function Berechne(ByVal F As ClsCSVFeature) As ClsVWLochMessung
-            Dim m As New ClsVWLochMessung With {.Feature = F, .MP = New ClsMP With {.VWEdgePoints = New ClsVWEdgePoints With {.Feature = F}}}
+            Dim Rechteck As Boolean = F.PCDType = "SLOT" AndAlso F.Attr1 = "FLAT"
+            Dim m As New ClsVWLochMessung With {.Feature = F, .MP = If(Rechteck, New ClsEK, New ClsMP)}
+            m.MP.VWEdgePoints = New ClsVWEdgePoints With {.Feature = F}
             m.MP.Moves = New ClsFeatureMoves With {.Feature = F}
-            If F.PCDType <> "CIRCLE" Then Return m
-            Dim C As Point = F.Point, N As Vektor3 = Vektor3.Normalize(F.UnflippedVector), R As Double = ClsCSVFeatures.ToDouble(F.Var1) / 2
+            Dim C As Point = F.Point, N As Vektor3 = Vektor3.Normalize(F.UnflippedVector)
+            Dim L As Double = ClsCSVFeatures.ToDouble(F.Var1) / 2, B As Double = ClsCSVFeatures.ToDouble(F.Var2) / 2
             Dim U As Vektor3 = Vektor3.GetOrthoganalProjectedVectorToPlane(F.OrientVector, N, True)
             If Double.IsNaN(U.Lenght) Then U = Vektor3.GetOrthoganalProjectedVectorToPlane(If(System.Math.Abs(N.I) < 0.9, New Vektor3(1, 0, 0), New Vektor3(0, 1, 0)), N, True)
             Dim W As Vektor3 = Vektor3.Cross(N, U)
-            Dim Radial = Function(q As Double) System.Math.Cos(q * System.Math.PI / 2) * U + System.Math.Sin(q * System.Math.PI / 2) * W
-            Dim Name = Function(i As Integer) $"{F.CSVFeatureName}_P{i}"
-            m.VapHits.Add(New ClsVWHit(C + (R + 5) * Radial(0), N, Name(1)))
+            Dim Radial = Function(Grad As Double) System.Math.Cos(Grad * System.Math.PI / 180) * U + System.Math.Sin(Grad * System.Math.PI / 180) * W
+            ' The wall points on the edge with their outward direction; LU and LW the half extent of the hole along U and W.
+            Dim Kante As New List(Of VectorPoint), LU As Double = L, LW As Double = L
+            Select Case F.PCDType
+                Case "CIRCLE"
+                    Kante.AddRange({0, 90, 180, 270}.Select(Function(a) New VectorPoint(C + L * Radial(a), Radial(a))))
+                Case "POLYGON"
+                    Kante.AddRange({30, 90, 150, 210, 270, 330}.Select(Function(a) New VectorPoint(C + L * Radial(a), Radial(a))))
+                    LU = L / System.Math.Cos(System.Math.PI / 6)
+                Case "SLOT"
+                    LW = B
+                    If Rechteck Then
+                        Kante.AddRange({New VectorPoint(C + L * U, U), New VectorPoint(C + L / 2 * U + B * W, W), New VectorPoint(C - L / 2 * U + B * W, W),
+                                        New VectorPoint(C - L * U, -U), New VectorPoint(C - L / 2 * U - B * W, -W), New VectorPoint(C + L / 2 * U - B * W, -W)})
+                    Else
+                        Kante.AddRange({70, 0, -70}.Select(Function(a) New VectorPoint(C + (L - B) * U + B * Radial(a), Radial(a))))
+                        Kante.AddRange({110, 180, 250}.Select(Function(a) New VectorPoint(C - (L - B) * U + B * Radial(a), Radial(a))))
+                    End If
+                Case Else
+                    Return m
+            End Select
+            Dim i As Integer = 0
+            Dim Name = Function() $"{F.CSVFeatureName}_P{Threading.Interlocked.Increment(i)}"
+            Dim Wand = Function(k As VectorPoint) New ClsVWHit(k.Point - F.MeasureDepth * N, -k.Vector, Name())
+            m.VapHits.Add(New ClsVWHit(C + (LU + 5) * U, N, Name()))
             m.Istebene1Hits.Vektor = N
-            For a As Integer = 0 To 3
-                m.Istebene1Hits.Add(New ClsVWHit(C + (R + 3) * Radial(a), N, Name(2 + a)))
-                m.FeatHits.Add(New ClsVWHit(C + R * Radial(a) - F.MeasureDepth * N, -Radial(a), Name(6 + a)))
+            For a As Integer = 0 To 270 Step 90
+                m.Istebene1Hits.Add(New ClsVWHit(C + (If(a Mod 180 = 0, LU, LW) + 3) * Radial(a), N, Name()))
             Next
+            m.FeatHits.AddRange(Kante.Select(Wand).ToList)
+            m.MP.VWEdgePoints.AddRange(Kante.Select(Function(k) New ClsVWEdgePoint With {.HitOnSurface = New ClsVWHit(k.Point + 3 * k.Vector, N, Name()), .HitOnFeature = Wand(k)}).ToList)
+            m.LagebestHits.AddRange(Kante.Select(Wand).ToList)
+            If Rechteck Then
+                m.MP.RLKFeatureHitsFürBerechnung = m.MP.VWEdgePoints.FeatureHitsIDList
+                m.MP.RLKFeatureHitsAufKurzerSeiteList = {0, 3}.Select(Function(k) m.MP.VWEdgePoints(k).HitOnFeatureID).ToList
+            End If
             m.AlignHits.AddRange(m.Istebene1Hits)
             m.PlaneOnTopHits.AddRange(m.Istebene1Hits)
             m.PlaneOnTopHits.Vektor = N
