@@ -87,6 +87,13 @@ Partial Public Module ProcessINSFile
         Public Property Typ As NORMTEILTYP
         Public Property Zylinder As New ClsZylinder
         Public Property Hutmutter As New ClsHutmutter
+
+        ''' <summary>The standard part of a feature: Typ as named (a NORMTEILTYP, else Schaft), cylinder diameter Var1, cap nut height Var2.</summary>
+        Public Shared Function FromFeature(ByVal F As ClsCSVFeature, Optional ByVal Typ As String = Nothing) As ClsNormteil
+            Dim n As New ClsNormteil With {.Zylinder = New ClsZylinder With {.D = ClsCSVFeatures.ToDouble(F.Var1)}, .Hutmutter = New ClsHutmutter With {.H2 = ClsCSVFeatures.ToDouble(F.Var2)}}
+            [Enum].TryParse(Typ, True, n.Typ)
+            Return n
+        End Function
     End Class
 
     ''' <summary>NORRALOR attributes: whether the feature is a form element or a locating pin, and its pins.</summary>
@@ -309,9 +316,16 @@ Partial Public Module ProcessINSFile
             Return (System.Math.Cos(a) * v + System.Math.Sin(a) * Vektor3.Cross(k, v) + ((1 - System.Math.Cos(a)) * Vektor3.Dot(k, v)) * k).ToPCDPointData
         End Function
 
-        ''' <summary>The feature's VW hole hit pattern (CAD coordinates), computed once (ClsVWLochMessung.Berechne).</summary>
+        ''' <summary>
+        ''' The feature's VW hole hit pattern (CAD coordinates), computed once (ClsVWLochMessung.Berechne); sets the
+        ''' feature's moves from it and its MTA attributes from the feature as it stands (vector flip dependent).
+        ''' </summary>
         Public Function Berechne_AlleVWLochPunkteInCADReference(ByVal Cmd As Common.PCDWrapper.ClsCommandWrapper) As ClsVWLochMessung
             If Hitpattern.VWLochMessung Is Nothing Then Hitpattern.VWLochMessung = ClsVWLochMessung.Berechne(Me)
+            FeatureMoves = Hitpattern.VWLochMessung.MP.Moves
+            MathAttibutesMTA = New ClsMathAttributesMTA With {.FeatureCenterCAD = Point, .FeatureVektorCAD = Vector, .FeatureOrientVektorCAD = OrientVector,
+                .PlaneVektorCAD = PlaneVector, .PlaneOrientVektorCAD = OrientVector, .LineInSolllochRichtungCAD = New Line(Point, Vector),
+                .IsDefiniertInDurchzugsrichtung = Not IsMarkedForFlipVector}
             Return Hitpattern.VWLochMessung
         End Function
     End Class

@@ -64,6 +64,9 @@ Partial Public Module ProcessINSFile
                         aFeature.J = Flip(aFeature.JUnflipped, aFeature.IsMarkedForFlipVector)
                         aFeature.K = Flip(aFeature.KUnflipped, aFeature.IsMarkedForFlipVector)
                         CSVFeatures.FindPCDTypeAndAssignAssociatedImage(aFeature)
+                        ' The strategy is the one the method code names; a cap nut (HM) is a standard part.
+                        aFeature.MST.StrategyName = aFeature.GetMessStrategyName()
+                        If aFeature.VWMP = "HM" Then aFeature.Normteil = ClsNormteil.FromFeature(aFeature)
                         CSVFeatures.AllCSVFeaturesAndOperations.Add(aFeature)
 
                     Case "TXT"
@@ -76,6 +79,7 @@ Partial Public Module ProcessINSFile
 
                     Case "MST"
                         Feature(1).MST.ParamPairs.Add(New oParamPair(Field(2), Field(3)))
+                        If Field(2) = "VWG_STANDARDPART" Then Feature(1).Normteil = ClsNormteil.FromFeature(Feature(1), Field(3))
 
                     Case "OPR"
                         Dim aOPR As New CSV_OPR With {.ID = Field(1), .Name = Field(1), .OperationType = Field(2), .CSVFullFileName = sFileName}
