@@ -176,7 +176,7 @@ End Class
 ''' <summary>VW standard parts (VWG_L*): variable, auto feature, then the quality criterion.</summary>
 Public Class ClsSchreibeStandardpart
     Public Function Schreibe_VWG_Standardpart(ByRef cmd As Command, curCSVFeature As ClsCSVFeature) As Boolean
-        Schreibe_Variable_VWGStandardPart(cmd, curCSVFeature)
+        If curCSVFeature.Normteil IsNot Nothing Then Schreibe_Variable_VWGStandardPart(cmd, curCSVFeature)
         ClsSharedSchreibeFeature.Schreibe_FeatureWithIPDefaults(curCSVFeature, OBTYPE.PTYP_CYLINDER, cmd)
         Schreibe_ZugehörendesQualitätskriteriumFürCSVFeature(cmd, curCSVFeature, Nothing, ENUM_DIM_OUTPUTTYPE.PIA_DO_DIST, Nothing)
         Return True
@@ -193,11 +193,12 @@ Public Class ClsSchreibeCSVFeature
     End Function
 End Class
 
-''' <summary>Writes one operation (OPR) by its operation type (J1 → J3).</summary>
+''' <summary>Writes one operation (OPR) by its operation type (J1 → J3), after the probe tip for it (ClsSchreibeTip).</summary>
 Public Class ClsSchreibeOPR
     Public Function Schreibe_OPR(item As ViewModelBase_Feature, curOPR As CSV_OPR, ByRef cmd As Command, IsReplace As Boolean, StatusbarInfo As ClsStatusBarInfo, progress As IProgress(Of ClsStatusBarInfo)) As Boolean
         Dim nBefore As Integer = cmd.Parent.Count
         ClsWriteFeaturesToPP.Write_AvoidanceMove(cmd, curOPR, ENUM_AUTOMOVE.BeforeStart)
+        Call New ClsSchreibeTip().BasedOnOPR(m_AllCSVFeatures, cmd, curOPR)
         Dim sName As String = curOPR.Name
         Select Case True
             Case curOPR.OperationType = "PIT" : ClsWriteFeaturesToPP.Schreibe_PitchPunkt(cmd, curOPR)
