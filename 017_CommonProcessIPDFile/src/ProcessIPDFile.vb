@@ -6,7 +6,19 @@
 ''' </summary>
 Public Module ProcessIPDFile
 
+    ''' <summary>The defaults of an IPD file, one record per auto feature kind; a new one holds the plain defaults.</summary>
     Public Class IPDFile
+        Public ReadOnly Property DefAutoLine As New PCDAutoLine
+        Public ReadOnly Property DefAutoPlane As New PCDAutoPlane
+        Public ReadOnly Property DefAutoCircle As New PCDAutoCircle
+        Public ReadOnly Property DefAutoCylinder As New PCDAutoCylinder
+        Public ReadOnly Property DefAutoEdge As New PCDAutoEdge
+        Public ReadOnly Property DefAutoRoundSlot As New PCDAutoRoundSlot
+        Public ReadOnly Property DefAutoSphere As New PCDAutoSphere
+        Public ReadOnly Property DefAutoSquareSlot As New PCDAutoSquareSlot
+        Public ReadOnly Property DefAutoSurfacePoint As New PCDAutoSurfacePoint
+        Public ReadOnly Property DefAutoVectorPoint As New PCDAutoVectorPoint
+        Public ReadOnly Property DefAutoPolygon As New PCDAutoPolygon
     End Class
 
     ''' <summary>The defaults that every filled auto feature kind uses.</summary>

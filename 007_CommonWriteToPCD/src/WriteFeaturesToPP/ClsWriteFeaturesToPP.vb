@@ -181,15 +181,17 @@ Public Partial Class ClsWriteFeaturesToPP
             Me.Localize = TryCast(System.Windows.Application.Current.TryFindResource("AppLocalize"), Common.Localization.CSVConverterView.ViewModel.LocalizeCSV)
 
 
-            ' Only CSV settings are passed; plan properties, dimension and comment lists and all
-            ' default feature templates are Nothing. If AssignObjects returns False, settings,
-            ' features and progress stay unset, but the writer objects below are still created.
+            ' The CSV settings are passed with plain plan properties and the default feature
+            ' templates of a new IPD file; the dimension and comment lists are Nothing. If
+            ' AssignObjects returns False, settings, features and progress stay unset, but the
+            ' writer objects below are still created.
+            oDefIPD = New IPDFile
             If AssignObjects(curAllCSVFeatures.CSVSettings.SelectedLanguage,
-                         Nothing, pcd, pcmds, curCmd,
+                         New AudiplanProperties, pcd, pcmds, curCmd,
                          curAllCSVFeatures.CSVSettings.IsWriteGroups, Nothing, Nothing,
-                         Nothing, Nothing, Nothing, Nothing, Nothing,
-                         Nothing, Nothing, Nothing, Nothing, Nothing,
-                         Nothing, curAllCSVFeatures.CSVSettings.IsWriteLabels, curAllCSVFeatures.CSVSettings.IsWriteCSVGroup) Then
+                         oDefIPD.DefAutoLine, oDefIPD.DefAutoPlane, oDefIPD.DefAutoCircle, oDefIPD.DefAutoCylinder, oDefIPD.DefAutoEdge,
+                         oDefIPD.DefAutoRoundSlot, oDefIPD.DefAutoSphere, oDefIPD.DefAutoSquareSlot, oDefIPD.DefAutoSurfacePoint, oDefIPD.DefAutoVectorPoint,
+                         oDefIPD.DefAutoPolygon, curAllCSVFeatures.CSVSettings.IsWriteLabels, curAllCSVFeatures.CSVSettings.IsWriteCSVGroup) Then
 
                 m_IsXMLFileAskedFor = curAllCSVFeatures.CSVSettings.IsXMLFileAskedFor
 
