@@ -36,6 +36,7 @@ Module Example007
         Dim cmd As PCDLRN.Command = pp.Commands.Add(PCDLRN.OBTYPE.START_ALIGN, True)
         cmd.ID = "STARTUP"
         cmd = pp.Commands.Add(PCDLRN.OBTYPE.END_ALIGN, True)
+        If args.Length > 0 AndAlso args(0) = "vw" Then RunVW(pcd, cmd, args.Skip(1).ToArray()) : Return
 
         Dim all As New ClsCSVFeatures
         all.Einlesen_CSVDatei(csvFile, all, New oCSVSettings With {.CreateDimensions = True}, ENUM_OPERATION.Import, Nothing, Nothing)
@@ -60,6 +61,30 @@ Module Example007
                         Where t <> "" AndAlso f <> PCDLRN.ENUM_FIELD_TYPES.ID Select $"{f}[{n}]={t}"
             Dim move = If(c.IsMove AndAlso c.MoveCommand.XYZ IsNot Nothing, $" XYZ=({c.MoveCommand.XYZ.X}, {c.MoveCommand.XYZ.Y}, {c.MoveCommand.XYZ.Z})", "")
             Console.WriteLine($"{i,3} {c.ID,-16} {c.TypeDescription,-28} {String.Join(", ", texts)}{move}")
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The VW run ("007 vw [CSV file]"): with the company setting Teltara each feature and operation of the CSV file
+    ''' (default data\vw.csv, one feature a measuring principle group) is written on its own through
+    ''' ClsWriteFeaturesToPP, and a line lists whether it was written, the number of commands it added and the kind
+    ''' of the command named after it. A principle that gives a message shows it in a message box.
+    ''' </summary>
+    Private Sub RunVW(pcd As PCDLRN.Application, cmd As PCDLRN.Command, args As String())
+        Dim csvFile = If(args.Length > 0, args(0), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "vw.csv"))
+        Dim cmds As PCDLRN.Commands = cmd.Parent
+        Dim all As New ClsCSVFeatures
+        Dim settings As New oCSVSettings With {.Firma = Common.CommonEnumerations.ENUM_COMPANIES.Teltara, .CreateDimensions = True, .IsWriteTip = True}
+        all.Einlesen_CSVDatei(csvFile, all, settings, ENUM_OPERATION.Import, Nothing, Nothing)
+        all.Create_TheExecutionOrderedLists(CancellationToken.None, Nothing)
+        Dim writer As New ClsWriteFeaturesToPP(cmd, all, New ClsPPsWrapper(pcd.PartPrograms), Nothing)
+        For Each f In all.AllCSVFeaturesAndOperationsInExecutionOrder
+            f.IsMarkedForWriteIt = True
+            Dim item As New ViewModelBase_Feature With {.FeatureOrOperation = f, .ID = f.ID, .IsMarkedForWriteIt = True}
+            Dim n As Integer = cmds.Count
+            writer.Schreibe_CSVFeaturesInsMessprogramm({item}.ToList(), all, cmd, False, True, False, Nothing)
+            Dim feature As PCDLRN.Command = cmds.Item(f.ID)
+            Console.WriteLine($"{f.ID} ({f.GetCSVFeature.VWMP}): {If(item.IsFeatureCouldNotBeWritten, "not written", "written")}, {cmds.Count - n} commands{If(feature Is Nothing, "", ", the feature a " & feature.TypeDescription)}")
         Next
     End Sub
 
