@@ -57,7 +57,7 @@ Partial Public Module ProcessINSFile
         Public Property MP As String
         ''' <summary>The distance of the point from the edge (kept under name &amp; ".DISTANCE").</summary>
         Public Property Distance As Double
-        ''' <summary>Which defining point (e.g. "DP3") the point is searched as.</summary>
+        ''' <summary>Which defining point (e.g. "DP3") the point is searched as (kept under name &amp; ".DESIREDPOINT").</summary>
         Public Property DesiredPoint As String
 
         ''' <summary>The nominal point and vector.</summary>
@@ -72,7 +72,8 @@ Partial Public Module ProcessINSFile
             Dim nom = VP(cmd, name)
             If nom Is Nothing Then Return Nothing
             Return New ClsVWFeature With {.ID = name, .NOM = nom, .ACTL = VP(cmd, name & ".ACTL"), .Skip = Text(cmd, name & ".SKIP") = "1",
-                .PCDCmd = cmd, .MP = Text(cmd, "VWMP"), .Distance = Num(cmd, name & ".DISTANCE")}
+                .PCDCmd = cmd, .MP = Text(cmd, "VWMP"), .Distance = Num(cmd, name & ".DISTANCE"),
+                .DesiredPoint = Text(cmd, name & ".DESIREDPOINT")}
         End Function
     End Class
 
@@ -204,7 +205,6 @@ Partial Public Module ProcessINSFile
         Public Property DP5 As ClsVWFeature
         Public Property R1RunoutPoint As oRunoutPoint
         Public Property R2RunoutPoint As oRunoutPoint
-        Public Property SliceCADPlane As Vektor3
         ''' <summary>The internal contour points.</summary>
         Public Property InternalPoints As New List(Of ClsVWFeature)
 #If NETFRAMEWORK Then
@@ -239,8 +239,6 @@ Partial Public Module ProcessINSFile
             DP5 = ClsVWFeature.Read(cmd, "DP5")
             R1RunoutPoint = oRunoutPoint.Read(cmd, "R1")
             R2RunoutPoint = oRunoutPoint.Read(cmd, "R2")
-            Dim s = Nums(cmd, "SliceCADPlane")
-            SliceCADPlane = If(s Is Nothing, Nothing, New Vektor3(s(0), s(1), s(2)))
             InternalPoints.Clear()
             Dim i = 1
             Do
