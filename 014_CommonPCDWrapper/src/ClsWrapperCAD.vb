@@ -45,12 +45,10 @@ Public Class ClsWrapperCADPolyLinesOnSurface
         Return True
     End Function
 
-    ''' <summary>Writes all points as STL to Path through Exporter, or the registered ClsStlExportProvider when Exporter is Nothing; an existing file is kept unless Overwrite.</summary>
-    Public Sub WriteAllPointsToSTL(ByVal Path As String, Optional ByVal Exporter As Action(Of IEnumerable(Of ClsWrapperCadPointOnSurface), String) = Nothing, Optional ByVal Overwrite As Boolean = True)
+    ''' <summary>Writes all points as STL to Path through Exporter; an existing file is kept unless Overwrite.</summary>
+    Public Sub WriteAllPointsToSTL(ByVal Path As String, ByVal Exporter As Action(Of IEnumerable(Of ClsWrapperCadPointOnSurface), String), Optional ByVal Overwrite As Boolean = True)
         If Not Overwrite AndAlso IO.File.Exists(Path) Then Return
-        Dim Write = If(Exporter, ClsStlExportProvider.Exporter)
-        If Write Is Nothing Then Throw New InvalidOperationException("No STL exporter registered.")
-        Write(AllCADPoints, Path)
+        Exporter(AllCADPoints, Path)
     End Sub
 
 End Class

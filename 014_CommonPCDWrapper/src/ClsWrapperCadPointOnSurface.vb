@@ -146,12 +146,3 @@ Public Class ClsWrapperCADPolyLineOnSurface
     End Sub
 
 End Class
-
-''' <summary>Where the CAD points go when they are written as STL; the CAD access library registers the writer.</summary>
-Public NotInheritable Class ClsStlExportProvider
-    Public Shared Property Exporter As Action(Of IEnumerable(Of ClsWrapperCadPointOnSurface), String)
-
-    Public Shared Sub Register(ByVal Exporter As Action(Of IEnumerable(Of ClsWrapperCadPointOnSurface), String))
-        ClsStlExportProvider.Exporter = Exporter
-    End Sub
-End Class

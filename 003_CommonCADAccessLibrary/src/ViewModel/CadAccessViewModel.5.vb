@@ -118,7 +118,6 @@ Namespace ViewModel
                 PP = _PartProgram
                 Cmds = _PartProgram.Commands
                 _MessageListener = New ClsMessageListener
-                Bootstrap.StlExportRegistration.Register()
                 CADSettingsView = _SettingsView
                 CadAccessSettings = CADSettingsView.CadAccessSettings
                 _Localize = TryCast(System.Windows.Application.Current.TryFindResource("AppLocalize"), Common.Localization.CSVConverterView.ViewModel.LocalizeCSV)
@@ -886,6 +885,8 @@ Namespace ViewModel
                     ' reuses the existing group instead of creating a second one.
                     Dim uid = New ClsUID(CmdGroupStart, Cmds)
                     WGroupCadPolyLinesOnSurface = New ClsGroup(uid, Cmds)
+                    uidGroupCADPolyLinesOnSurface = WGroupCadPolyLinesOnSurface.StartGroupUid
+                    uidGroupCADPolyLinesOnSurface.Group = WGroupCadPolyLinesOnSurface ' the remove command deletes through it
                     AddCadPolyLinesOnSurfaceGroupIfNotPresentAlready = True
                     Exit Function
                 End If
@@ -898,6 +899,8 @@ Namespace ViewModel
                 Dim FindCommand As PCDLRN.Command = PP.Commands.LastCommand
                 If Not CmdZP Is Nothing Then FindCommand = CmdZP.Uid.FindCommandAndPositionCursorBehindIt
                 WGroupCadPolyLinesOnSurface = New ClsGroup(FindCommand, Cmds, _GroupIDCadPolyLinesOnSurface)
+                uidGroupCADPolyLinesOnSurface = WGroupCadPolyLinesOnSurface.StartGroupUid
+                uidGroupCADPolyLinesOnSurface.Group = WGroupCadPolyLinesOnSurface ' the remove command deletes through it
 
                 AddCadPolyLinesOnSurfaceGroupIfNotPresentAlready = True
 

@@ -22,8 +22,8 @@ Public Class CadPolyLineOnSurfaceView
 		Private _cts As CancellationTokenSource
 
 		''' <summary>
-		''' Throttles status bar updates. TickCount64 does not wrap, so the elapsed-time difference
-		''' stays non-negative.
+		''' Throttles status bar updates. Environment.TickCount wraps after 24.9 days of uptime; across
+		''' the wrap the difference is negative and the updates pause for the rest of that run.
 		''' </summary>
 		Private Const ProgressReportIntervalMs As Long = 100
 		Public Property Cmd As Command
@@ -45,7 +45,16 @@ Public Class CadPolyLineOnSurfaceView
 			End Set
 		End Property
 		Public Property CadPointsObservableCollection As ObservableCollection(Of CADPointView)
+		Protected _CadPointsListCollectionView As ListCollectionView
 		Public Property CadPointsListCollectionView As ListCollectionView
+			Get
+				Return _CadPointsListCollectionView
+			End Get
+			Set(value As ListCollectionView)
+				_CadPointsListCollectionView = value
+				OnPropertyChanged(NameOf(CadPointsListCollectionView))
+			End Set
+		End Property
 		Protected _CadPointCount As Integer
 		Public Property CadPointCount As Integer
 			Get

@@ -91,7 +91,12 @@ Namespace ViewModel
             End Set
         End Property
 
-        Property SelectedCADPoints As ObservableCollection(Of ClsWrapperCadPointOnSurface) = New ObservableCollection(Of ClsWrapperCadPointOnSurface)
+        ''' <summary>The points marked IsSelected (by the select commands or the grid), in list order.</summary>
+        ReadOnly Property SelectedCADPoints As ObservableCollection(Of ClsWrapperCadPointOnSurface)
+            Get
+                Return New ObservableCollection(Of ClsWrapperCadPointOnSurface)(Me.Where(Function(p) p.IsSelected))
+            End Get
+        End Property
 
         <DebuggerBrowsable(DebuggerBrowsableState.Never)>
         Protected _SelectedItem As ClsWrapperCadPointOnSurface

@@ -44,6 +44,14 @@ Public Class RunoutView
         End Get
         Set(ByVal Value As RunoutPointView)
             _RunoutPointFromCADView = Value
+            ' The slice point and plane vector from CAD, as the feature update writes them
+            ' (SliceCAD_Coord, SliceCAD_Vector), for the XYZ file, vector point and update commands.
+            XFromCAD = Value.UpdatePoint.X
+            YFromCAD = Value.UpdatePoint.Y
+            ZFromCAD = Value.UpdatePoint.Z
+            IFromCAD = Value.PlaneVectorView.I
+            JFromCAD = Value.PlaneVectorView.J
+            KFromCAD = Value.PlaneVectorView.K
             ' The delta is recomputed only when the CAD side is set, not when the feature side is.
             ' Set RunoutPointFromFeatureView first.
             UpdateDeltaView()
