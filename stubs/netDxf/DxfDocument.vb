@@ -1,4 +1,4 @@
-' Stand-in replacement for the netDxf library (not available here): writes an ASCII DXF file
+' Stand-in replacement for the netDxf library (not available here): writes an ASCII DXF R12 file
 ' holding a HEADER section (version, units) and an ENTITIES section with the entities added.
 Imports System.Globalization
 Imports System.IO
@@ -16,7 +16,9 @@ Public Class DxfDocument
     Public Sub Save(file As String)
         Using w As New StreamWriter(file, False, Text.Encoding.ASCII)
             Write(w, 0, "SECTION", 2, "HEADER")
-            Write(w, 9, "$ACADVER", 1, "AC" & CInt(DrawingVariables.AcadVer))
+            ' The layout written is R12's (HEADER and ENTITIES only, no handles), which only the R12
+            ' version code (AC1009) allows, so the file declares R12 whatever version was asked for.
+            Write(w, 9, "$ACADVER", 1, "AC1009")
             Write(w, 9, "$INSUNITS", 70, CInt(DrawingVariables.InsUnits))
             Write(w, 0, "ENDSEC", 0, "SECTION", 2, "ENTITIES")
             For Each e In Entities

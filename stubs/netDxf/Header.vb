@@ -1,6 +1,6 @@
 ' Stand-in replacement for the netDxf library: header variables, version, units and layer.
 Namespace Header
-    ''' <summary>Values are the digits of the $ACADVER code (AC1027).</summary>
+    ''' <summary>The version asked for; the file written is R12 (AC1009) in any case.</summary>
     Public Enum DxfVersion
         AutoCad2013 = 1027
     End Enum
@@ -14,7 +14,6 @@ End Namespace
 Namespace Units
     ''' <summary>Values are the $INSUNITS codes.</summary>
     Public Enum DrawingUnits
-        Unitless = 0
         Millimeters = 4
     End Enum
 End Namespace
