@@ -348,6 +348,5 @@ Public Class ClsEnum
     Public Enum ENUM_GENERIC_FEATURE_TYPES
         LINE = 1
         SPHERE = 2
-        PLANE = 8
     End Enum
 End Class

@@ -41,20 +41,12 @@ Public Class ClsCommandsWrapper
         Return CType(Wrapped.Clone(), ClsCommandWrapper())
     End Function
 
-    ''' <summary>What one worker thread gets: its thread, its 1-based number and its read area.</summary>
+    ''' <summary>What one worker thread gets: its read area.</summary>
     Public Class ClsThreadWorkObject
-        Public ReadOnly Property Thread As Thread
-        Public ReadOnly Property ThreadNumber As Integer
         Public ReadOnly Property ReadArea As ClsReadArea
-        Public ReadOnly Property Worker As BackgroundWorker
-        Public ReadOnly Property WorkArgs As DoWorkEventArgs
 
         Public Sub New(ByVal Thread As Thread, ByVal ThreadNumber As Integer, ByVal ReadArea As ClsReadArea, ByVal Worker As BackgroundWorker, ByVal WorkArgs As DoWorkEventArgs)
-            Me.Thread = Thread
-            Me.ThreadNumber = ThreadNumber
             Me.ReadArea = ReadArea
-            Me.Worker = Worker
-            Me.WorkArgs = WorkArgs
         End Sub
     End Class
 

@@ -18,7 +18,6 @@ Namespace ViewModel_TreeView
 
         Private Shared ReadOnly DummyChild As New ViewModel_TreeView_Base
         Private ReadOnly _Children As New ObservableCollection(Of ViewModel_TreeView_Base)
-        Private ReadOnly _Parent As ViewModel_TreeView_Base
         Private _IsExpanded As Boolean
         Private _IsSelected As Boolean
         Private _Image As ImageSource
@@ -29,19 +28,12 @@ Namespace ViewModel_TreeView
         End Sub
 
         Public Sub New(parent As ViewModel_TreeView_Base, lazyLoadChildren As Boolean)
-            _Parent = parent
             If lazyLoadChildren Then _Children.Add(DummyChild)
         End Sub
 
         Public ReadOnly Property Children As ObservableCollection(Of ViewModel_TreeView_Base)
             Get
                 Return _Children
-            End Get
-        End Property
-
-        Public ReadOnly Property Parent As ViewModel_TreeView_Base
-            Get
-                Return _Parent
             End Get
         End Property
 
