@@ -77,9 +77,9 @@ Public Class ConvertToBFC006Tests
 
         Assert.False(all.FindCSVFeatureByName("HEX_1").ExportToCoreView(sw))
         Assert.Equal("", sw.ToString())
-        ' One unsupported feature fails the whole operation; the others are still written.
+        ' One unsupported feature fails the whole operation, and none of its features is written.
         Assert.False(DirectCast(all.AllCSVFeaturesAndOperations.Last(), CSV_OPR).ExportToCoreView(sw))
-        Assert.StartsWith("F(P) = FEAT / POINT", sw.ToString())
+        Assert.Equal("", sw.ToString())
         Assert.False(New CSV_OPR().ExportToCoreView(sw))
     End Sub
 

@@ -22,14 +22,16 @@ Partial Public Module ProcessINSFile
         End Sub
 
         ''' <summary>
-        ''' Writes every feature of the operation; True only if the operation has features and all
-        ''' of them were written.
+        ''' Writes the operation whole or not at all: its features' lines are written, and True is
+        ''' returned, only if the operation has features and every one of them is supported.
         ''' </summary>
         Public Function ExportToCoreView(sw As TextWriter) As Boolean
+            Dim lines As New StringWriter With {.NewLine = sw.NewLine}
             Dim bSuccess = FeatureInExecutionOrder.Count > 0
             For Each feature In FeatureInExecutionOrder
-                bSuccess = feature.ExportToCoreView(sw) And bSuccess
+                bSuccess = feature.ExportToCoreView(lines) And bSuccess
             Next
+            If bSuccess Then sw.Write(lines.ToString())
             Return bSuccess
         End Function
 
