@@ -197,6 +197,26 @@ Partial Public Class Window_FeaturesThatFailedToImport
     End Sub
 #End Region
 
+#Region "Print List Button click"
+    ''' <summary>
+    ''' Prints the list of features; i_sFeaturesThatFailed names the print job.
+    ''' </summary>
+    Private Sub Button_PrintList_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Button_PrintList.Click
+
+        Try
+            Dim aPrintDialog As New System.Windows.Controls.PrintDialog
+            If aPrintDialog.ShowDialog() = True Then
+                aPrintDialog.PrintVisual(DataGrid_FeaturesThatDidntImport, i_sFeaturesThatFailed)
+            End If
+
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, "Button_PrintList_Click", MessageBoxButton.OK, MessageBoxImage.Warning)
+
+        End Try
+
+    End Sub
+#End Region
+
 #Region "Implement INotifyPropertyChanged"
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 
