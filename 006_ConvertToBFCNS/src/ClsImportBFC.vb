@@ -74,6 +74,8 @@ Public Class ClsImportBFC
                     ' LoadBFC fills aFeatures.
                     FeatureLoader.LoadBFC(BFCFileName, aFeatures, Nothing)
                     If i_VM_MainWindow IsNot Nothing Then i_VM_MainWindow.IMMFeatureList = aFeatures
+                    ' The loaded features become CSV features and operations in execution order.
+                    i_ALLCSVFeatures.AllCSVFeaturesAndOperationsInExecutionOrder = New ConvertToSDK().ConvertBFCToCSVFeatures(aFeatures, BFCFileName)
 
                     For Each item In aFeatures
                         Dim aCircle = TryCast(item, RshKernel.Feature.MMF_Circle)

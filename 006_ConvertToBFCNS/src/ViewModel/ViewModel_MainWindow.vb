@@ -12,6 +12,8 @@ Public Class ViewModel_MainWindow
     Implements INotifyPropertyChanged
 
     Protected _BFCFileName As String
+    Protected _VM_MMFeatures As ViewModel_MMFeatures
+    Protected _VM_ICSVFeatures As ViewModel_ICSVFeatures
 
 #Region "Constructor"
     Sub New()
@@ -64,8 +66,24 @@ Public Class ViewModel_MainWindow
     Public Property IMMFeatureList As List(Of RshKernel.Feature.IMMFeature)
 
     Public Property VM_MMFeatures As ViewModel_MMFeatures
+        Get
+            Return Me._VM_MMFeatures
+        End Get
+        Set(ByVal _Value As ViewModel_MMFeatures)
+            Me._VM_MMFeatures = _Value
+            OnPropertyChanged("VM_MMFeatures")
+        End Set
+    End Property
 
     Public Property VM_ICSVFeatures As ViewModel_ICSVFeatures
+        Get
+            Return Me._VM_ICSVFeatures
+        End Get
+        Set(ByVal _Value As ViewModel_ICSVFeatures)
+            Me._VM_ICSVFeatures = _Value
+            OnPropertyChanged("VM_ICSVFeatures")
+        End Set
+    End Property
 
 #Region "Implement INotifyPropertyChanged"
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
