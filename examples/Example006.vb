@@ -4,9 +4,10 @@ Imports ConvertToBFC_NS.ViewModel
 
 ''' <summary>
 ''' 006: imports a CSV feature file and writes it as a CoreView file (.DMCV), or as a BFC file, which
-''' the SDK stand-in refuses for want of a licence.
-''' Arguments: [CSV file] [output file, .DMCV or .BFC]; by default data\sample.csv and sample.DMCV in
-''' the temp folder.
+''' the SDK stand-in refuses for want of a licence; a .BFC input is loaded, and refused likewise.
+''' After a .BFC run it prints how many feature view models were built from the SDK features.
+''' Arguments: [CSV or BFC file] [output file, .DMCV or .BFC]; by default data\sample.csv and
+''' sample.DMCV in the temp folder.
 ''' </summary>
 Module Example006
 
@@ -20,9 +21,19 @@ Module Example006
                 Dim vm As New ViewModel_MainWindow With {.BFCFileName = outFile}
                 Dim window As New Window_ConvertToBFC(vm)
                 window.Show()
-                ' Reads the file, writes the output and closes the window.
-                Await New ClsImportCSV().ImportTheCSVFilesAsync({csvFile}, vm)
-                Console.WriteLine(If(File.Exists(outFile), "Written: ", "Not written: ") & outFile)
+                If Path.GetExtension(csvFile).ToUpper = ".BFC" Then
+                    ' Loads the BFC file, which the SDK stand-in refuses for want of a licence.
+                    Await New ClsImportBFC().ImportTheBFCFilesAsync(csvFile, vm)
+                Else
+                    ' Reads the file, writes the output and closes the window.
+                    Await New ClsImportCSV().ImportTheCSVFilesAsync({csvFile}, vm)
+                    Console.WriteLine(If(File.Exists(outFile), "Written: ", "Not written: ") & outFile)
+                End If
+                If {csvFile, outFile}.Any(Function(f) Path.GetExtension(f).ToUpper = ".BFC") Then
+                    ' The SDK features converted before the refusal become feature view models.
+                    Await New ClsCreateViewModelSDKFeatures().CreateViewModelSDKFeaturesAsync(vm)
+                    Console.WriteLine("Feature view models built: " & If(vm.VM_MMFeatures?.FeatureNames.Count, 0))
+                End If
                 app.Shutdown()
             End Sub
         app.Run()
