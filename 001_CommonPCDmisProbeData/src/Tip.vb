@@ -88,9 +88,9 @@ Public Class Tip
 					' non-numeric field throws.
 					sArr = line.Trim.Split(New Char() {" "c}, StringSplitOptions.None)
 					If sArr.Length = 10 Then
-						_Point = New Point(Double.Parse(sArr(1), Globalization.CultureInfo.InvariantCulture), Double.Parse(sArr(2), Globalization.CultureInfo.InvariantCulture), Double.Parse(sArr(3), Globalization.CultureInfo.InvariantCulture))
-						_Vector = New Vektor3(Double.Parse(sArr(4), Globalization.CultureInfo.InvariantCulture), Double.Parse(sArr(5), Globalization.CultureInfo.InvariantCulture), Double.Parse(sArr(6), Globalization.CultureInfo.InvariantCulture))
-						_Diameter = Double.Parse(sArr(8), Globalization.CultureInfo.InvariantCulture)
+						_Point = New Point(CDbl(sArr(1)), CDbl(sArr(2)), CDbl(sArr(3)))
+						_Vector = New Vektor3(CDbl(sArr(4)), CDbl(sArr(5)), CDbl(sArr(6)))
+						_Diameter = CDbl(sArr(8))
 						' When the ITEM line comes first, the type read here replaces the one
 						' taken from the item name.
 						_Type = sArr(9)
