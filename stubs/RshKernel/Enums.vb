@@ -7,15 +7,11 @@ Namespace RshKernel.Feature
     End Enum
 
     ''' <summary>
-    ''' Keys of the tolerance settings (the project also writes them as the integer literals).
+    ''' Keys of the tolerance settings. The project passes them as integer literals and names no
+    ''' member; an Enum needs one.
     ''' </summary>
     Public Enum MSettingKey
         VWMP_TOL_X = 3
-        VWMP_TOL_Y = 4
-        VWMP_TOL_Z = 5
-        VWMP_TOL_WIDTH = 7
-        VWMP_TOL_DIAMETER = 9
-        VWMP_TOL_LENGTH = 10
     End Enum
 
 End Namespace
