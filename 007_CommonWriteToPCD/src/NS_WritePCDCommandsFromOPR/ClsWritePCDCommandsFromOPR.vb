@@ -8,7 +8,6 @@ Imports Common.PCDWrapper
 Imports Common.ProcessThePPCommands
 Imports Common.CommonEnumerations
 Imports Common.Math.WAI
-Imports Common.Math
 
 
 Namespace NS_WritePCDCommandsFromOPR

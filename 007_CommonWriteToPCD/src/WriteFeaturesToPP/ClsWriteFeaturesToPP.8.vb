@@ -7,7 +7,7 @@ Imports Common.WriteToPCD.WriteFeaturesToPP
 
 Imports PCDLRN
 
-Imports Common.WriteToPCD.WriteFeaturesToPP.Schreibe_DMISLikeToPP
+Imports Schreibe_DMISLikeToPP
 
 Namespace WriteFeaturesToPP
     Partial Public Class ClsWriteFeaturesToPP
