@@ -37,6 +37,7 @@ Public Class PointDataClass
 End Class
 
 ' Offset and three axes; forward maps a point of this system into its parent system.
+<ProgId("PCDLRN.DmisMatrix")>
 Public Class DmisMatrix
     Public Property Offset As PointData = P(0, 0, 0)
     Public Property PrimaryAxis As PointData = P(1, 0, 0)

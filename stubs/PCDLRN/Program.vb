@@ -1,11 +1,22 @@
 ' Stand-in for the measuring program's automation library (host program, not rebuilt): application, part programs and command lists, kept in memory.
 Imports System.Runtime.InteropServices
 
+' Every instance (New or CreateObject("PCDLRN.Application")) stands for the one running program: all see the same part programs.
 <ProgId("PCDLRN.Application")>
 Public Class Application
+    Private Shared Running As PartPrograms
     Public Property Visible As Boolean
     Public Property StatusBar As String = ""
-    Public ReadOnly Property PartPrograms As New PartPrograms(Me)
+
+    Public Sub New()
+        Threading.Interlocked.CompareExchange(Running, New PartPrograms(Me), Nothing)
+    End Sub
+
+    Public ReadOnly Property PartPrograms As PartPrograms
+        Get
+            Return Running
+        End Get
+    End Property
 
     Public ReadOnly Property FullName As String
         Get
@@ -50,9 +61,11 @@ Public Class PartPrograms
 
     ' A new, empty part program; it becomes the active one.
     Public Function Add(name As String) As PartProgram
-        Active = New PartProgram(Me, name)
-        L.Add(Active)
-        Return Active
+        SyncLock L
+            Active = New PartProgram(Me, name)
+            L.Add(Active)
+            Return Active
+        End SyncLock
     End Function
 End Class
 

@@ -10,7 +10,6 @@ Imports System.Windows.Data
 Imports System.Windows.Input
 Imports CommunityToolkit.Diagnostics
 Imports Common.PCDWrapper
-Imports PCDLRN
 Imports Common.Math.WAI
 Imports Point = Common.Math.WAI.Point
 

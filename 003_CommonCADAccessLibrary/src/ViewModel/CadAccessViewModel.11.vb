@@ -8,7 +8,6 @@ Imports System.Windows.Input
 Imports System.Windows.Media.Media3D
 Imports Common.BasisKlassen.RelayCommand
 Imports Common.PCDWrapper
-Imports PCDLRN
 Imports Common.Math
 Imports Common.Math.WAI
 Imports Common.Math.WAI.Structures

@@ -1,6 +1,5 @@
 Imports System.Windows
 Imports System.Windows.Controls.Primitives
-Imports PCDLRN
 
 Namespace DataProvider
 

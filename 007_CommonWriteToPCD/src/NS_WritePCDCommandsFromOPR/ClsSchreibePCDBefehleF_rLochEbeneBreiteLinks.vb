@@ -1,4 +1,3 @@
-Imports PCDLRN
 Imports Common.ProcessINSFile.ProcessINSFile
 Imports Common.ProcessINSFile.VWLochmessung.ClsVWSurfaceHits
 Imports Common.ProcessINSFile.VWLochmessung

@@ -1,5 +1,4 @@
 Imports Common.Math.WAI
-Imports PCDLRN
 
 Imports System.Windows
 Imports Common.CommonEnumerations
