@@ -52,6 +52,8 @@ Public Class CommonPCDWrapperTests
         Assert.Equal("PC_GROUPEND", Uid.Group.CloseGroupAndPositionCursonBehindEndGroupCommand().Type.ToString())
         Assert.Equal({"C1", "", "C2", "GRP", "P1", "P2", ""}, Enumerable.Range(1, Cmds.Count).Select(Function(i) Cmds.Item(i).ID))
         Assert.Equal("3", Cmds.Item("P1").GetText(ENUM_FIELD_TYPES.eFeatK_NomPosz, 0))
+        Dim Nominal As ClsFeatureWrapper = New ClsCommandWrapper(Cmds.Item("P1")).WFeature
+        Assert.Equal({1.0, 2.0, 3.0, 1.0}, {Nominal.TheoCenter.X, Nominal.TheoCenter.Y, Nominal.TheoCenter.Z, Nominal.TheoVector.K})
 
         Dim Found As New ClsGroup(Uid, Cmds)
         Assert.Equal("P2", Found.EndGroupUid.FindCommandAndPositionCursorAboveIt().ID)

@@ -425,9 +425,43 @@ Public Class FeatCmd
     Public Property TheoLength As Double
     Public Property UsePin As Boolean
 
-    ' Point data by data type and data set; coordinate system, alignment and plane are taken as given.
+    ' One store with the fields: the point (DATA_XYZ, FDATA_CENTROID, PutPoint FPTYP_POINT) is the fields X, Y, Z, the vector (DATA_IJK,
+    ' FDATA_VECTOR, PutVector FVTYP_NORMAL) the fields I, J, K; nominal in eFeatK_Nom*, measured (FDATA_MEAS) in MEAS_*, and a measured
+    ' read answers the nominal until measured values are put. Other data is kept apart by type and data set. Coordinate system,
+    ' alignment and plane are taken as given.
+    Private Shared ReadOnly Nominal As ENUM_FIELD_TYPES()() = {
+        ({ENUM_FIELD_TYPES.eFeatK_NomPosX, ENUM_FIELD_TYPES.eFeatK_NomPosY, ENUM_FIELD_TYPES.eFeatK_NomPosz}),
+        ({ENUM_FIELD_TYPES.eFeatK_NomI, ENUM_FIELD_TYPES.eFeatK_NomJ, ENUM_FIELD_TYPES.eFeatK_NomK})}
+    Private Shared ReadOnly Measured As ENUM_FIELD_TYPES()() = {
+        ({ENUM_FIELD_TYPES.MEAS_X, ENUM_FIELD_TYPES.MEAS_Y, ENUM_FIELD_TYPES.MEAS_Z}), ({ENUM_FIELD_TYPES.MEAS_I, ENUM_FIELD_TYPES.MEAS_J, ENUM_FIELD_TYPES.MEAS_K})}
+
+    ' 0 point, 1 vector, -1 other data.
+    Private Shared Function Kind(type As FDATA_TYPES) As Integer
+        Select Case type
+            Case FDATA_TYPES.DATA_XYZ, FDATA_TYPES.FDATA_CENTROID : Return 0
+            Case FDATA_TYPES.DATA_IJK, FDATA_TYPES.FDATA_VECTOR : Return 1
+        End Select
+        Return -1
+    End Function
+
+    Private Function IsSet(fields As ENUM_FIELD_TYPES()) As Boolean
+        Return fields.Any(Function(f) Owner.GetText(f) <> "")
+    End Function
+
+    Private Sub Write(k As Integer, dataSet As FDATA_DATASET, a As Double, b As Double, c As Double)
+        Dim f As ENUM_FIELD_TYPES() = If(dataSet = FDATA_DATASET.FDATA_MEAS, Measured(k), Nominal(k))
+        Dim v As Double() = {a, b, c}
+        For n As Integer = 0 To 2
+            Owner.PutText(v(n).ToString("R", Globalization.CultureInfo.InvariantCulture), f(n))
+        Next
+    End Sub
+
     Public Function PutData(pd As PointData, type As FDATA_TYPES, dataSet As FDATA_DATASET, coordSys As FDATA_COORDSYS, Optional alignId As String = "", Optional plane As ENUM_PLANE_TYPE = 0) As Boolean
-        Data(CInt(type) & "/" & CInt(dataSet)) = {pd.X, pd.Y, pd.Z, pd.I, pd.J, pd.K}
+        Select Case Kind(type)
+            Case 0 : Write(0, dataSet, pd.X, pd.Y, pd.Z)
+            Case 1 : Write(1, dataSet, pd.I, pd.J, pd.K)
+            Case Else : Data(CInt(type) & "/" & CInt(dataSet)) = {pd.X, pd.Y, pd.Z, pd.I, pd.J, pd.K}
+        End Select
         Return True
     End Function
 
@@ -435,24 +469,31 @@ Public Class FeatCmd
         Return PutData(pd, type, dataSet, coordSys, alignId, plane)
     End Function
 
-    ' False, and pd unchanged, when nothing was put for this type and set.
+    ' False, and pd unchanged, when nothing was put for this type and set; a point read sets X, Y, Z, a vector read I, J, K.
     Public Function GetData(ByRef pd As PointData, type As FDATA_TYPES, dataSet As FDATA_DATASET, Optional coordSys As FDATA_COORDSYS = 0, Optional alignId As String = "", Optional plane As ENUM_PLANE_TYPE = 0) As Boolean
+        Dim k As Integer = Kind(type)
         Dim v As Double() = Nothing
-        If Not Data.TryGetValue(CInt(type) & "/" & CInt(dataSet), v) Then Return False
+        If k >= 0 Then
+            Dim f As ENUM_FIELD_TYPES() = If(dataSet = FDATA_DATASET.FDATA_MEAS AndAlso IsSet(Measured(k)), Measured(k), Nominal(k))
+            If Not IsSet(f) Then Return False
+            v = f.Select(Function(x) Val(Owner.GetText(x))).ToArray()
+        ElseIf Not Data.TryGetValue(CInt(type) & "/" & CInt(dataSet), v) Then
+            Return False
+        End If
         If pd Is Nothing Then pd = New PointDataClass()
-        pd.XYZ(v(0), v(1), v(2))
-        pd.IJK(v(3), v(4), v(5))
+        If k <> 1 Then pd.XYZ(v(0), v(1), v(2))
+        If k = 1 Then pd.IJK(v(0), v(1), v(2))
+        If k < 0 Then pd.IJK(v(3), v(4), v(5))
         Return True
     End Function
 
-    ' One nominal, as in the host: the point (FPTYP_POINT) is the DATA_XYZ data, the normal vector (FVTYP_NORMAL) the DATA_IJK data; other kinds are kept apart.
     Public Function PutVector(type As FVECTOR_TYPES, dataSet As FDATA_DATASET, i As Double, j As Double, k As Double) As Boolean
-        Data(If(type = FVECTOR_TYPES.FVTYP_NORMAL, CStr(CInt(FDATA_TYPES.DATA_IJK)), "V" & CInt(type)) & "/" & CInt(dataSet)) = {0, 0, 0, i, j, k}
+        If type = FVECTOR_TYPES.FVTYP_NORMAL Then Write(1, dataSet, i, j, k) Else Data("V" & CInt(type) & "/" & CInt(dataSet)) = {0, 0, 0, i, j, k}
         Return True
     End Function
 
     Public Function PutPoint(type As FPOINT_TYPES, dataSet As FDATA_DATASET, x As Double, y As Double, z As Double) As Boolean
-        Data(If(type = FPOINT_TYPES.FPTYP_POINT, CStr(CInt(FDATA_TYPES.DATA_XYZ)), "P" & CInt(type)) & "/" & CInt(dataSet)) = {x, y, z, 0, 0, 0}
+        If type = FPOINT_TYPES.FPTYP_POINT Then Write(0, dataSet, x, y, z) Else Data("P" & CInt(type) & "/" & CInt(dataSet)) = {x, y, z, 0, 0, 0}
         Return True
     End Function
 

@@ -711,6 +711,7 @@ Public Module Schreibe_DMISLikeToPP
             Dim pd As PointData = Nothing
             src.FeatureCommand.GetData(pd, FDATA_TYPES.FDATA_CENTROID, FDATA_DATASET.FDATA_THEO)
             If pd IsNot Nothing Then c.FeatureCommand.PutData(pd, FDATA_TYPES.FDATA_CENTROID, FDATA_DATASET.FDATA_THEO, FDATA_COORDSYS.FDATA_PART)
+            pd = Nothing
             src.FeatureCommand.GetData(pd, FDATA_TYPES.FDATA_VECTOR, FDATA_DATASET.FDATA_THEO)
             If pd IsNot Nothing Then c.FeatureCommand.PutData(pd, FDATA_TYPES.FDATA_VECTOR, FDATA_DATASET.FDATA_THEO, FDATA_COORDSYS.FDATA_PART)
         End If
