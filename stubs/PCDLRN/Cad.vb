@@ -61,9 +61,9 @@ Public Class DmisMatrix
         Dim w() As Double = Cross(v, u)
         Dim axes() As PointData = {P(u(0), u(1), u(2)), P(w(0), w(1), w(2)), P(v(0), v(1), v(2))}
         Dim a As Integer = Select1(plane)
-        PrimaryAxis = axes((3 - a) Mod 3)
-        SecondaryAxis = axes((4 - a) Mod 3)
-        TertiaryAxis = axes((5 - a) Mod 3)
+        PrimaryAxis = axes((5 - a) Mod 3)
+        SecondaryAxis = axes((3 - a) Mod 3)
+        TertiaryAxis = axes((4 - a) Mod 3)
         Offset = P(point.X, point.Y, point.Z)
     End Sub
 
