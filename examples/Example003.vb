@@ -30,6 +30,12 @@ Module Example003
             feature.PutText(f.Item2, f.Item1, 0)
         Next
         pp.Commands.InsertionPointAfter(feature)
+        ' The CAD model: a block 40 x 40 x 10 whose top face (z = 0) holds the feature, as 12 triangles with outward normals.
+        Dim c = {(0, 0, -10), (40, 0, -10), (40, 40, -10), (0, 40, -10), (0, 0, 0), (40, 0, 0), (40, 40, 0), (0, 40, 0)}
+        For Each tri In {(0, 2, 1), (0, 3, 2), (4, 5, 6), (4, 6, 7), (0, 1, 5), (0, 5, 4), (1, 2, 6), (1, 6, 5), (2, 3, 7), (2, 7, 6), (3, 0, 4), (3, 4, 7)}
+            Dim a = c(tri.Item1), b = c(tri.Item2), d = c(tri.Item3)
+            pp.CadModel.AddTriangle(a.Item1, a.Item2, a.Item3, b.Item1, b.Item2, b.Item3, d.Item1, d.Item2, d.Item3)
+        Next
 
         Dim settings As New CadAccessSettingsViewModel(5, 10.0, 1.0, False)
         Dim vm As New CadAccessViewModel(settings, pp)

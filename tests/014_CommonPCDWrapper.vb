@@ -61,6 +61,17 @@ Public Class CommonPCDWrapperTests
         Assert.Equal(3, Cmds.Count)
     End Sub
 
+    ''' <summary>A section of the CAD model gives its points, each with the handle of the face it lies on.</summary>
+    <Fact>
+    Public Sub SectionPoints_CarryTheirFace()
+        Dim Cad As CadModel = NewProgram().CadModel
+        Cad.AddTriangle(0, 0, 0, 10, 0, 0, 0, 10, 0)
+        Cad.AddTriangle(10, 0, 0, 10, 10, 0, 0, 10, 0)
+        Dim Line As New ClsWrapperCADPolyLineOnSurface(Cad.CADSlice(0, 5, 0, 0, 1, 0, 0.1).Item(1), 1)
+        Assert.Equal({0.0, 5.0, 10.0}, Line.WCadPoints.Select(Function(P) P.X).OrderBy(Function(X) X))
+        Assert.Equal({1, 2}, Line.WCadPoints.Select(Function(P) P.CadSequence).Distinct().OrderBy(Function(F) F))
+    End Sub
+
     ''' <summary>The prehit in force is the last MODAL_PREHITDIST before the command, 0 without one.</summary>
     <Fact>
     Public Sub GetCurrentPrehit_TakesLastPrehitBeforeTheCommand()

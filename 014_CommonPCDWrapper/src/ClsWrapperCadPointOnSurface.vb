@@ -77,6 +77,7 @@ Public Class ClsWrapperCadPointOnSurface
         Me.Parent = Parent
         Me.ID = ID
         CadPolyLineIndex = Parent.Index
+        CADHandle = CadPoint.CadHandle
         VP = New ClsWrapperVectorPoint(New Point(CadPoint.X, CadPoint.Y, CadPoint.Z), New Vektor3(CadPoint.I, CadPoint.J, CadPoint.K), ID)
     End Sub
 
