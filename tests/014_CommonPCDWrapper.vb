@@ -28,6 +28,19 @@ Public Class CommonPCDWrapperTests
         Assert.Null(New ClsPPWrapper(PP).WrappedCommandsPCD.ItemInPP("C9"))
     End Sub
 
+    ''' <summary>A basic scan is known by its type; its hits are the BASICHIT commands after it, at most NumHits, read from their feature data.</summary>
+    <Fact>
+    Public Sub BasicScan_ReadsTheHitsThatFollowIt()
+        Dim PP = NewProgram(OBTYPE.BASICSCAN, OBTYPE.BASICHIT, OBTYPE.BASICHIT, OBTYPE.BASICHIT)
+        PP.Commands.Item(1).FeatureCommand.NumHits = 2
+        For n As Integer = 2 To 4
+            PP.Commands.Item(n).FeatureCommand.PutPoint(FPOINT_TYPES.FPTYP_POINT, FDATA_DATASET.FDATA_THEO, n, 0, 0)
+        Next
+        Dim W = New ClsPPWrapper(PP).WrappedCommands.Item(0)
+        Assert.True(W.IsBasicScan AndAlso W.IsScan)
+        Assert.Equal({2.0, 3.0}, New ClsBasicScanWrapper(W.Uid).GetAllHits(FDATA_DATASET.PRPRLTV_DATA, FDATA_COORDSYS.CARTESIAN_RAWD, "").Select(Function(H) H.X))
+    End Sub
+
     ''' <summary>Read areas cover 1..Count once, in order, one per thread even when there are fewer commands than threads.</summary>
     <Fact>
     Public Sub CreateReadAreas_SplitsEvenlyAndAlwaysGivesOnePerThread()

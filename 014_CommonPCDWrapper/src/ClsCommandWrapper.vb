@@ -172,7 +172,7 @@ Public Class ClsCommandWrapper
 
     ' The kinds the command object has no flag for, from the command's type.
     Private Shared ReadOnly Kinds As New Dictionary(Of OBTYPE, String) From {
-        {OBTYPE.BASICHIT, "Hit"}, {OBTYPE.CO_TRACEFIELD, "TraceField"}, {OBTYPE.PROBE_IDENTIFICATION, "LoadProbe"},
+        {OBTYPE.BASICHIT, "Hit"}, {OBTYPE.BASICSCAN, "BasicScan"}, {OBTYPE.CO_TRACEFIELD, "TraceField"}, {OBTYPE.PROBE_IDENTIFICATION, "LoadProbe"},
         {OBTYPE.DIMFORMAT, "DimFormat"}, {OBTYPE.cmd_ALIGNMENT_CALIBRATE, "Calibration"}, {OBTYPE.cmd_ALIGNMENT_STORE_CALIBRATE, "Calibration"},
         {OBTYPE.cmd_CALIBRATE_END_FOR_ANGLE_CONTROL, "Calibration"}, {OBTYPE.cmd_CALIBRATE_END_SYSTEM, "Calibration"}}
 

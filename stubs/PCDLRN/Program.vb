@@ -134,9 +134,13 @@ Public Class Commands
         End Get
     End Property
 
-    Public Function Add(type As OBTYPE, Optional autoPosition As Boolean = True) As Command
+    Friend Function NewRec(type As OBTYPE) As Rec
         LastUid += 1
-        Dim r As New Rec With {.T = type, .Hi = Hi, .Lo = LastUid, .Arm = CInt(Parent.CurrentArm)}
+        Return New Rec With {.T = type, .Hi = Hi, .Lo = LastUid, .Arm = CInt(Parent.CurrentArm)}
+    End Function
+
+    Public Function Add(type As OBTYPE, Optional autoPosition As Boolean = True) As Command
+        Dim r As Rec = NewRec(type)
         L.Insert(If(Ip Is Nothing, L.Count, L.IndexOf(Ip) + 1), r)
         Ip = r
         ' A new tip command starts with the tip in force before it.
@@ -208,4 +212,11 @@ Public Class ToolkitInternalCommands
             Return L(index - 1)
         End Get
     End Property
+
+    ' A command the host adds inside the toolkit command; it is not in the program's command list.
+    Public Function Add(type As OBTYPE) As Command
+        Dim c As New Command(Parent.Parent, Parent.Parent.NewRec(type))
+        L.Add(c)
+        Return c
+    End Function
 End Class
