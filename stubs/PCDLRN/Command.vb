@@ -28,7 +28,7 @@ Friend Class Rec
             Select Case T
                 Case OBTYPE.START_ALIGN, OBTYPE.END_ALIGN, OBTYPE.LEVEL_ALIGN, OBTYPE.ROTATE_ALIGN, OBTYPE.ROTATE_OFFSET_ALIGN,
                      OBTYPE.TRANS_ALIGN, OBTYPE.TRANS_OFFSET_ALIGN, OBTYPE.RECALL_ALIGN, OBTYPE.ALIGNMENT_CMD, OBTYPE.ALIGNMENT_LOC_ROT,
-                     OBTYPE.ALIGNRECALL_ROTATE, OBTYPE.AlignSave
+                     OBTYPE.ALIGNRECALL_ROTATE, OBTYPE.AlignSave, OBTYPE.ALIGNEND, OBTYPE.AlignTransAlign, OBTYPE.AlignTransoffAlign
                     Return "A"
                 Case OBTYPE.DIMFORMAT, OBTYPE.DIMENSION_2D_DISTANCE, OBTYPE.DIMENSION_3D_DISTANCE, OBTYPE.DIMENSION_START_LOCATION,
                      OBTYPE.DIMENSION_END_LOCATION, OBTYPE.DIMENSION_X_LOCATION, OBTYPE.DIMENSION_Y_LOCATION, OBTYPE.DIMENSION_Z_LOCATION,
@@ -609,8 +609,10 @@ Public Class ActiveTipCmd
     Public Property TipID As String = ""
     Friend Shank As Double()
 
+    ' The host picks the tip whose shank runs along the vector; the stand-in names that tip by the vector.
     Public Sub SetShankVector(i As Double, j As Double, k As Double)
         Shank = {i, j, k}
+        TipID = String.Format(Globalization.CultureInfo.InvariantCulture, "SHANK {0:0.####} {1:0.####} {2:0.####}", Math.Round(i, 4) + 0.0, Math.Round(j, 4) + 0.0, Math.Round(k, 4) + 0.0)
     End Sub
 End Class
 

@@ -392,8 +392,9 @@ Public Enum FVECTOR_TYPES
 End Enum
 Public Enum OBTYPE
     ' Numbers the writers add by literal: Add(60) is a tip command, 104 the hits of the measured plane 207, 192 the manual read point.
+    ' END_ALIGN, TRANS_ALIGN and TRANS_OFFSET_ALIGN share their value with no other name, so ToString gives the names the code compares.
     ACTIVE_TIP = 60
-    ALIGNEND = 1055
+    ALIGNEND = 1269
     ALIGNMENT_CMD = 1002
     ALIGNMENT_LOC_ROT = 1003
     ALIGNMENT_ROTATE = 1119
@@ -404,8 +405,8 @@ Public Enum OBTYPE
     AlignRotate = 1119
     AlignSave = 1006
     AlignStart = 1121
-    AlignTransAlign = 1124
-    AlignTransoffAlign = 1125
+    AlignTransAlign = 1270
+    AlignTransoffAlign = 1271
     Auto_Adjust_Cone = 1007
     Aux_Pt_OBTYPE = 1008
     BASICHIT = 104

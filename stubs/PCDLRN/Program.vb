@@ -123,7 +123,7 @@ Public Class Commands
 
     ' By ID (a String) or by 1-based position; Nothing when absent. Item is also called as a statement, so it is a method and At the default.
     Public Function Item(index As Object) As Command
-        If TypeOf index Is String Then Return H(L.FindLast(Function(r) String.Equals(r.Id, CStr(index), StringComparison.OrdinalIgnoreCase)))
+        If TypeOf index Is String Then Return If(CStr(index) = "", Nothing, H(L.FindLast(Function(r) String.Equals(r.Id, CStr(index), StringComparison.OrdinalIgnoreCase))))
         Dim i As Integer = CInt(index)
         Return If(i >= 1 AndAlso i <= L.Count, H(L(i - 1)), Nothing)
     End Function
@@ -143,8 +143,13 @@ Public Class Commands
         Dim r As Rec = NewRec(type)
         L.Insert(If(Ip Is Nothing, L.Count, L.IndexOf(Ip) + 1), r)
         Ip = r
-        ' A new tip command starts with the tip in force before it.
-        If type = OBTYPE.ACTIVE_TIP Then r.Tip = New ActiveTipCmd With {.TipID = If(L.Take(L.IndexOf(r)).LastOrDefault(Function(p) p.Tip IsNot Nothing)?.Tip.TipID, "")}
+        ' A new tip command starts with the tip in force before it: its ID and its diameter (THEO_DIA_FIELD, which the host puts).
+        If type = OBTYPE.ACTIVE_TIP Then
+            Dim before As Rec = L.Take(L.IndexOf(r)).LastOrDefault(Function(p) p.T = OBTYPE.ACTIVE_TIP)
+            r.Tip = New ActiveTipCmd With {.TipID = If(before?.Tip?.TipID, "")}
+            Dim d As String = Nothing
+            If before IsNot Nothing AndAlso before.F.TryGetValue(Rec.Key(ENUM_FIELD_TYPES.THEO_DIA_FIELD, 0), d) Then r.F(Rec.Key(ENUM_FIELD_TYPES.THEO_DIA_FIELD, 0)) = d
+        End If
         Return H(r)
     End Function
 
