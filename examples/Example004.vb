@@ -6,8 +6,9 @@ Imports PCDLRN
 
 ''' <summary>
 ''' 004: connects to the measuring program, opens a part program with a few commands of different
-''' kinds, builds the command tree from it, prints each node and shows the tree in a window
-''' ("nowindow" as argument only prints).
+''' kinds (a basic scan with its hits, a toolkit command with inner commands), builds the command
+''' tree from it, prints each node as the tree shows it and shows the tree in a window ("nowindow"
+''' as argument only prints).
 ''' </summary>
 Module Example004
 
@@ -27,24 +28,39 @@ Module Example004
         pp.Commands.Add(OBTYPE.MODAL_PREHITDIST)
         pp.Commands.Add(OBTYPE.MOVEPT)
         pp.Commands.Add(OBTYPE.COMMENT).ID = "C1"
+        ' A basic scan's hits are the BASICHIT commands after it.
+        Dim scan As Command = pp.Commands.Add(OBTYPE.BASICSCAN)
+        scan.ID = "SCN1"
+        scan.FeatureCommand.NumHits = 2
+        For n As Integer = 1 To 2
+            Dim hit As FeatCmd = pp.Commands.Add(OBTYPE.BASICHIT).FeatureCommand
+            hit.PutPoint(FPOINT_TYPES.FPTYP_POINT, FDATA_DATASET.FDATA_THEO, 10 * n, 0, 0)
+            hit.PutVector(FVECTOR_TYPES.FVTYP_NORMAL, FDATA_DATASET.FDATA_THEO, 0, 0, 1)
+        Next
         Dim toolkit As Command = pp.Commands.Add(OBTYPE.TOOLKITCOMMAND)
         toolkit.PutToolkitData("VWCA", "VWMP")
         toolkit.PutToolkitData("CA1", "ID")
         toolkit.PutToolkitData("100;50;0;0;0;1", "Feature")
+        toolkit.ToolkitInternalCommands.Add(OBTYPE.CIRCLE).ID = "CA1_CIR"
+        toolkit.ToolkitInternalCommands.Add(OBTYPE.MOVEPT)
         pp.Commands.Add(OBTYPE.TOOLKITCOMMAND).PutToolkitData("VWBA", "VWMP")
 
         Dim tree As New ViewModel_PCDCommands(New ClsPPWrapper(pp), Nothing, CancellationToken.None)
         Print(tree, "")
 
         If args.Contains("nowindow") Then Return
-        app.Run(New Window With {.Title = "UcPCDCommands", .Width = 400, .Height = 300,
+        app.Run(New Window With {.Title = "UcPCDCommands", .Width = 800, .Height = 500,
                                  .Content = New UcPCDCommands With {.DataContext = tree}})
     End Sub
 
     Private Sub Print(node As ViewModel_TreeView_Base, indent As String)
-        If node.HasDummyChild Then Return ' not loaded yet: only the lazy-loading placeholder
-        For Each child In node.Children
-            Console.WriteLine("{0}{1} {2}", indent, child.GetType().Name, TryCast(child, ViewModel_PCDCommand_Base)?.ID)
+        node.IsExpanded = True ' loads a lazy node's children, as expanding it in the tree does
+        For Each child As Object In node.Children
+            ' What the tree shows: a hit's text, the inner-command count, else the ID the binding
+            ' finds, late bound like the binding (a VW node's own ID, not the command's).
+            Dim shown As Object = If(TypeOf child Is ViewModel_ScanHit, child.DisplayText,
+                                     If(TypeOf child Is ViewModel_PCDToolkitInternalCommands, "Internal commands: " & child.Count, child.ID))
+            Console.WriteLine("{0}{1} {2}", indent, child.GetType().Name, shown)
             Print(child, indent & "  ")
         Next
     End Sub
