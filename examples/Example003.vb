@@ -8,8 +8,9 @@ Imports Common.PCDWrapper
 ''' 003: does the host's part for the CAD access library (the WPF application with the resources
 ''' AppPcd, AppLocalize, AppStatusBar and AppCursor, and the settings view model), then creates the
 ''' view model over a part program of the measuring program stand-in, reads a feature, slices the
-''' CAD model at it, writes the points into the part program, prints what was written and exports
-''' the points to STL and DXF. Last it creates the plunged-hole view model and reads the feature.
+''' CAD model (a block of triangles) at it, writes the points into the part program, prints what was
+''' written and exports the points to STL and DXF. Then the plunged-hole view model reads the feature
+''' from the current command, and last a read with a non-feature command current shows its message.
 ''' </summary>
 Module Example003
 
@@ -21,8 +22,9 @@ Module Example003
         host.Resources("AppLocalize") = New LocalizeCSV()
         host.Resources("AppStatusBar") = New Common.Presentation.StatusBarViewModel.ClsStatusBarPresenter()
         host.Resources("AppCursor") = System.Windows.Input.Cursors.Arrow
+        host.MainWindow = New Window() ' the view model and the cursor handler set its cursor
 
-        ' The feature to work on: a vector point at (10, 20, 0) pointing up.
+        ' The feature to work on: a vector point at (10, 20, 0) pointing up; its nominal is kept in the eFeatK_Nom* fields.
         Dim feature As PCDLRN.Command = pp.Commands.Add(PCDLRN.OBTYPE.eMeasPointVectorCmd, True)
         feature.ID = "PNT1"
         For Each f In {(PCDLRN.ENUM_FIELD_TYPES.eFeatK_NomPosX, "10"), (PCDLRN.ENUM_FIELD_TYPES.eFeatK_NomPosY, "20"), (PCDLRN.ENUM_FIELD_TYPES.eFeatK_NomPosz, "0"),
@@ -42,12 +44,13 @@ Module Example003
         vm.Command_ReadFeature.Execute(Nothing)
         Console.WriteLine($"Feature read: {vm.PCDFeatureView.Name} at ({vm.PCDFeatureView.X}, {vm.PCDFeatureView.Y}, {vm.PCDFeatureView.Z})")
 
-        vm.CurrentView = New OperationCADSliceView(settings)
-        vm.Command_CADSlice.Execute(Nothing)
+        vm.SelectedCadOperation = Common.CADAccessLibrary.Enumerations.ENUM_CAD_OPERATION.CADSlice
+        vm.Command_ProcessSelectedCADOperation.Execute(Nothing)
         Dim before As Integer = pp.Commands.Count
         vm.Command_WriteCadPolyLinesOnSurface.Execute(Nothing)
         For n As Integer = before + 1 To pp.Commands.Count
-            Console.WriteLine($"Written: {pp.Commands.Item(n).ID}")
+            Dim cmd As PCDLRN.Command = pp.Commands.Item(n)
+            Console.WriteLine($"Written: {cmd.ID}" & If(cmd.IsFeature, $" at ({cmd.GetText(PCDLRN.ENUM_FIELD_TYPES.eFeatK_NomPosX)}, {cmd.GetText(PCDLRN.ENUM_FIELD_TYPES.eFeatK_NomPosY)}, {cmd.GetText(PCDLRN.ENUM_FIELD_TYPES.eFeatK_NomPosz)})", ""))
         Next
 
         Dim points As New List(Of ClsWrapperCadPointOnSurface)
@@ -55,16 +58,25 @@ Module Example003
             points.AddRange(polyLine.WCadPoints)
         Next
         Console.WriteLine($"{points.Count} CAD points")
+        Dim exportStart As DateTime = DateTime.UtcNow
         vm.Command_WriteSelectedCadPointsToSTL.Execute(points)
         vm.Command_WriteSelectedCadPointsToDXF.Execute(points)
-        Dim documents As String = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
-        For Each file In Directory.GetFiles(documents, "SelectedPoints_*.stl").Concat(Directory.GetFiles(documents, "*_AutoCad2013.dxf"))
+        For Each file In Directory.GetFiles(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)).Where(Function(f) IO.File.GetLastWriteTimeUtc(f) >= exportStart)
             Console.WriteLine($"Exported: {file}")
         Next
 
+        ' The plunged-hole view model reads the current command: the insertion point goes behind the feature.
+        pp.Commands.InsertionPointAfter(feature)
         Dim plungedHole As New CadAccessPlungedHoleViewModel(settings, New Common.ProcessINSFile.ProcessINSFile.ClsCSVFeature(), pp)
         plungedHole.Command_ReadFeature.Execute(Nothing)
-        Console.WriteLine($"Plunged hole feature read: {plungedHole.PCDFeatureView?.Name}")
+        Dim read As PCDFeatureView = plungedHole.PCDFeatureView
+        Console.WriteLine($"Plunged hole feature read: {read.Name} at ({read.X}, {read.Y}, {read.Z}), vector ({read.I}, {read.J}, {read.K})")
+
+        ' A mistake the library checks for: reading with the written group's start current, which is no feature.
+        pp.Commands.InsertionPointAfter(pp.Commands.Item("PNT1_CadPolyLinesOnSurface"))
+        Console.WriteLine("Reading with the group PNT1_CadPolyLinesOnSurface current: the library shows why in a message box")
+        vm.Command_ReadFeature.Execute(Nothing)
+        Console.WriteLine($"The feature read stays {vm.PCDFeatureView.Name}")
     End Sub
 
 End Module
