@@ -50,7 +50,7 @@ Module Example003
         vm.Command_WriteCadPolyLinesOnSurface.Execute(Nothing)
         For n As Integer = before + 1 To pp.Commands.Count
             Dim cmd As PCDLRN.Command = pp.Commands.Item(n)
-            Console.WriteLine($"Written: {cmd.ID}" & If(cmd.IsFeature, $" at ({cmd.GetText(PCDLRN.ENUM_FIELD_TYPES.eFeatK_NomPosX)}, {cmd.GetText(PCDLRN.ENUM_FIELD_TYPES.eFeatK_NomPosY)}, {cmd.GetText(PCDLRN.ENUM_FIELD_TYPES.eFeatK_NomPosz)})", ""))
+            Console.WriteLine($"Written: {cmd.Type} {cmd.ID}" & If(cmd.IsFeature, $" at ({cmd.GetText(PCDLRN.ENUM_FIELD_TYPES.eFeatK_NomPosX)}, {cmd.GetText(PCDLRN.ENUM_FIELD_TYPES.eFeatK_NomPosY)}, {cmd.GetText(PCDLRN.ENUM_FIELD_TYPES.eFeatK_NomPosz)})", ""))
         Next
 
         Dim points As New List(Of ClsWrapperCadPointOnSurface)
