@@ -42,6 +42,11 @@ Public Class ConvertToBFC006Tests
         Assert.Equal("4", hole.MST.ParamPairs.Single(Function(p) p.ParamName = "VWG_NUM_PROBING_PTS").ParamValue)
         Assert.Equal({"Clip hole, measured from the outside"}, hole.TXT.Items)
         Assert.Null(all.FindCSVFeatureByName("SLOT_3").SectionCutPlane)
+        Assert.StartsWith("FEAT;HOLE_7;CIR;CA;", hole.CSVInputLine)
+        ' Labels asked for in the settings give the write mode that writes them.
+        Assert.Equal(ClsWriteMode.ENUM_WRITTEN_AS.KeyNotSet, New ClsWriteMode(hole, Nothing).IsWrittenAS)
+        hole.CSVSettings.IsWriteLabels = True
+        Assert.Equal(ClsWriteMode.ENUM_WRITTEN_AS.WriteCommentAndLabelCmdDblPt, New ClsWriteMode(hole, Nothing).IsWrittenAS)
 
         ' The flip flag reverses the normal to use and keeps the one read.
         Dim point = all.FindCSVFeatureByName("PT_1")
@@ -50,6 +55,7 @@ Public Class ConvertToBFC006Tests
 
         Dim edge = DirectCast(all.AllCSVFeaturesAndOperationsInExecutionOrder.Last(), CSV_OPR)
         Assert.Equal("VWG_EDGE", edge.OperationType)
+        Assert.Equal("OPR;EDGE_1;VWG_EDGE;EDGE_1_PT1;EDGE_1_CUT", edge.CSVInputLine)
         Assert.Same(all.FindCSVFeatureByName("EDGE_1_PT1"), edge.CSVFeature)
         Assert.Equal({"EDGE_1_PT1", "EDGE_1_CUT"}, edge.FeatureInExecutionOrder.Select(Function(f) f.CSVFeatureName))
     End Sub

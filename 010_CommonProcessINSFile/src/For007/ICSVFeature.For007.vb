@@ -37,7 +37,7 @@ Partial Public Module ProcessINSFile
         End Function
     End Class
 
-    ''' <summary>How a feature is written at a command: the mode set for it, and whether the command is a VW toolkit (ESF) command.</summary>
+    ''' <summary>How a feature is written at a command: comment and labels when the feature's settings ask for labels, and whether the command is a VW toolkit (ESF) command.</summary>
     Public Class ClsWriteMode
         Public Enum ENUM_WRITTEN_AS
             KeyNotSet
@@ -54,7 +54,7 @@ Partial Public Module ProcessINSFile
         Public ReadOnly Property IsESF As Boolean
 
         Public Sub New(ByVal Feature As ClsCSVFeature, ByVal cmd As PCDLRN.Command)
-            If Feature IsNot Nothing AndAlso Feature.IsWrittenAs IsNot Nothing Then IsWrittenAS = Feature.IsWrittenAs.IsWrittenAS
+            If Feature?.CSVSettings IsNot Nothing AndAlso Feature.CSVSettings.IsWriteLabels Then IsWrittenAS = ENUM_WRITTEN_AS.WriteCommentAndLabelCmdDblPt
             IsESF = cmd IsNot Nothing AndAlso ToolkitReader.Text(cmd, "VWMP").StartsWith("VW")
         End Sub
     End Class

@@ -59,7 +59,7 @@ Partial Public Module ProcessINSFile
                             .I2 = Field(13), .J2 = Field(14), .K2 = Field(15),
                             .Var1 = Field(16), .Var2 = Field(17), .Thick = Field(18), .Attr1 = Field(19),
                             .RoleName = Field(20), .Orient = Field(21), .IsMarkedForFlipVector = Field(22) = "1",
-                            .ParentCSV_SET = currentSet, .Parent = CSVFeatures, .CSVSettings = _CSVSettings}
+                            .ParentCSV_SET = currentSet, .Parent = CSVFeatures, .CSVSettings = _CSVSettings, .CSVInputLine = line}
                         aFeature.I = Flip(aFeature.IUnflipped, aFeature.IsMarkedForFlipVector)
                         aFeature.J = Flip(aFeature.JUnflipped, aFeature.IsMarkedForFlipVector)
                         aFeature.K = Flip(aFeature.KUnflipped, aFeature.IsMarkedForFlipVector)
@@ -78,7 +78,7 @@ Partial Public Module ProcessINSFile
                         Feature(1).MST.ParamPairs.Add(New oParamPair(Field(2), Field(3)))
 
                     Case "OPR"
-                        Dim aOPR As New CSV_OPR With {.ID = Field(1), .Name = Field(1), .OperationType = Field(2), .CSVFullFileName = sFileName}
+                        Dim aOPR As New CSV_OPR With {.ID = Field(1), .Name = Field(1), .OperationType = Field(2), .CSVFullFileName = sFileName, .CSVInputLine = line}
                         For index = 3 To f.Length - 1
                             aOPR.FeatureInExecutionOrder.Add(Feature(index))
                             aOPR.Features.Add(Field(index))
