@@ -16,7 +16,6 @@ Namespace NS_WritePCDCommandsFromCSVFeature
 Public Class ClsWritePCDCommandsFromCSVFeature
 
     Public ReadOnly Property CSVFeature As ClsCSVFeature
-    Public ReadOnly Property AsyncWorker As BackgroundWorker
     Public ReadOnly Property SchreibeMove As oMove
     Public ReadOnly Property SchreibeProjection As oProjektion
     Public ReadOnly Property SchreibePlane As clsWritePlane
@@ -33,7 +32,6 @@ Public Class ClsWritePCDCommandsFromCSVFeature
 
     Public Sub New(curCSVFeature As ClsCSVFeature, curAsyncWorker As BackgroundWorker)
         CSVFeature = curCSVFeature
-        AsyncWorker = curAsyncWorker
         SchreibeMove = New oMove(curCSVFeature)
         SchreibeProjection = New oProjektion(curCSVFeature)
         SchreibePlane = New clsWritePlane(curCSVFeature)
@@ -49,10 +47,27 @@ Public Class ClsWritePCDCommandsFromCSVFeature
         SchreibeHexagon = New ClsSchreibeHexagon(curCSVFeature)
     End Sub
 
+    ''' <summary>
+    ''' The auto feature the feature's PCD type names (a vector point for a point) at its nominal. As
+    ''' ClsWriteFeaturesToPP.9 fills CSV auto features, the diameter or slot length (Var1) goes to the
+    ''' length, the slot width (Var2) to the station and the slot's main axis (I1 J1 K1) to the second normal.
+    ''' </summary>
     Public Function Schreibe_AutoFeature(ByRef cmd As Command) As Command
         Dim p As Point = CSVFeature.Point
         Dim v As Vektor3 = CSVFeature.Vector
-        Return Schreibe_AutoVectorFeature(CSVFeature, cmd, p.X, p.Y, p.Z, v.I, v.J, v.K, String.Empty, CSVFeature.CSVFeatureName)
+        Dim obType As OBTYPE
+        Select Case CSVFeature.PCDType
+            Case "CIRCLE" : obType = OBTYPE.object_circle
+            Case "SLOT" : obType = OBTYPE.object_longhole
+            Case "POLYGON" : obType = OBTYPE.object_polygonDCC
+            Case Else : Return Schreibe_AutoVectorFeature(CSVFeature, cmd, p.X, p.Y, p.Z, v.I, v.J, v.K, String.Empty, CSVFeature.CSVFeatureName)
+        End Select
+        Dim f As FeatCmd = ClsSharedSchreibeFeature.Schreibe_FeatureWithIPDefaults(CSVFeature, obType, cmd).FeatureCommand
+        f.PutData(New Point(Val(CSVFeature.Var1), 0, 0).ToPCDPointData, FDATA_LENGTH, FDAT_ALL, FCOORD_GLOBAL)
+        If Not String.IsNullOrEmpty(CSVFeature.Var2) Then f.PutData(New Point(Val(CSVFeature.Var2), 0, 0).ToPCDPointData, FDATA_STATION, FDAT_ALL, FCOORD_GLOBAL)
+        Dim o As Vektor3 = CSVFeature.OrientVector
+        If obType = OBTYPE.object_longhole Then f.PutVector(FVECTOR_NORMAL_VECTOR_SEC, FDAT_ALL, o.I, o.J, o.K)
+        Return cmd
     End Function
 
     Public Function Schreibe_FeatureLabel(ByRef cmd As Command) As Command
@@ -80,9 +95,9 @@ Public Class ClsWritePCDCommandsFromCSVFeature
         Return Done(cmd)
     End Function
 
-    ''' <summary>Location dimension (start, X/Y/Z, end) of the feature; cmd ends on the end command.</summary>
+    ''' <summary>Location dimension of the feature from its tolerances (the quality criterion); cmd ends on the end command.</summary>
     Public Function Schreibe_Dimension(ByRef cmd As Command) As Command
-        Return LocationDimension(cmd, "DIM_" & CSVFeature.CSVFeatureName, {OBTYPE.DIMENSION_X_LOCATION, OBTYPE.DIMENSION_Y_LOCATION, OBTYPE.DIMENSION_Z_LOCATION}, ENUM_DIM_OUTPUTTYPE.DIM_BOTH)
+        Return Schreibe_ZugehörendesQualitätskriteriumFürCSVFeature(cmd, CSVFeature, Nothing, ENUM_DIM_OUTPUTTYPE.DIM_BOTH, Nothing)
     End Function
 
     Public Function Schreibe_DimensionIppDMS(ByRef cmd As Command) As Command

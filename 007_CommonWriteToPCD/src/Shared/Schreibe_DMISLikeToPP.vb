@@ -82,7 +82,7 @@ Public Module Schreibe_DMISLikeToPP
     End Function
 
     ''' <summary>Toggle 1 = Z, 2 = X, 3 = Y, as the alignment writers of this part set FIELD_TOGGLES17.</summary>
-    Private Function AxisToggle(axis As AXIS_TYPE) As Integer
+    Friend Function AxisToggle(axis As AXIS_TYPE) As Integer
         Select Case axis
             Case AXIS_TYPE.X_AXIS, AXIS_TYPE.XP_AXIS : Return 2
             Case AXIS_TYPE.Y_AXIS, AXIS_TYPE.YP_AXIS : Return 3
@@ -99,6 +99,11 @@ Public Module Schreibe_DMISLikeToPP
         If vec IsNot Nothing Then cmd.FeatureCommand.PutData(vec.ToPCDPointData, FDATA_TYPES.DATA_IJK, FDATA_DATASET.DS_NOMINAL, FDATA_COORDSYS.CS_USE_PARENT)
         Return cmd
     End Function
+
+    ''' <summary>The location axis of each tolerance type, as 006 and ClsWriteFeaturesToPP.6 read them: 10/11/12 X/Y/Z, 4 the diameter (a slot's width), 13 a slot's length, 2 the surface.</summary>
+    Private ReadOnly TolAxis As New Dictionary(Of String, OBTYPE) From {
+        {"10", OBTYPE.DIMENSION_X_LOCATION}, {"11", OBTYPE.DIMENSION_Y_LOCATION}, {"12", OBTYPE.DIMENSION_Z_LOCATION},
+        {"4", OBTYPE.DIMENSION_D_LOCATION}, {"13", OBTYPE.DIMENSION_L_LOCATION}, {"2", OBTYPE.DIMENSION_T_LOCATION}}
 
     Private Function HitIDs(hits As IEnumerable(Of ClsVWHit)) As List(Of String)
         Return hits.Select(Function(h) h.ID).ToList
@@ -118,7 +123,7 @@ Public Module Schreibe_DMISLikeToPP
     End Sub
 
     Public Function GetCurrentPrehit(cmd As Command) As Double
-        Return ModalDistance(cmd, OBTYPE.MODAL_PREHITDIST, m_Prehit)
+        Return New ClsCommandWrapper(cmd).GetCurrentPrehit
     End Function
 
     Public Function GetCurrentRetract(cmd As Command) As Double
@@ -199,7 +204,13 @@ Public Module Schreibe_DMISLikeToPP
         Return Schreibe_KommentarNoReport(cmd, {sLine}, arm)
     End Function
 
+    ''' <summary>The comment of a step of the VW norm; the step goes to the feature's step progress bar.</summary>
     Public Function Schreibe_KommentarNoReport(ByRef cmd As Command, sLines As String(), curCSVFeature As ClsCSVFeature, Schritt As ENUM_SCHRITT) As Command
+        Dim info As Common.BasisKlassen.ClsStatusBarInfo = curCSVFeature.StatusBarInfoTwo
+        If info IsNot Nothing Then
+            info.ProgressbarTwo.Value = Schritt
+            curCSVFeature.Progress?.Report(info)
+        End If
         Return Schreibe_KommentarNoReport(cmd, sLines, curCSVFeature.ArmAssignment)
     End Function
 
@@ -346,8 +357,8 @@ Public Module Schreibe_DMISLikeToPP
         Initialize_GlobalObjects(curCSVFeature, cmd)
         Dim sID As String = GetID.GetNextID(curCSVFeature, GetID.ENUM_GETNEXTID_TYPE.AUSRICHTUNG)
         AlignBlock(cmd, sID, curCSVFeature.ArmAssignment)
-        Dim c As Point = m_FeatureCenter
-        For Each t In {Tuple.Create(2, c.X), Tuple.Create(3, c.Y), Tuple.Create(1, c.Z)}
+        Dim c As Point = m_FeatureCenter.ToLocalCoordinates(cmd)
+        For Each t In {Tuple.Create(2, -c.X), Tuple.Create(3, -c.Y), Tuple.Create(1, -c.Z)}
             NewCmd(cmd, OBTYPE.TRANS_OFFSET_ALIGN, curCSVFeature.ArmAssignment)
             cmd.SetToggleString(t.Item1, ENUM_FIELD_TYPES.FIELD_TOGGLES17, 0)
             cmd.PutText(Inv(t.Item2), ENUM_FIELD_TYPES.FIELD_TEXT3, 0)
@@ -428,7 +439,6 @@ Public Module Schreibe_DMISLikeToPP
 
     ''' <summary>Offsets the origin along the level axis by the sheet thickness (bIsStart) or back to the top side.</summary>
     Public Function Schreibe_Ausrichtung_Offset_Thickness(ByRef cmd As Command, curCSVFeature As ClsCSVFeature, bIsStart As Boolean, bWithThickness As Boolean, bTwoWay As Boolean) As String
-        If Not bWithThickness Then Return String.Empty
         Dim arm As ENUM_ARMASSIGNMENT = curCSVFeature.ArmAssignment
         Dim dOffset As Double = Val(curCSVFeature.Thick)
         If bTwoWay Then dOffset /= 2
@@ -600,23 +610,27 @@ Public Module Schreibe_DMISLikeToPP
         Return curCSVFeature.Hitpattern.VWLochMessung.MP.VWEdgePoints.GetVWGEdgePointHitsListFlipDependent.ToList
     End Function
 
+    ''' <summary>The hit pattern of the feature; its prehit limit is the hole's radius (a slot's half width) less the probe radius at cmd.</summary>
     Public Function Berechne_AlleVWLochPunkteInCADReference(curCSVFeature As ClsCSVFeature, cmd As Command) As ClsVWLochMessung
         Initialize_GlobalObjects(curCSVFeature, cmd)
-        Return curCSVFeature.Berechne_AlleVWLochPunkteInCADReference(New ClsCommandWrapper(cmd, Nothing))
+        Dim m As ClsVWLochMessung = curCSVFeature.Berechne_AlleVWLochPunkteInCADReference(New ClsCommandWrapper(cmd, Nothing))
+        m.PrehitDistance = Val(If(curCSVFeature.PCDType = "SLOT", curCSVFeature.Var2, curCSVFeature.Var1)) / 2 - m_TheoProbeRad
+        m.PrehitDistanceFlipped = m.PrehitDistance
+        Return m
     End Function
 
     ''' <summary>Dark green hole: measures the hole hits at measuring depth and fits the feature from them.</summary>
-    Public Function Schreibe_FeatureMessungLochDunkelgruen_DMISLike(ByRef cmd As Command, curCSVFeature As ClsCSVFeature) As String
+    Public Function Schreibe_FeatureMessungLochDunkelgruen_DMISLike(ByRef cmd As Command, curCSVFeature As ClsCSVFeature, Optional sID As String = Nothing) As String
         Dim ids As New List(Of String)
         For Each h As ClsVWHit In curCSVFeature.Hitpattern.VWLochMessung.FeatHits
             ids.Add(ClsSharedSchreibeFeature.ContactVectorPoint(cmd, h.VP.ToLocalCoordinates(cmd), curCSVFeature.ArmAssignment, h.ID).ID)
         Next
-        Return Schreibe_ConstructedCircle_Festfit3D(cmd, curCSVFeature.CSVFeatureName, curCSVFeature, ids)
+        Return Schreibe_ConstructedCircle_Festfit3D(cmd, If(sID, curCSVFeature.CSVFeatureName), curCSVFeature, ids)
     End Function
 
     ''' <summary>Search run 2: CNC search for the hole centre, a circle from the feature hits, then an origin in it.</summary>
     Public Function Schreibe_Suchlauf2_CNCSucheLochmitte_DMISLike(ByRef cmd As Command, curCSVFeature As ClsCSVFeature) As String
-        Dim sCircle As String = Schreibe_FeatureMessungLochDunkelgruen_DMISLike(cmd, curCSVFeature)
+        Dim sCircle As String = Schreibe_FeatureMessungLochDunkelgruen_DMISLike(cmd, curCSVFeature, GetID.GetNextID(curCSVFeature, GetID.ENUM_GETNEXTID_TYPE.CIRCLE))
         Dim sID As String = GetID.GetNextID(curCSVFeature, GetID.ENUM_GETNEXTID_TYPE.AUSRICHTUNG)
         AlignBlock(cmd, sID, curCSVFeature.ArmAssignment)
         For Each t As Integer In {2, 3}
@@ -630,19 +644,25 @@ Public Module Schreibe_DMISLikeToPP
         Return sID
     End Function
 
-    ''' <summary>The quality criterion of the feature: a location dimension of the written feature.</summary>
-    Public Function Schreibe_ZugehörendesQualitätskriteriumFürCSVFeature(ByRef cmd As Command, curCSVFeature As ClsCSVFeature, VWFeature As ClsVWFeature, OutputType As ENUM_DIM_OUTPUTTYPE, sFeatureID As String) As Command
+    ''' <summary>
+    ''' The quality criterion of the feature: a location dimension of it (ID sDimensionID, else DIM_ and
+    ''' the feature name), one axis a tolerance with its bounds; X, Y and Z without bounds when it has none.
+    ''' </summary>
+    Public Function Schreibe_ZugehörendesQualitätskriteriumFürCSVFeature(ByRef cmd As Command, curCSVFeature As ClsCSVFeature, VWFeature As ClsVWFeature, OutputType As ENUM_DIM_OUTPUTTYPE, sDimensionID As String) As Command
         Try
-            If curCSVFeature.CSVSettings IsNot Nothing AndAlso Not curCSVFeature.CSVSettings.CreateDimensions Then Return cmd
-            If String.IsNullOrEmpty(sFeatureID) Then sFeatureID = curCSVFeature.CSVFeatureName
             NewCmd(cmd, OBTYPE.DIMENSION_START_LOCATION, curCSVFeature.ArmAssignment)
             If VWFeature IsNot Nothing Then VWFeature.ChangeManagerLocationDimensionCommand.DIMENSION_START_LOCATION = cmd
-            cmd.PutText("DIM_" & sFeatureID, ENUM_FIELD_TYPES.ID, 0)
-            cmd.PutText(sFeatureID, ENUM_FIELD_TYPES.REF_ID, 1)
+            cmd.PutText(If(String.IsNullOrEmpty(sDimensionID), "DIM_" & curCSVFeature.CSVFeatureName, sDimensionID), ENUM_FIELD_TYPES.ID, 0)
+            cmd.PutText(curCSVFeature.CSVFeatureName, ENUM_FIELD_TYPES.REF_ID, 1)
             cmd.SetToggleString(CInt(OutputType), ENUM_FIELD_TYPES.FIELD_TOGGLES6, 0)
             Done(cmd)
-            For Each ax As OBTYPE In {OBTYPE.DIMENSION_X_LOCATION, OBTYPE.DIMENSION_Y_LOCATION, OBTYPE.DIMENSION_Z_LOCATION}
-                Done(NewCmd(cmd, ax, curCSVFeature.ArmAssignment))
+            Dim tols As List(Of CSV_TOL) = If(curCSVFeature.TG?.TolItems, New CSV_TOLS).Where(Function(t) TolAxis.ContainsKey(t.Type)).ToList
+            If tols.Count = 0 Then tols.AddRange({"10", "11", "12"}.Select(Function(t) New CSV_TOL With {.Type = t}))
+            For Each tol As CSV_TOL In tols
+                NewCmd(cmd, TolAxis(tol.Type), curCSVFeature.ArmAssignment)
+                If Not String.IsNullOrEmpty(tol.Upper) Then cmd.PutText(tol.Upper.Replace(","c, "."c), ENUM_FIELD_TYPES.UPPER_TOLERANCE, 0)
+                If Not String.IsNullOrEmpty(tol.Lower) Then cmd.PutText(tol.Lower.Replace(","c, "."c), ENUM_FIELD_TYPES.LOWER_TOLERANCE, 0)
+                Done(cmd)
             Next
             Return Done(NewCmd(cmd, OBTYPE.DIMENSION_END_LOCATION, curCSVFeature.ArmAssignment))
         Catch ex As Exception

@@ -25,18 +25,22 @@ Public Module GetID
         {ENUM_GETNEXTID_TYPE.AUSRICHTUNG, "A_"}, {ENUM_GETNEXTID_TYPE.CIRCLE, "KR_"}, {ENUM_GETNEXTID_TYPE.LINE, "LN_"},
         {ENUM_GETNEXTID_TYPE.PLANE, "PL_"}, {ENUM_GETNEXTID_TYPE.POINT, "PT_"}, {ENUM_GETNEXTID_TYPE.SLOT, "LL_"}}
 
+    ''' <summary>The counter setting of each ID type (reset by IsResetTheFeatureCounters).</summary>
+    Private ReadOnly Counter As New Dictionary(Of ENUM_GETNEXTID_TYPE, String) From {
+        {ENUM_GETNEXTID_TYPE.AUSRICHTUNG, "CounterAlignment_L"}, {ENUM_GETNEXTID_TYPE.CIRCLE, "CounterConstCircle_L"}, {ENUM_GETNEXTID_TYPE.LINE, "CounterLine_L"},
+        {ENUM_GETNEXTID_TYPE.PLANE, "CounterPlane_L"}, {ENUM_GETNEXTID_TYPE.POINT, "CounterPoint_L"}, {ENUM_GETNEXTID_TYPE.SLOT, "CounterSlot_L"}}
+
     Private Function CmdsOf(curCSVFeature As ClsCSVFeature) As Commands
         Return If(m_Cmds, curCSVFeature.Cmds)
     End Function
 
-    ''' <summary>Prefix, feature ID and the first counter not yet used as an ID in the part program.</summary>
+    ''' <summary>Prefix, feature ID and the next count of the type's counter setting not yet used as an ID in the part program.</summary>
     Public Function GetNextID(curCSVFeature As ClsCSVFeature, IDType As ENUM_GETNEXTID_TYPE) As String
         Dim cmds As Commands = CmdsOf(curCSVFeature)
-        Dim n As Integer = 1
         Dim sID As String
         Do
-            sID = String.Format("{0}{1}_{2}", Prefix(IDType), curCSVFeature.ID, n)
-            n += 1
+            My.Settings(Counter(IDType)) = CInt(My.Settings(Counter(IDType))) + 1
+            sID = String.Format("{0}{1}_{2}", Prefix(IDType), curCSVFeature.ID, My.Settings(Counter(IDType)))
         Loop While cmds IsNot Nothing AndAlso cmds.Item(sID) IsNot Nothing
         Return sID
     End Function
@@ -119,24 +123,20 @@ End Module
 Public Module Module_AusrichtungTransOffset_VW_HIT
     Public Enum TRANS_OFFSET_MODE
         CIRCLE_MODE
-        HIT_MODE
     End Enum
 
-    ''' <summary>
-    ''' Moves the origin into the hit: CIRCLE_MODE translates the two axes across the hole
-    ''' direction, HIT_MODE only the axis along it.
-    ''' </summary>
+    ''' <summary>Moves the origin into the hit: CIRCLE_MODE translates the two axes across the hole direction.</summary>
     Public Function Schreibe_AusrichtungTransOffset_VW_HIT(ByRef cmd As Command, curCSVFeature As ClsCSVFeature, hit As ClsVWHit, mode As TRANS_OFFSET_MODE) As String
         Dim arm As ENUM_ARMASSIGNMENT = curCSVFeature.ArmAssignment
         Dim sID As String = GetNextID(curCSVFeature, ENUM_GETNEXTID_TYPE.AUSRICHTUNG)
-        Dim level As Integer = Schreibe_DMISLikeToPP_AxisToggle(hit.Vector)
+        Dim level As Integer = AxisToggle(hit.Vector.GetPCDLevelAxisForVW(False))
         Dim cur As Command = cmd.Parent.CurrentAlignment
         NewCmd(cmd, OBTYPE.START_ALIGN, arm)
         cmd.PutText(sID, ENUM_FIELD_TYPES.ID, 0)
         If cur IsNot Nothing Then cmd.PutText(cur.ID, ENUM_FIELD_TYPES.REF_ID, 1)
         Done(cmd)
         For Each t As Integer In {2, 3, 1}
-            If (mode = TRANS_OFFSET_MODE.CIRCLE_MODE) = (t = level) Then Continue For
+            If t = level Then Continue For
             NewCmd(cmd, OBTYPE.TRANS_ALIGN, arm)
             cmd.SetToggleString(t, ENUM_FIELD_TYPES.FIELD_TOGGLES17, 0)
             cmd.PutText(hit.ID, ENUM_FIELD_TYPES.REF_ID, 0)
@@ -145,11 +145,6 @@ Public Module Module_AusrichtungTransOffset_VW_HIT
         NewCmd(cmd, OBTYPE.END_ALIGN, arm)
         Done(cmd)
         Return sID
-    End Function
-
-    Private Function Schreibe_DMISLikeToPP_AxisToggle(v As Vektor3) As Integer
-        Dim a As Double() = {System.Math.Abs(v.K), System.Math.Abs(v.I), System.Math.Abs(v.J)}
-        Return Array.IndexOf(a, a.Max) + 1
     End Function
 End Module
 
@@ -212,7 +207,7 @@ Public Class ClsSchreibeOPR
             Case sName.Contains("_VB") : ClsWriteFeaturesToPP.Schreibe_VB(cmd, curOPR)
             Case sName.Contains("_VE") : ClsWriteFeaturesToPP.Schreibe_VE(cmd, curOPR)
             Case sName.Contains("_VH") : ClsWriteFeaturesToPP.Schreibe_VH(cmd, curOPR)
-            Case curOPR.OperationType = "DIST" AndAlso curOPR.CSVFeature?.CSVSettings?.Firma = Common.CommonEnumerations.ENUM_COMPANIES.IXVIVAN
+            Case curOPR.OperationType = "DIST" AndAlso curOPR.CSVFeature?.CSVSettings?.Firma.ToString.StartsWith("IXVIVAN")
                 ClsWriteFeaturesToPP.Schreibe_DistanceDimensionIXVIVAN(cmd, curOPR)
             Case Else : ClsWriteFeaturesToPP.Schreibe_VA_VB_VC(cmd, curOPR)
         End Select

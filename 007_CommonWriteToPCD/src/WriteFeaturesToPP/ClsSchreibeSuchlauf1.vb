@@ -498,6 +498,7 @@ Namespace WriteFeaturesToPP
                 Schreibe_DMISLikeToPP.Sub_AssignArm(cmd, curCSVFeature.ArmAssignment, False)
                 cmd.Marked = True
                 cmd.PutText(strAlignmentID, PCDLRN.ENUM_FIELD_TYPES.PCDFIELD_STRING, 0)  ' Messebene bekommt einen neuen Namen
+                m_AlignmentID_LearnMode = strAlignmentID
                 cmd.PutText(sParameter(0), PCDLRN.ENUM_FIELD_TYPES.PCDFIELD_VAR_NUMERIC_INPUT_2, 1)
                 cmd.PutText(sParameter(1), PCDLRN.ENUM_FIELD_TYPES.PCDFIELD_VAR_NUMERIC_INPUT_2, 2)
                 cmd.SetToggleString(2, PCDLRN.ENUM_FIELD_TYPES.PCDFIELD_ALIG_MODE, 0)

@@ -141,6 +141,8 @@ Namespace WriteFeaturesToPP
                     Dim CSVFeature_or_CSVOperation As ClsCSVFeature = Feature_or_Operation.GetCSVFeature
                     Dim WriteMode As New ClsWriteMode(CSVFeature_or_CSVOperation, cmd)
                     CSVFeature_or_CSVOperation.IsWrittenAs = WriteMode
+                    CSVFeature_or_CSVOperation.AutoMoveType = If(My.Settings.IsMoveAfter, ENUM_AUTOMOVE.AfterEnd, ENUM_AUTOMOVE.BeforeStart)
+                    CSVFeature_or_CSVOperation.AutoMoveDistance = My.Settings.MoveDistance
 
                     item.IsFeatureCouldNotBeWritten = False
 
