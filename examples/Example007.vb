@@ -7,17 +7,17 @@ Imports Common.WriteToPCD.WriteFeaturesToPP
 Imports CSVConverter.Viewmodel.Base
 
 ''' <summary>
-''' 007: connects to the measuring program (its stand-in), opens a new part program, reads one
-''' feature and one operation from a CSV file (default data\sample.csv: HOLE_7 and EDGE_1) and
-''' writes them into the part program; then prints each command in it with ID, type and fields.
-''' Arguments: [CSV file] [feature name] [operation name].
+''' 007: connects to the measuring program (its stand-in), opens a new part program, reads a CSV
+''' file (default data\sample.csv) and writes the features and operations named, in one call (default
+''' the point PT_1, the circle HOLE_7 with its diameter tolerance, the slot SLOT_3 and the operation
+''' EDGE_1); then prints each command in it with ID, type, fields and a feature's size data.
+''' Arguments: [CSV file] [name...].
 ''' </summary>
 Module Example007
 
     Public Sub Run(args As String())
         Dim csvFile = If(args.Length > 0, args(0), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "sample.csv"))
-        Dim featureName = If(args.Length > 1, args(1), "HOLE_7")
-        Dim operationName = If(args.Length > 2, args(2), "EDGE_1")
+        Dim names = If(args.Length > 1, args.Skip(1).ToArray(), {"PT_1", "HOLE_7", "SLOT_3", "EDGE_1"})
 
         ' The writer looks up its texts in the resources of the running WPF application.
         Dim app As New Application With {.ShutdownMode = ShutdownMode.OnExplicitShutdown}
@@ -41,7 +41,7 @@ Module Example007
         all.Einlesen_CSVDatei(csvFile, all, New oCSVSettings With {.CreateDimensions = True}, ENUM_OPERATION.Import, Nothing, Nothing)
         all.Create_TheExecutionOrderedLists(CancellationToken.None, Nothing)
         Dim items As New List(Of ViewModelBase_Feature)
-        For Each f In all.AllCSVFeaturesAndOperationsInExecutionOrder.Where(Function(x) x.ID = featureName OrElse x.ID = operationName)
+        For Each f In all.AllCSVFeaturesAndOperationsInExecutionOrder.Where(Function(x) names.Contains(x.ID))
             f.IsMarkedForWriteIt = True
             items.Add(New ViewModelBase_Feature With {.FeatureOrOperation = f, .ID = f.ID, .IsMarkedForWriteIt = True})
         Next
@@ -59,7 +59,13 @@ Module Example007
             Dim texts = From f In fields From n In Enumerable.Range(0, 3) Let t = c.GetText(f, n)
                         Where t <> "" AndAlso f <> PCDLRN.ENUM_FIELD_TYPES.ID Select $"{f}[{n}]={t}"
             Dim move = If(c.IsMove AndAlso c.MoveCommand.XYZ IsNot Nothing, $" XYZ=({c.MoveCommand.XYZ.X}, {c.MoveCommand.XYZ.Y}, {c.MoveCommand.XYZ.Z})", "")
-            Console.WriteLine($"{i,3} {c.ID,-16} {c.TypeDescription,-28} {String.Join(", ", texts)}{move}")
+            ' An auto feature's diameter or slot length is its length data, a slot's width its station data.
+            Dim sizes As String = ""
+            For Each s In {("length", Common.PCDConst.FDATA_LENGTH), ("station", Common.PCDConst.FDATA_STATION)}
+                Dim pd As PCDLRN.PointData = Nothing
+                If c.IsFeature AndAlso c.FeatureCommand.GetData(pd, s.Item2, Common.PCDConst.FDAT_ALL) Then sizes &= $" {s.Item1}={pd.X}"
+            Next
+            Console.WriteLine($"{i,3} {c.ID,-16} {c.TypeDescription,-28} {String.Join(", ", texts)}{move}{sizes}")
         Next
     End Sub
 

@@ -301,12 +301,11 @@ Public Module Schreibe_DMISLikeToPP
         Return WriteMove(cmd, pt, curCSVFeature.ArmAssignment)
     End Function
 
+    ''' <summary>The point and vector of the operation's first feature; Write_AvoidanceMove moves the auto-move distance along the vector from it.</summary>
     Public Function Berechne_BewegungspunktFürVWG_EDGE(curOPR As CSV_OPR) As VectorPoint
         Dim feats = curOPR.FeatureInExecutionOrder
         If feats Is Nothing OrElse feats.Count = 0 Then Return Nothing
-        Dim f As ClsCSVFeature = feats(0)
-        Dim vec As Vektor3 = f.Vector
-        Return New VectorPoint(f.Point + vec * f.AutoMoveDistance, vec)
+        Return New VectorPoint(feats(0).Point, feats(0).Vector)
     End Function
 #End Region
 
