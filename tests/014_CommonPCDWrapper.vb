@@ -28,6 +28,19 @@ Public Class CommonPCDWrapperTests
         Assert.Null(New ClsPPWrapper(PP).WrappedCommandsPCD.ItemInPP("C9"))
     End Sub
 
+    ''' <summary>A basic scan is known by its type; its hits are the BASICHIT commands after it, at most NumHits, read from their feature data.</summary>
+    <Fact>
+    Public Sub BasicScan_ReadsTheHitsThatFollowIt()
+        Dim PP = NewProgram(OBTYPE.BASICSCAN, OBTYPE.BASICHIT, OBTYPE.BASICHIT, OBTYPE.BASICHIT)
+        PP.Commands.Item(1).FeatureCommand.NumHits = 2
+        For n As Integer = 2 To 4
+            PP.Commands.Item(n).FeatureCommand.PutPoint(FPOINT_TYPES.FPTYP_POINT, FDATA_DATASET.FDATA_THEO, n, 0, 0)
+        Next
+        Dim W = New ClsPPWrapper(PP).WrappedCommands.Item(0)
+        Assert.True(W.IsBasicScan AndAlso W.IsScan)
+        Assert.Equal({2.0, 3.0}, New ClsBasicScanWrapper(W.Uid).GetAllHits(FDATA_DATASET.PRPRLTV_DATA, FDATA_COORDSYS.CARTESIAN_RAWD, "").Select(Function(H) H.X))
+    End Sub
+
     ''' <summary>Read areas cover 1..Count once, in order, one per thread even when there are fewer commands than threads.</summary>
     <Fact>
     Public Sub CreateReadAreas_SplitsEvenlyAndAlwaysGivesOnePerThread()
@@ -52,11 +65,24 @@ Public Class CommonPCDWrapperTests
         Assert.Equal("PC_GROUPEND", Uid.Group.CloseGroupAndPositionCursonBehindEndGroupCommand().Type.ToString())
         Assert.Equal({"C1", "", "C2", "GRP", "P1", "P2", ""}, Enumerable.Range(1, Cmds.Count).Select(Function(i) Cmds.Item(i).ID))
         Assert.Equal("3", Cmds.Item("P1").GetText(ENUM_FIELD_TYPES.eFeatK_NomPosz, 0))
+        Dim Nominal As ClsFeatureWrapper = New ClsCommandWrapper(Cmds.Item("P1")).WFeature
+        Assert.Equal({1.0, 2.0, 3.0, 1.0}, {Nominal.TheoCenter.X, Nominal.TheoCenter.Y, Nominal.TheoCenter.Z, Nominal.TheoVector.K})
 
         Dim Found As New ClsGroup(Uid, Cmds)
         Assert.Equal("P2", Found.EndGroupUid.FindCommandAndPositionCursorAboveIt().ID)
         Found.Delete()
         Assert.Equal(3, Cmds.Count)
+    End Sub
+
+    ''' <summary>A section of the CAD model gives its points, each with the handle of the face it lies on.</summary>
+    <Fact>
+    Public Sub SectionPoints_CarryTheirFace()
+        Dim Cad As CadModel = NewProgram().CadModel
+        Cad.AddTriangle(0, 0, 0, 10, 0, 0, 0, 10, 0)
+        Cad.AddTriangle(10, 0, 0, 10, 10, 0, 0, 10, 0)
+        Dim Line As New ClsWrapperCADPolyLineOnSurface(Cad.CADSlice(0, 5, 0, 0, 1, 0, 0.1).Item(1), 1)
+        Assert.Equal({0.0, 5.0, 10.0}, Line.WCadPoints.Select(Function(P) P.X).OrderBy(Function(X) X))
+        Assert.Equal({1, 2}, Line.WCadPoints.Select(Function(P) P.CadSequence).Distinct().OrderBy(Function(F) F))
     End Sub
 
     ''' <summary>The prehit in force is the last MODAL_PREHITDIST before the command, 0 without one.</summary>

@@ -77,6 +77,7 @@ Public Class ClsWrapperCadPointOnSurface
         Me.Parent = Parent
         Me.ID = ID
         CadPolyLineIndex = Parent.Index
+        CADHandle = CadPoint.CadHandle
         VP = New ClsWrapperVectorPoint(New Point(CadPoint.X, CadPoint.Y, CadPoint.Z), New Vektor3(CadPoint.I, CadPoint.J, CadPoint.K), ID)
     End Sub
 
@@ -145,13 +146,4 @@ Public Class ClsWrapperCADPolyLineOnSurface
         Next
     End Sub
 
-End Class
-
-''' <summary>Where the CAD points go when they are written as STL; the CAD access library registers the writer.</summary>
-Public NotInheritable Class ClsStlExportProvider
-    Public Shared Property Exporter As Action(Of IEnumerable(Of ClsWrapperCadPointOnSurface), String)
-
-    Public Shared Sub Register(ByVal Exporter As Action(Of IEnumerable(Of ClsWrapperCadPointOnSurface), String))
-        ClsStlExportProvider.Exporter = Exporter
-    End Sub
 End Class

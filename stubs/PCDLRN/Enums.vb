@@ -93,6 +93,8 @@ Public Enum ENUM_DIM_TP_MODIFIER
     TMODNOCHANGE = 1001
 End Enum
 Public Enum ENUM_FIELD_TYPES
+    ' The numbers the code reads as literals are these names' values: 7-9 nominal X, Y, Z, 16-18 nominal I, J, K (one store with the
+    ' feature data, see FeatCmd), 112-114, 337-339, 34 diameter; the other fields only need distinct values.
     ACT_DIA_FIELD = 1001
     ACT_I_FIELD = 1002
     ACT_J_FIELD = 1003
@@ -109,13 +111,13 @@ Public Enum ENUM_FIELD_TYPES
     Ci_FIELD = 1014
     Cj_FIELD = 1015
     Ck_FIELD = 1016
-    DIAMETER = 1017
-    DIAMETER_FIELD = 1018
+    DIAMETER = 34
+    DIAMETER_FIELD = 34
     DISPLAY_HITS = 1019
     EDGE_THICKNESS_TYPE_STR = 1020
-    EDGE_VECTOR_I = 1021
-    EDGE_VECTOR_J = 1022
-    EDGE_VECTOR_K = 1023
+    EDGE_VECTOR_I = 337
+    EDGE_VECTOR_J = 338
+    EDGE_VECTOR_K = 339
     FEAT_ID_FIELD = 1024
     FEAT_NAME_FIELD = 1025
     FEAT_NUM_HITS_FIELD = 1026
@@ -247,26 +249,26 @@ Public Enum ENUM_FIELD_TYPES
     TARG_Y = 1151
     TARG_Z = 1152
     TEXT_FIELD_NAME = 1153
-    THEO_DIA_FIELD = 1154
-    THEO_I = 1155
-    THEO_I_FIELD = 1156
-    THEO_J = 1157
-    THEO_J_FIELD = 1158
-    THEO_K = 1159
-    THEO_K_FIELD = 1160
+    THEO_DIA_FIELD = 34
+    THEO_I = 16
+    THEO_I_FIELD = 16
+    THEO_J = 17
+    THEO_J_FIELD = 17
+    THEO_K = 18
+    THEO_K_FIELD = 18
     THEO_POS_FIELD = 1161
-    THEO_SURFACE_I = 1162
-    THEO_SURFACE_J = 1163
-    THEO_SURFACE_K = 1164
-    THEO_VECTOR_I = 1165
-    THEO_VECTOR_J = 1166
-    THEO_VECTOR_K = 1167
-    THEO_X = 1168
-    THEO_X_FIELD = 1169
-    THEO_Y = 1170
-    THEO_Y_FIELD = 1171
-    THEO_Z = 1172
-    THEO_Z_FIELD = 1173
+    THEO_SURFACE_I = 16
+    THEO_SURFACE_J = 17
+    THEO_SURFACE_K = 18
+    THEO_VECTOR_I = 112
+    THEO_VECTOR_J = 113
+    THEO_VECTOR_K = 114
+    THEO_X = 7
+    THEO_X_FIELD = 7
+    THEO_Y = 8
+    THEO_Y_FIELD = 8
+    THEO_Z = 9
+    THEO_Z_FIELD = 9
     THICKNESS_TYPE = 1174
     TOGGLES_FIELD = 1175
     TOL_TYPE1 = 1176
@@ -294,12 +296,12 @@ Public Enum ENUM_FIELD_TYPES
     eFeatK_BestFit_X = 1198
     eFeatK_BestFit_Y = 1199
     eFeatK_BestFit_Z = 1200
-    eFeatK_NomI = 1201
-    eFeatK_NomJ = 1202
-    eFeatK_NomK = 1203
-    eFeatK_NomPosX = 1204
-    eFeatK_NomPosY = 1205
-    eFeatK_NomPosz = 1206
+    eFeatK_NomI = 16
+    eFeatK_NomJ = 17
+    eFeatK_NomK = 18
+    eFeatK_NomPosX = 7
+    eFeatK_NomPosY = 8
+    eFeatK_NomPosz = 9
     eFeatK_OnPrbCompI = 1207
     eFeatK_OnPrbCompJ = 1208
     eFeatK_OnPrbCompK = 1209
@@ -390,8 +392,9 @@ Public Enum FVECTOR_TYPES
 End Enum
 Public Enum OBTYPE
     ' Numbers the writers add by literal: Add(60) is a tip command, 104 the hits of the measured plane 207, 192 the manual read point.
+    ' END_ALIGN, TRANS_ALIGN and TRANS_OFFSET_ALIGN share their value with no other name, so ToString gives the names the code compares.
     ACTIVE_TIP = 60
-    ALIGNEND = 1055
+    ALIGNEND = 1269
     ALIGNMENT_CMD = 1002
     ALIGNMENT_LOC_ROT = 1003
     ALIGNMENT_ROTATE = 1119
@@ -402,12 +405,13 @@ Public Enum OBTYPE
     AlignRotate = 1119
     AlignSave = 1006
     AlignStart = 1121
-    AlignTransAlign = 1124
-    AlignTransoffAlign = 1125
+    AlignTransAlign = 1270
+    AlignTransoffAlign = 1271
     Auto_Adjust_Cone = 1007
     Aux_Pt_OBTYPE = 1008
     BASICHIT = 104
     BASICPOINT = 1010
+    BASICSCAN = 1268
     BCIRC = 1011
     BOLT_HOLE_PATTERN = 1012
     CIRCLE = 1013

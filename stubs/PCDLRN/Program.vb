@@ -1,11 +1,22 @@
 ' Stand-in for the measuring program's automation library (host program, not rebuilt): application, part programs and command lists, kept in memory.
 Imports System.Runtime.InteropServices
 
+' Every instance (New or CreateObject("PCDLRN.Application")) stands for the one running program: all see the same part programs.
 <ProgId("PCDLRN.Application")>
 Public Class Application
+    Private Shared Running As PartPrograms
     Public Property Visible As Boolean
     Public Property StatusBar As String = ""
-    Public ReadOnly Property PartPrograms As New PartPrograms(Me)
+
+    Public Sub New()
+        Threading.Interlocked.CompareExchange(Running, New PartPrograms(Me), Nothing)
+    End Sub
+
+    Public ReadOnly Property PartPrograms As PartPrograms
+        Get
+            Return Running
+        End Get
+    End Property
 
     Public ReadOnly Property FullName As String
         Get
@@ -50,9 +61,11 @@ Public Class PartPrograms
 
     ' A new, empty part program; it becomes the active one.
     Public Function Add(name As String) As PartProgram
-        Active = New PartProgram(Me, name)
-        L.Add(Active)
-        Return Active
+        SyncLock L
+            Active = New PartProgram(Me, name)
+            L.Add(Active)
+            Return Active
+        End SyncLock
     End Function
 End Class
 
@@ -110,7 +123,7 @@ Public Class Commands
 
     ' By ID (a String) or by 1-based position; Nothing when absent. Item is also called as a statement, so it is a method and At the default.
     Public Function Item(index As Object) As Command
-        If TypeOf index Is String Then Return H(L.FindLast(Function(r) String.Equals(r.Id, CStr(index), StringComparison.OrdinalIgnoreCase)))
+        If TypeOf index Is String Then Return If(CStr(index) = "", Nothing, H(L.FindLast(Function(r) String.Equals(r.Id, CStr(index), StringComparison.OrdinalIgnoreCase))))
         Dim i As Integer = CInt(index)
         Return If(i >= 1 AndAlso i <= L.Count, H(L(i - 1)), Nothing)
     End Function
@@ -121,13 +134,22 @@ Public Class Commands
         End Get
     End Property
 
-    Public Function Add(type As OBTYPE, Optional autoPosition As Boolean = True) As Command
+    Friend Function NewRec(type As OBTYPE) As Rec
         LastUid += 1
-        Dim r As New Rec With {.T = type, .Hi = Hi, .Lo = LastUid, .Arm = CInt(Parent.CurrentArm)}
+        Return New Rec With {.T = type, .Hi = Hi, .Lo = LastUid, .Arm = CInt(Parent.CurrentArm)}
+    End Function
+
+    Public Function Add(type As OBTYPE, Optional autoPosition As Boolean = True) As Command
+        Dim r As Rec = NewRec(type)
         L.Insert(If(Ip Is Nothing, L.Count, L.IndexOf(Ip) + 1), r)
         Ip = r
-        ' A new tip command starts with the tip in force before it.
-        If type = OBTYPE.ACTIVE_TIP Then r.Tip = New ActiveTipCmd With {.TipID = If(L.Take(L.IndexOf(r)).LastOrDefault(Function(p) p.Tip IsNot Nothing)?.Tip.TipID, "")}
+        ' A new tip command starts with the tip in force before it: its ID and its diameter (THEO_DIA_FIELD, which the host puts).
+        If type = OBTYPE.ACTIVE_TIP Then
+            Dim before As Rec = L.Take(L.IndexOf(r)).LastOrDefault(Function(p) p.T = OBTYPE.ACTIVE_TIP)
+            r.Tip = New ActiveTipCmd With {.TipID = If(before?.Tip?.TipID, "")}
+            Dim d As String = Nothing
+            If before IsNot Nothing AndAlso before.F.TryGetValue(Rec.Key(ENUM_FIELD_TYPES.THEO_DIA_FIELD, 0), d) Then r.F(Rec.Key(ENUM_FIELD_TYPES.THEO_DIA_FIELD, 0)) = d
+        End If
         Return H(r)
     End Function
 
@@ -195,4 +217,11 @@ Public Class ToolkitInternalCommands
             Return L(index - 1)
         End Get
     End Property
+
+    ' A command the host adds inside the toolkit command; it is not in the program's command list.
+    Public Function Add(type As OBTYPE) As Command
+        Dim c As New Command(Parent.Parent, Parent.Parent.NewRec(type))
+        L.Add(c)
+        Return c
+    End Function
 End Class
