@@ -10,7 +10,9 @@ Friend Class Rec
     Friend Feat As FeatCmd, Dimn As DimensionCmd, Align As AlignCmnd, Move As MoveCmd
     Friend Flow As FlowControlCmd, Comm As Comment, Tip As ActiveTipCmd, Inner As ToolkitInternalCommands
 
+    ' A feature's ID field is its ID.
     Friend Shared Function Key(field As ENUM_FIELD_TYPES, index As Integer) As String
+        If field = ENUM_FIELD_TYPES.FEAT_ID_FIELD Then field = ENUM_FIELD_TYPES.ID
         Return CInt(field) & "/" & index
     End Function
 

@@ -627,11 +627,16 @@ Public Module Schreibe_DMISLikeToPP
         Return Schreibe_ConstructedCircle_Festfit3D(cmd, If(sID, curCSVFeature.CSVFeatureName), curCSVFeature, ids)
     End Function
 
-    ''' <summary>Search run 2: CNC search for the hole centre, a circle from the feature hits, then an origin in it.</summary>
+    ''' <summary>Search run 2: CNC search for the hole centre, a circle from the feature hits, then an alignment levelled on the measured
+    ''' plane (which the secondary-axis alignment needs) with its origin in the circle.</summary>
     Public Function Schreibe_Suchlauf2_CNCSucheLochmitte_DMISLike(ByRef cmd As Command, curCSVFeature As ClsCSVFeature) As String
         Dim sCircle As String = Schreibe_FeatureMessungLochDunkelgruen_DMISLike(cmd, curCSVFeature, GetID.GetNextID(curCSVFeature, GetID.ENUM_GETNEXTID_TYPE.CIRCLE))
         Dim sID As String = GetID.GetNextID(curCSVFeature, GetID.ENUM_GETNEXTID_TYPE.AUSRICHTUNG)
         AlignBlock(cmd, sID, curCSVFeature.ArmAssignment)
+        NewCmd(cmd, OBTYPE.LEVEL_ALIGN, curCSVFeature.ArmAssignment)
+        cmd.SetToggleString(AxisToggle(m_PlaneNormalVector.GetPCDLevelAxisForVW(False)), ENUM_FIELD_TYPES.FIELD_TOGGLES17, 0)
+        cmd.PutText(m_IDMeasPlane, ENUM_FIELD_TYPES.REF_ID, 0)
+        Done(cmd)
         For Each t As Integer In {2, 3}
             NewCmd(cmd, OBTYPE.TRANS_ALIGN, curCSVFeature.ArmAssignment)
             cmd.SetToggleString(t, ENUM_FIELD_TYPES.FIELD_TOGGLES17, 0)
