@@ -1,4 +1,4 @@
-Imports PCDLRN
+﻿Imports PCDLRN
 Imports Common.BasisKlassen
 Imports Common.Math.WAI
 Imports Common.PCDWrapper
@@ -125,7 +125,7 @@ Public Module Module_AusrichtungTransOffset_VW_HIT
         CIRCLE_MODE
     End Enum
 
-    ''' <summary>Moves the origin into the hit: CIRCLE_MODE translates the two axes across the hole direction.</summary>
+    ''' <summary>Levels on the hit's feature and moves the origin into it: CIRCLE_MODE translates the two axes across the hole direction.</summary>
     Public Function Schreibe_AusrichtungTransOffset_VW_HIT(ByRef cmd As Command, curCSVFeature As ClsCSVFeature, hit As ClsVWHit, mode As TRANS_OFFSET_MODE) As String
         Dim arm As ENUM_ARMASSIGNMENT = curCSVFeature.ArmAssignment
         Dim sID As String = GetNextID(curCSVFeature, ENUM_GETNEXTID_TYPE.AUSRICHTUNG)
@@ -134,6 +134,10 @@ Public Module Module_AusrichtungTransOffset_VW_HIT
         NewCmd(cmd, OBTYPE.START_ALIGN, arm)
         cmd.PutText(sID, ENUM_FIELD_TYPES.ID, 0)
         If cur IsNot Nothing Then cmd.PutText(cur.ID, ENUM_FIELD_TYPES.REF_ID, 1)
+        Done(cmd)
+        NewCmd(cmd, OBTYPE.LEVEL_ALIGN, arm)
+        cmd.SetToggleString(level, ENUM_FIELD_TYPES.FIELD_TOGGLES17, 0)
+        cmd.PutText(hit.ID, ENUM_FIELD_TYPES.REF_ID, 0)
         Done(cmd)
         For Each t As Integer In {2, 3, 1}
             If t = level Then Continue For
