@@ -1,4 +1,4 @@
-﻿Imports PCDLRN
+Imports PCDLRN
 Imports Common.BasisKlassen
 Imports Common.Math.WAI
 Imports Common.PCDWrapper
