@@ -445,7 +445,7 @@ Public Class ClsIgesHeader
             Dim HeaderString As String = String.Empty
             For itm As Integer = 0 To  _HeaderList.Count - 1
                 ' This is the number the next output line will get, 1-based. It is taken before
-                ' this item may add a line, and again after each line it adds.
+                ' this item may add a line.
                 Dim index As Integer = HeaderLines.Count + 1
                 Dim item As String = _HeaderList.Item(itm)
                 Dim isStringIndex As Boolean = StringIndex.Contains(itm + 1)
@@ -465,13 +465,13 @@ Public Class ClsIgesHeader
                 ' Columns 73 to 80 hold the section letter and line number, so the data part of a
                 ' line may hold at most 72 characters. A buffer of exactly 72 does not trigger a
                 ' split.
-                Do While HeaderString.Length > 72 AndAlso (isStringIndex OrElse isIntegerIndex OrElse isRealIndex)
+                If HeaderString.Length > 72 Then
                     ' Every position from 1 to 26 is in one of the arrays, so for a list of up to
                     ' 26 items this check always passes and any buffer over 72 characters is
                     ' split.
                     If isStringIndex OrElse isIntegerIndex OrElse isRealIndex Then
-                        ' The cut falls at column 72 even in the middle of a value, and lines are
-                        ' taken until at most 72 characters carry over. For example, an
+                        ' The cut falls at column 72 even in the middle of a value, and at most
+                        ' one line is taken per item while the rest carries over. For example, an
                         ' 80-character buffer emits its first 72 characters plus "G      1" and
                         ' keeps 8 characters for the next line.
                         Dim strColA As String = HeaderString.Substring( 0, 72)
@@ -480,8 +480,7 @@ Public Class ClsIgesHeader
                         HeaderLines.Add(strLine)
                         HeaderString = [Rem]
                     End If
-                    index = HeaderLines.Count + 1
-                Loop
+                End If
                 If itm = _HeaderList.Count - 1 Then
                     ' With the defaults and '.' as decimal separator, the whole header is the 71
                     ' characters

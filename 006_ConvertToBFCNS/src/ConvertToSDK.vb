@@ -807,7 +807,7 @@ Public Class ConvertToSDK
    ' The reference vector is set only when I2, J2 and K2 are all non-empty; otherwise it stays
    ' Nothing.
    If Not String.IsNullOrEmpty(CSVFeature.I2) AndAlso Not String.IsNullOrEmpty(CSVFeature.J2) AndAlso Not String.IsNullOrEmpty(CSVFeature.K2) Then
-    NominalPlaneIJK = New RshKernel.Math.MGVectorT(Of Double)(CSVFeature.I2, CSVFeature.J2, CSVFeature.K2)
+    NominalPlaneIJK = New RshKernel.Point.MGPointT(Of Double)(CSVFeature.I2, CSVFeature.J2, CSVFeature.K2)
    End If
 
    Select Case CSVFeature.VWMP

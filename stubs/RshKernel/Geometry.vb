@@ -40,6 +40,11 @@ Namespace RshKernel.Point
         Public Shared Operator +(p As MGPointT(Of T), v As RshKernel.Math.MGVectorT(Of T)) As MGPointT(Of T)
             Return New MGPointT(Of T)(p.X + v.X, p.Y + v.Y, p.Z + v.Z)
         End Operator
+
+        ' A point taken where a vector is asked for gives the vector from the origin to it.
+        Public Shared Widening Operator CType(p As MGPointT(Of T)) As RshKernel.Math.MGVectorT(Of T)
+            Return New RshKernel.Math.MGVectorT(Of T)(p.X, p.Y, p.Z)
+        End Operator
     End Structure
 
 End Namespace
