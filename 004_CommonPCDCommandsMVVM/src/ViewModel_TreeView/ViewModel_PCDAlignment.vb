@@ -10,7 +10,7 @@ Public Class ViewModel_PCDAlignment
     Private ReadOnly _PCDCmd As PCDLRN.Command
 
     Public Sub New(PCDCmd As Common.PCDWrapper.ClsCommandWrapper, parent As ViewModel_TreeView_Base)
-        MyBase.New(PCDCmd, parent)
+        MyBase.New(PCDCmd, Nothing)
 
         _PCDCmd = PCDCmd
         _PCDAlignCmnd = PCDCmd.AlignmentCommand

@@ -321,7 +321,6 @@ Public Class ViewModel_PCDCommands
             If WrappedPP Is Nothing Then Return
             If WrappedPP.WrappedCommands Is Nothing Then Return
             WCommandsWrapper = WrappedPP.WrappedCommands
-            If WCommandsWrapper.Count > 0 Then _Cmds = WCommandsWrapper.Item(0).Cmd.Parent
             ' CInt rounds to the nearest integer, with halves going to the even one. For example,
             ' 1250 commands give 12.5, so 12, and 150 give 1.5, so 2. Below 100 commands it rounds
             ' to 0, which the next line raises to 1 so the Mod below never divides by zero.
@@ -367,7 +366,6 @@ Public Class ViewModel_PCDCommands
 
             If _wrappedCommands Is Nothing Then Return
             WCommandsWrapper = _wrappedCommands
-            If _wrappedCommands.Count > 0 Then _Cmds = _wrappedCommands.Item(0).Cmd.Parent
             ' Multithreading is off unless the resource "IsMultiThreadingEnabled" exists. The
             ' thread count is 32 unless "NumberOfThreads" is defined, and it is forced to 1 when
             ' multithreading is off.
@@ -388,7 +386,10 @@ Public Class ViewModel_PCDCommands
             UpdateIntervalValue = CInt(_wrappedCommands.Count / 100) ' Update after every 1% progress
             UpdateIntervalValue = IIf(UpdateIntervalValue = 0, 1, UpdateIntervalValue)
 
-            ' With multithreading off, NumThreads = 1 and one thread builds all nodes.
+            ' Tree nodes are built in this constructor only inside this block, so with
+            ' multithreading off the model comes back without children. NumThreads = 1 then only
+            ' shapes the read areas.
+            If IsMultiThreadingEnabled Then
                 iCount = 0
                 For Z As Integer = 1 To NumThreads
                     Dim _Thread As New Thread(AddressOf ThreadWorkCreateChildren)
@@ -405,6 +406,7 @@ Public Class ViewModel_PCDCommands
                 For Each thrdAny As Thread In _ThreadList
                     thrdAny.Join() 'Blocks the calling thread until the thread terminates
                 Next
+            End If
 
             Dim _EndCreateTime As TimeSpan = Date.Now - _StartCallTime
             ' mm:ss shows only the minutes part, so a run of 1 h 5 min shows as 05:00.
@@ -448,7 +450,7 @@ Public Class ViewModel_PCDCommands
         Try
             Dim _ReadArea As ClsReadArea = _ThreadWorkObject.ReadArea
             For i = _ReadArea.StartIndex To _ReadArea.EndIndex
-                Interlocked.Increment(iCount)
+                iCount += 1
                 Dim CommandWrapper = WCommandsWrapper.Item(i - 1)
                 StatusbarInfo.AnyKindOfObject = CommandWrapper
                 StatusbarInfo.Value = iCount

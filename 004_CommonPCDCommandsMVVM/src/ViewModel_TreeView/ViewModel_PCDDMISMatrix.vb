@@ -8,9 +8,6 @@ Namespace ViewModel_TreeView
 
         Private ReadOnly _Matrix As PCDLRN.DmisMatrix
 
-        Public Sub New()
-        End Sub
-
         Public Sub New(Matrix As PCDLRN.DmisMatrix, parent As ViewModel_TreeView_Base)
             MyBase.New(parent, False)
             _Matrix = Matrix

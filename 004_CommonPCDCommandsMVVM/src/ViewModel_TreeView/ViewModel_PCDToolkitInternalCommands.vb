@@ -11,9 +11,6 @@ Namespace ViewModel_TreeView
 
         Private ReadOnly _ToolkitInternalCommands As PCDLRN.ToolkitInternalCommands
 
-        Public Sub New()
-        End Sub
-
         Public Sub New(ToolkitInternalCommands As PCDLRN.ToolkitInternalCommands, parent As ViewModel_TreeView_Base)
             MyBase.New(parent, True)
             _ToolkitInternalCommands = ToolkitInternalCommands

@@ -1,5 +1,3 @@
-Imports Common.PCDWrapper
-
 Namespace ViewModel_TreeView
 
     ''' <summary>
@@ -9,10 +7,6 @@ Namespace ViewModel_TreeView
         Inherits ViewModel_PCDCommand_Base
 
         Public Sub New()
-        End Sub
-
-        Public Sub New(_wPCDCmd As ClsCommandWrapper, parent As ViewModel_TreeView_Base)
-            MyBase.New(_wPCDCmd, parent)
         End Sub
 
     End Class

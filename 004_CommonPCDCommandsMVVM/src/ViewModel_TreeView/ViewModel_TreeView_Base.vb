@@ -105,7 +105,7 @@ Namespace ViewModel_TreeView
 
         ''' <summary>
         ''' Adds to parent the node for one command: the VW toolkit nodes by their VWMP code (VWCA,
-        ''' VWD*, VWL*, VWB*), then alignment, basic scan, feature, else the plain command node.
+        ''' VWD*, VWL*, VWB*), then alignment (END_ALIGN excepted), basic scan, feature, else the plain command node.
         ''' </summary>
         Public Sub Create_Children(wCmd As ClsCommandWrapper, parent As ViewModel_TreeView_Base, worker As BackgroundWorker)
             Try
@@ -119,7 +119,7 @@ Namespace ViewModel_TreeView
                     Node = New ViewModel_VWLx(wCmd.Cmd, parent)
                 ElseIf Code Like "VWB*" Then
                     Node = New ViewModel_VWContourPoint(wCmd, parent, worker)
-                ElseIf wCmd.IsAlignment Then
+                ElseIf wCmd.IsAlignment AndAlso wCmd.Type <> PCDLRN.OBTYPE.END_ALIGN Then
                     Node = New ViewModel_PCDAlignment(wCmd, parent)
                 ElseIf wCmd.IsBasicScan Then
                     Node = New ViewModel_PCDBasicScan(wCmd, parent, worker)

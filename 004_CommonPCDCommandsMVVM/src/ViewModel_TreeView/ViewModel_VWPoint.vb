@@ -10,18 +10,9 @@ Namespace ViewModel_TreeView
 
         Private ReadOnly _Feature As ClsVWFeature
 
-        Public Sub New()
-        End Sub
-
         Public Sub New(Cmd As Object, Feature As ClsVWFeature)
             _Feature = Feature
         End Sub
-
-        Public ReadOnly Property Feature As ClsVWFeature
-            Get
-                Return _Feature
-            End Get
-        End Property
 
         Public ReadOnly Property ID As String
             Get
