@@ -23,9 +23,12 @@ Public Class ClsBasicScanWrapper
         End Get
     End Property
 
+    ''' <summary>The type of the scan's hit commands, those that follow it; 0 when it has none.</summary>
     Public ReadOnly Property HitType As OBTYPE
         Get
-            Return OBTYPE.BASICHIT
+            Dim Cmds As Commands = Cmd.Parent
+            Dim Pos As Integer = Cmds.IndexOf(Cmd) + 1
+            Return If(NumHits > 0 AndAlso Pos <= Cmds.Count, Cmds.Item(Pos).Type, CType(0, OBTYPE))
         End Get
     End Property
 

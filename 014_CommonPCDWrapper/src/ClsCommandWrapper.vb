@@ -170,7 +170,8 @@ Public Class ClsCommandWrapper
         End Get
     End Property
 
-    ' The kinds the command object has no flag for, from the command's type.
+    ' The kinds the command object has no flag for, from the command's type. No command type the code names is of
+    ' the other kinds asked below (array index, attach, bundled, file I/O, statistics, ...), so those flags stay False.
     Private Shared ReadOnly Kinds As New Dictionary(Of OBTYPE, String) From {
         {OBTYPE.BASICHIT, "Hit"}, {OBTYPE.BASICSCAN, "BasicScan"}, {OBTYPE.CO_TRACEFIELD, "TraceField"}, {OBTYPE.PROBE_IDENTIFICATION, "LoadProbe"},
         {OBTYPE.DIMFORMAT, "DimFormat"}, {OBTYPE.cmd_ALIGNMENT_CALIBRATE, "Calibration"}, {OBTYPE.cmd_ALIGNMENT_STORE_CALIBRATE, "Calibration"},
