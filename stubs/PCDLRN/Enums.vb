@@ -392,7 +392,8 @@ Public Enum FVECTOR_TYPES
 End Enum
 Public Enum OBTYPE
     ' Numbers the writers add by literal: Add(60) is a tip command, 104 the hits of the measured plane 207, 192 the manual read point.
-    ' END_ALIGN, TRANS_ALIGN and TRANS_OFFSET_ALIGN share their value with no other name, so ToString gives the names the code compares.
+    ' END_ALIGN, TRANS_ALIGN and TRANSOFF_ALIGN share their value with no other name, so ToString gives the names the code compares;
+    ' a command added as TRANS_OFFSET_ALIGN (the writers' name) is a TRANSOFF_ALIGN.
     ACTIVE_TIP = 60
     ALIGNEND = 1269
     ALIGNMENT_CMD = 1002
@@ -540,6 +541,7 @@ Public Enum OBTYPE
     TOOLKITCOMMAND = 1123
     TRANS_ALIGN = 1124
     TRANS_OFFSET_ALIGN = 1125
+    TRANSOFF_ALIGN = 1272
     VIRT_OBJ_BEST_FIT_LINE = 1126
     VIRT_OBJ_BEST_FIT_PLANE = 1127
     VIRT_OBJ_EQ_HOLE_CTR_PLANE = 1128

@@ -136,7 +136,7 @@ Public Class Commands
 
     Friend Function NewRec(type As OBTYPE) As Rec
         LastUid += 1
-        Return New Rec With {.T = type, .Hi = Hi, .Lo = LastUid, .Arm = CInt(Parent.CurrentArm)}
+        Return New Rec With {.T = If(type = OBTYPE.TRANS_OFFSET_ALIGN, OBTYPE.TRANSOFF_ALIGN, type), .Hi = Hi, .Lo = LastUid, .Arm = CInt(Parent.CurrentArm)}
     End Function
 
     Public Function Add(type As OBTYPE, Optional autoPosition As Boolean = True) As Command
