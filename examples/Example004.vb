@@ -6,9 +6,10 @@ Imports PCDLRN
 
 ''' <summary>
 ''' 004: connects to the measuring program, opens a part program with a few commands of different
-''' kinds (a basic scan with its hits, a toolkit command with inner commands), builds the command
-''' tree from it, prints each node as the tree shows it and shows the tree in a window ("nowindow"
-''' as argument only prints).
+''' kinds (a basic scan with its hits, a toolkit command with inner commands, an alignment block with
+''' a trans-offset alignment), builds the command tree from it, prints each node as the tree shows it
+''' and what the tree's and the alignment view's converters make of the alignment rows, and shows the
+''' tree in a window ("nowindow" as argument only prints).
 ''' </summary>
 Module Example004
 
@@ -24,6 +25,8 @@ Module Example004
 
         Dim pp As PartProgram = pcd.PartPrograms.Add("Example004.prg")
         pp.Commands.Add(OBTYPE.START_ALIGN).ID = "A1"
+        pp.Commands.Add(OBTYPE.TRANS_OFFSET_ALIGN)
+        pp.Commands.Add(OBTYPE.END_ALIGN)
         pp.Commands.Add(OBTYPE.CIRCLE).ID = "CIR1"
         pp.Commands.Add(OBTYPE.MODAL_PREHITDIST)
         pp.Commands.Add(OBTYPE.MOVEPT)
@@ -47,6 +50,13 @@ Module Example004
 
         Dim tree As New ViewModel_PCDCommands(New ClsPPWrapper(pp), Nothing, CancellationToken.None)
         Print(tree, "")
+        ' The tree hides an END_ALIGN row (on the plain command node); the alignment view collapses
+        ' its Axis row for a translation alignment (by the type's name).
+        For Each node As ViewModel_PCDCommand_Base In tree.Children.OfType(Of ViewModel_PCDCommand_Base).Where(Function(n) n.IsAlignment)
+            Console.WriteLine("{0} ({1}): tree row {2}{3}", node.Type, node.GetType().Name,
+                              New Converter_CommandTypeToVisibility().Convert(node, GetType(Visibility), Nothing, Nothing),
+                              If(TypeOf node Is ViewModel_PCDAlignment, ", Axis row " & New Converter_AlignmentTypeToVisibility().Convert(node.Type, GetType(Visibility), Nothing, Nothing).ToString(), ""))
+        Next
 
         If args.Contains("nowindow") Then Return
         app.Run(New Window With {.Title = "UcPCDCommands", .Width = 800, .Height = 500,
