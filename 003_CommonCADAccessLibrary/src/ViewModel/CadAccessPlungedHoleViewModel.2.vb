@@ -193,6 +193,13 @@ Namespace ViewModel
               ' previous R1 view and status unchanged.
               If oRunoutPoint IsNot Nothing Then
                 CADSliceView.R1.RunoutPointFromCADView = New RunoutPointView(oRunoutPoint, CmdESF, Nothing)
+                ' The slice point writes R1's CAD point (XYZ file, vector point, update).
+                CADSliceView.XFromCAD = CADSliceView.R1.XFromCAD
+                CADSliceView.YFromCAD = CADSliceView.R1.YFromCAD
+                CADSliceView.ZFromCAD = CADSliceView.R1.ZFromCAD
+                CADSliceView.IFromCAD = CADSliceView.R1.IFromCAD
+                CADSliceView.JFromCAD = CADSliceView.R1.JFromCAD
+                CADSliceView.KFromCAD = CADSliceView.R1.KFromCAD
                 CADSliceView.R1.RunoutPointStatus = eSTATUS_RUNOUTPOINT
                 R1RunoutPointStatus = eSTATUS_RUNOUTPOINT
               End If

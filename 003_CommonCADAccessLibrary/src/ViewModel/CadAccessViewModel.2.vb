@@ -112,6 +112,13 @@ Namespace ViewModel
                                                                                            ' success. On failure, the values from an earlier
                                                                                            ' run remain on R1.
                                                                                            Me.CADSliceView.R1.RunoutPointFromCADView = New RunoutPointView(oRunoutPointR1, cmdESF, Nothing)
+                                                                                           ' The slice point writes R1's CAD point (XYZ file, vector point, update).
+                                                                                           Me.CADSliceView.XFromCAD = Me.CADSliceView.R1.XFromCAD
+                                                                                           Me.CADSliceView.YFromCAD = Me.CADSliceView.R1.YFromCAD
+                                                                                           Me.CADSliceView.ZFromCAD = Me.CADSliceView.R1.ZFromCAD
+                                                                                           Me.CADSliceView.IFromCAD = Me.CADSliceView.R1.IFromCAD
+                                                                                           Me.CADSliceView.JFromCAD = Me.CADSliceView.R1.JFromCAD
+                                                                                           Me.CADSliceView.KFromCAD = Me.CADSliceView.R1.KFromCAD
                                                                                            Me.CADSliceView.R1.RunoutPointStatus = oStatus
                                                                                            Me.R1RunoutPointStatus = oStatus
                                                                                        End If

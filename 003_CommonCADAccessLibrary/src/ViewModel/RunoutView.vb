@@ -45,7 +45,10 @@ Public Class RunoutView
         Set(ByVal Value As RunoutPointView)
             _RunoutPointFromCADView = Value
             ' The slice point and plane vector from CAD, as the feature update writes them
-            ' (SliceCAD_Coord, SliceCAD_Vector), for the XYZ file, vector point and update commands.
+            ' (SliceCAD_Coord, SliceCAD_Vector), for the XYZ file, vector point and update commands,
+            ' which write to the ESF command of the CAD view.
+            Cmd = Value.cmdESF
+            UID = Value.UID
             XFromCAD = Value.UpdatePoint.X
             YFromCAD = Value.UpdatePoint.Y
             ZFromCAD = Value.UpdatePoint.Z
