@@ -1,5 +1,3 @@
-Imports System.Globalization
-
 ''' <summary>A point with its vector and ID that writes itself into the part program.</summary>
 Public Class ClsWrapperVectorPoint
     Inherits VectorPoint
@@ -22,7 +20,7 @@ Public Class ClsWrapperVectorPoint
         Dim Fields As ENUM_FIELD_TYPES() = {ENUM_FIELD_TYPES.eFeatK_NomPosX, ENUM_FIELD_TYPES.eFeatK_NomPosY, ENUM_FIELD_TYPES.eFeatK_NomPosz,
                                             ENUM_FIELD_TYPES.eFeatK_NomI, ENUM_FIELD_TYPES.eFeatK_NomJ, ENUM_FIELD_TYPES.eFeatK_NomK}
         For n As Integer = 0 To 5
-            Cmd.PutText(Values(n).ToString(CultureInfo.InvariantCulture), Fields(n), 0)
+            Cmd.PutText(CStr(Values(n)), Fields(n), 0)
         Next
         Cmd.ReDraw()
     End Sub

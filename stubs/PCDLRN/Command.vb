@@ -454,7 +454,7 @@ Public Class FeatCmd
         Dim f As ENUM_FIELD_TYPES() = If(dataSet = FDATA_DATASET.FDATA_MEAS, Measured(k), Nominal(k))
         Dim v As Double() = {a, b, c}
         For n As Integer = 0 To 2
-            Owner.PutText(v(n).ToString("R", Globalization.CultureInfo.InvariantCulture), f(n))
+            Owner.PutText(CStr(v(n)), f(n))
         Next
     End Sub
 
@@ -478,7 +478,9 @@ Public Class FeatCmd
         If k >= 0 Then
             Dim f As ENUM_FIELD_TYPES() = If(dataSet = FDATA_DATASET.FDATA_MEAS AndAlso IsSet(Measured(k)), Measured(k), Nominal(k))
             If Not IsSet(f) Then Return False
-            v = f.Select(Function(x) Val(Owner.GetText(x))).ToArray()
+            ' Feature text is written with CStr in the machine's culture (here and by the callers), and read back in it.
+            Dim d As Double
+            v = f.Select(Function(x) If(Double.TryParse(Owner.GetText(x), d), d, 0)).ToArray()
         ElseIf Not Data.TryGetValue(CInt(type) & "/" & CInt(dataSet), v) Then
             Return False
         End If
