@@ -190,7 +190,7 @@ Friend Module AbgleichESFMitCADModule
                                                       CadAccessViewModel.VWContourPoint.R1RunoutPoint.Point.Z,
                                                       CadAccessViewModel.VWContourPoint.R1RunoutPoint.PlaneVector.I,
                                                       CadAccessViewModel.VWContourPoint.R1RunoutPoint.PlaneVector.J,
-                                                      CadAccessViewModel.VWContourPoint.R1RunoutPoint.PlaneVector.K,
+                                                      CadAccessViewModel.VWContourPoint.SliceCADPlane.K,
                                                       _cmdESF)
 
                     If CadAccessViewModel.VWContourPoint.R1RunoutPoint IsNot Nothing Then

@@ -6,7 +6,7 @@ Namespace Bootstrap
 ''' <summary>
 ''' Registriert den WPF-basierten STL-Export in der PCD-Wrapper-Bibliothek
 ''' </summary>
-Public Module StlExportRegistration
+Module StlExportRegistration
 
     ' Flag, um sicherzustellen, dass die Registrierung nur einmal erfolgt
     Private Dim _isRegistered As Boolean

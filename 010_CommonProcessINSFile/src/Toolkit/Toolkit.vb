@@ -7,7 +7,7 @@ Imports Common.Math.WAI
 Friend Module ToolkitReader
     Friend Function Text(ByVal cmd As PCDLRN.Command, ByVal name As String) As String
         Dim v = cmd.GetToolkitData(name)
-        Return If(v Is Nothing, "", CStr(v))
+        Return If(v Is Nothing, "", Convert.ToString(v, CultureInfo.InvariantCulture)) ' a number put as such reads as the text form does
     End Function
 
     Friend Function Num(ByVal cmd As PCDLRN.Command, ByVal name As String) As Double
@@ -205,6 +205,8 @@ Partial Public Module ProcessINSFile
         Public Property DP5 As ClsVWFeature
         Public Property R1RunoutPoint As oRunoutPoint
         Public Property R2RunoutPoint As oRunoutPoint
+        ''' <summary>The plane the contour point's slice lies in: its point and normal, as the command keeps them (SliceCAD_Coord, SliceCAD_Vector).</summary>
+        Public Property SliceCADPlane As VectorPoint
         ''' <summary>The internal contour points.</summary>
         Public Property InternalPoints As New List(Of ClsVWFeature)
 #If NETFRAMEWORK Then
@@ -239,6 +241,8 @@ Partial Public Module ProcessINSFile
             DP5 = ClsVWFeature.Read(cmd, "DP5")
             R1RunoutPoint = oRunoutPoint.Read(cmd, "R1")
             R2RunoutPoint = oRunoutPoint.Read(cmd, "R2")
+            SliceCADPlane = New VectorPoint(Num(cmd, "SliceCAD_Coord.X"), Num(cmd, "SliceCAD_Coord.Y"), Num(cmd, "SliceCAD_Coord.Z"),
+                                            Num(cmd, "SliceCAD_Vector.I"), Num(cmd, "SliceCAD_Vector.J"), Num(cmd, "SliceCAD_Vector.K"))
             InternalPoints.Clear()
             Dim i = 1
             Do
