@@ -9,7 +9,8 @@ Imports Common.PCDWrapper
 ''' AppPcd, AppLocalize, AppStatusBar and AppCursor, and the settings view model), then creates the
 ''' view model over a part program of the measuring program stand-in, reads a feature, slices the
 ''' CAD model (a block of triangles) at it, writes the points into the part program, prints what was
-''' written and exports the points to STL and DXF. Then the plunged-hole view model reads the feature
+''' written and exports the points to STL and DXF. It reads a VW contour point, finds its runout point on
+''' CAD and exports the slice point to an XYZ file. Then the plunged-hole view model reads the feature
 ''' from the current command, and last a read with a non-feature command current shows its message.
 ''' </summary>
 Module Example003
@@ -64,6 +65,20 @@ Module Example003
         For Each file In Directory.GetFiles(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)).Where(Function(f) IO.File.GetLastWriteTimeUtc(f) >= exportStart)
             Console.WriteLine($"Exported: {file}")
         Next
+
+        ' A contour point (VW toolkit command VWBK) with its runout point R1 on the block's edge at (40, 20, 0), slice plane normal
+        ' (0, 1, 0), and its defining points DP1 on the top face and DP2 on the side; reading it finds R1 on CAD.
+        Dim esf As PCDLRN.Command = pp.Commands.Add(PCDLRN.OBTYPE.TOOLKITCOMMAND, True)
+        esf.ID = "BK1"
+        For Each t In {("VWMP", "VWBK"), ("ID", "BK1"), ("R1", "40;20;0;0;1;0;0;0;1;1;0;0"), ("DP1", "35;20;0;0;0;1"), ("DP1.ACTL", "35;20;0;0;0;1"), ("DP2", "40;20;-5;1;0;0"), ("DP2.ACTL", "40;20;-5;1;0;0")}
+            esf.PutToolkitData(t.Item2, t.Item1)
+        Next
+        vm.Command_ReadESFFeature.Execute(esf.ID)
+        vm.CADSliceView.Command_XYZFile.Execute(Nothing) ' the slice point as found on CAD, into XYZCadSamples in the current folder
+        Dim xyzFile As String = Environment.CurrentDirectory & "\XYZCadSamples\CADSlicePoint.xyz"
+        Dim r1 As RunoutPointView = vm.CADSliceView.R1.RunoutPointFromCADView
+        Console.WriteLine($"Contour point {esf.ID} read: R1 on CAD at ({r1.X}, {r1.Y}, {r1.Z}), {vm.CADSliceView.R1.RunoutPointStatus}")
+        Console.WriteLine($"Slice point (R1 on CAD stepped back along its edge) exported to {xyzFile}: {File.ReadAllLines(xyzFile).Last()}")
 
         ' The plunged-hole view model reads the current command: the insertion point goes behind the feature.
         pp.Commands.InsertionPointAfter(feature)
