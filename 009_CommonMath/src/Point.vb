@@ -171,6 +171,11 @@ Namespace WAI
 			Me.Name = Name
 		End Sub
 
+		''' <summary>The plane's normal as a line: through its point along its vector.</summary>
+		Public Shared Narrowing Operator CType(ByVal Plane As Plane) As Line
+			Return New Line(Plane.Point, Plane.Vector, 0, Plane.Name)
+		End Operator
+
 	End Class
 
 	''' <summary>

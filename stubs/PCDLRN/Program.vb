@@ -153,8 +153,9 @@ Public Class Commands
         Return H(r)
     End Function
 
+    ' A removed command is in no list: the insertion point stays where the removal left it.
     Public Sub InsertionPointAfter(cmd As Command)
-        Ip = cmd?.R
+        If cmd Is Nothing OrElse L.Contains(cmd.R) Then Ip = cmd?.R
     End Sub
 
     Friend Sub Remove(r As Rec)

@@ -64,6 +64,8 @@ Partial Public Module ProcessINSFile
                         aFeature.J = Flip(aFeature.JUnflipped, aFeature.IsMarkedForFlipVector)
                         aFeature.K = Flip(aFeature.KUnflipped, aFeature.IsMarkedForFlipVector)
                         CSVFeatures.FindPCDTypeAndAssignAssociatedImage(aFeature)
+                        ' A round hole or polygon of 10 mm or more takes the writers' "≥ 10 mm" steps.
+                        aFeature.IsDurchmesserGGZehn = aFeature.PCDType <> "SLOT" AndAlso ToDouble(aFeature.Var1) >= 10
                         ' The strategy is the one the method code names; a cap nut (HM) is a standard part.
                         aFeature.MST.StrategyName = aFeature.GetMessStrategyName()
                         If aFeature.VWMP = "HM" Then aFeature.Normteil = ClsNormteil.FromFeature(aFeature)
@@ -79,6 +81,8 @@ Partial Public Module ProcessINSFile
 
                     Case "MST"
                         Feature(1).MST.ParamPairs.Add(New oParamPair(Field(2), Field(3)))
+                        ' The strategy parameter Offset is the feature's depth: the VW writers measure the hole wall that deep.
+                        If Field(2) = ClsPMPStrings.PMP_Offset Then Feature(1).MeasureDepth = ToDouble(Field(3))
                         If Field(2) = "VWG_STANDARDPART" Then Feature(1).Normteil = ClsNormteil.FromFeature(Feature(1), Field(3))
 
                     Case "OPR"

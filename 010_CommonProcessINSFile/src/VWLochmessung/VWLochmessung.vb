@@ -95,6 +95,13 @@ Namespace VWLochmessung
             End Get
         End Property
 
+        ''' <summary>The IDs of the hits on the feature (FeatureHitsIDList).</summary>
+        Public ReadOnly Property FeatureHitsList As List(Of String)
+            Get
+                Return FeatureHitsIDList
+            End Get
+        End Property
+
         Public ReadOnly Property SurfaceHitsIDList As List(Of String)
             Get
                 Return Me.Where(Function(e) e.HitOnSurface IsNot Nothing).Select(Function(e) e.HitOnSurface.ID).ToList
