@@ -1153,6 +1153,12 @@ Public Class ClsWriteAlignment
         Return functionReturnValue
     End Function
     ''' <summary>
+    ''' The shift of the current alignment into the VW hit along its relevant axis (TransAlignVWHitRelevanteAchse).
+    ''' </summary>
+    Public Function AusrichtungTransOffsetAufVWHIT(ByRef cmd As PCDLRN.Command, ByVal SymHit As ClsVWHit) As String
+        Return TransAlignVWHitRelevanteAchse(cmd, SymHit)
+    End Function
+    ''' <summary>
     ''' Translatiert die Aktuelle Alignment auf allen Achsen  
     ''' </summary>
     ''' <param name="cmd"></param>
@@ -1597,6 +1603,15 @@ Public Class ClsWriteAlignment
 
     End Sub
 
+End Class
+
+''' <summary>The alignment writer of a VW feature's search run (ClsSchreibeSuchlauf1): ClsWriteAlignment under the name it calls.</summary>
+Public Class oWriteAlignmentCommandsForVW
+    Inherits ClsWriteAlignment
+
+    Public Sub New(ByVal curCSVFeature As ClsCSVFeature)
+        MyBase.New(curCSVFeature)
+    End Sub
 End Class
 
 End Namespace

@@ -10,7 +10,7 @@ Imports Common.WriteToPCD.WriteFeaturesToPP.Schreibe_DMISLikeToPP
 Namespace NS_WritePCDCommandsFromCSVFeature
 
 ''' <summary>
-''' The building blocks for one CSV feature (J4): the writers of NS_WritePCDCommandsFromOPR,
+''' The building blocks for one CSV feature: the writers of NS_WritePCDCommandsFromOPR,
 ''' the measured features per VW 10126 and the label, comment, dimension and tracefield.
 ''' </summary>
 Public Class ClsWritePCDCommandsFromCSVFeature
@@ -151,16 +151,17 @@ Public MustInherit Class ClsSchreibeMessungBase
         Return ids
     End Function
 
-    ''' <summary>Measures the feature hits and fits the feature type; the feature takes sID or the CSV name.</summary>
+    ''' <summary>Measures the feature hits and fits the feature type; the feature takes sID or the next ID of its kind (circle or slot).</summary>
     Protected Function Messung(ByRef cmd As Command, obType As OBTYPE, Optional sID As String = Nothing) As String
         Dim ids As List(Of String) = HitsAsPoints(cmd, CSVFeature.Hitpattern.VWLochMessung.FeatHits)
-        Schreibe_CONST_FEATURE(cmd, obType, ids, CSVFeature.ArmAssignment, If(sID, CSVFeature.CSVFeatureName), CSVFeature, Nothing, True)
+        If sID Is Nothing Then sID = GetID.GetNextID(CSVFeature, If(obType = OBTYPE.CONCIRCLE, GetID.ENUM_GETNEXTID_TYPE.CIRCLE, GetID.ENUM_GETNEXTID_TYPE.SLOT))
+        Schreibe_CONST_FEATURE(cmd, obType, ids, CSVFeature.ArmAssignment, sID, CSVFeature, Nothing, True)
         Return cmd.ID
     End Function
 
-    ''' <summary>Pre-alignment per VW 10126: the position hits give a feature whose centre becomes the origin.</summary>
-    Protected Function Vorausrichtung(ByRef cmd As Command, obType As OBTYPE) As String
-        Dim ids As List(Of String) = HitsAsPoints(cmd, CSVFeature.Hitpattern.VWLochMessung.LagebestHits)
+    ''' <summary>Pre-alignment per VW 10126: the position hits (or the hits given) give a feature whose centre becomes the origin.</summary>
+    Protected Function Vorausrichtung(ByRef cmd As Command, obType As OBTYPE, Optional hits As ClsVWHits = Nothing) As String
+        Dim ids As List(Of String) = HitsAsPoints(cmd, If(hits, CSVFeature.Hitpattern.VWLochMessung.LagebestHits))
         Dim sFeat As String = Schreibe_CONST_FEATURE(cmd, obType, ids, CSVFeature.ArmAssignment, GetID.GetNextID(CSVFeature, GetID.ENUM_GETNEXTID_TYPE.CIRCLE), CSVFeature, Nothing, False).ID
         Dim hit As New ClsVWHit(CSVFeature.Point, CSVFeature.Vector, sFeat)
         Return Module_AusrichtungTransOffset_VW_HIT.Schreibe_AusrichtungTransOffset_VW_HIT(cmd, CSVFeature, hit, Module_AusrichtungTransOffset_VW_HIT.TRANS_OFFSET_MODE.CIRCLE_MODE)
@@ -191,8 +192,8 @@ Public Class ClsSchreibeMeasCircle
     Public Function MessungNachVW10126MitEinzelpunkten(ByRef cmd As Command) As String
         Return Messung(cmd, OBTYPE.CONCIRCLE, GetID.GetNextID(CSVFeature, GetID.ENUM_GETNEXTID_TYPE.CIRCLE))
     End Function
-    Public Function VorausrichtungNachVW10126(ByRef cmd As Command) As String
-        Return Vorausrichtung(cmd, OBTYPE.CONCIRCLE)
+    Public Function VorausrichtungNachVW10126(ByRef cmd As Command, Optional hits As ClsVWHits = Nothing) As String
+        Return Vorausrichtung(cmd, OBTYPE.CONCIRCLE, hits)
     End Function
     Public Function VorausrichtungNachVW10126GA(ByRef cmd As Command) As String
         Return Vorausrichtung(cmd, OBTYPE.CONCIRCLE)
@@ -273,9 +274,10 @@ Public Class ClsSchreibeGenericFeature
         CSVFeature = curCSVFeature
     End Sub
 
+    ''' <summary>The generic plane through the feature centre, normal to the nominal hole direction (Line.WriteGenericPlane).</summary>
     Public Function EbeneInSollLochrichtung(ByRef cmd As Command, sID As String) As Command
         Initialize_GlobalObjects(CSVFeature, cmd)
-        Return Schreibe_CONST_FEATURE_2(cmd, OBTYPE.CO_FEATURE, m_FeatureCenter.ToLocalCoordinates(cmd), m_FeatureNormalVector.ToLocalCoordinates(cmd), New List(Of String), CSVFeature.ArmAssignment, If(sID, GetID.GetNextID(CSVFeature, GetID.ENUM_GETNEXTID_TYPE.PLANE)), CSVFeature, Nothing, False)
+        Return New Line(m_FeatureCenter, m_FeatureNormalVector).ToLocalCoordinates(cmd).WriteGenericPlane(cmd, If(sID, GetID.GetNextID(CSVFeature, GetID.ENUM_GETNEXTID_TYPE.PLANE)))
     End Function
 
     Public Function EbeneInRichtungEbene(ByRef cmd As Command) As String

@@ -37,6 +37,11 @@ Public Module Schreibe_DMISLikeToPP
         MessageBox.Show(ex.Message, "Schreibe_DMISLikeToPP - " & sName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
     End Sub
 
+    ''' <summary>The exception message of the writers beside ClsWriteFeaturesToPP (ClsSchreibeSuchlauf1), as that class shows its own.</summary>
+    Friend Sub GenericExeptionMessage(ex As Exception, sSubOrFunctionName As String)
+        Fehler(ex, sSubOrFunctionName)
+    End Sub
+
     ''' <summary>The nearest command of the given type at or before cmd, or Nothing.</summary>
     Private Function FindBack(cmd As Command, obType As OBTYPE) As Command
         Dim cmds As Commands = cmd.Parent
@@ -514,11 +519,11 @@ Public Module Schreibe_DMISLikeToPP
         Return Schreibe_CONST_FEATURE(cmd, OBTYPE.VIRT_OBJ_BEST_FIT_PLANE, ids, arm, curOPR.Name, curOPR.CSVFeature, Nothing, False)
     End Function
 
-    ''' <summary>VWG_ZZ: the feature point offset from the reference feature by the nominal difference.</summary>
+    ''' <summary>VWG_ZZ: the feature point offset from the reference feature by the nominal difference (a point ID; the feature's name goes to its distance).</summary>
     Public Function Schreibe_ConstructedPoint_Offset_VWG_ZZ(ByRef cmd As Command, curCSVFeature As ClsCSVFeature, RefCSVFeature As ClsCSVFeature) As Command
         Dim d As Point = curCSVFeature.Point - RefCSVFeature.Point
         Dim sRef As String = GiveMe.TheFeatureNameFromPartProgram(RefCSVFeature, cmd.Parent)
-        Return Schreibe_CONST_OFFSET_POINT(cmd, New List(Of String) From {sRef}, curCSVFeature.ArmAssignment, curCSVFeature.CSVFeatureName, curCSVFeature, d, New List(Of PutTextItem))
+        Return Schreibe_CONST_OFFSET_POINT(cmd, New List(Of String) From {sRef}, curCSVFeature.ArmAssignment, String.Empty, curCSVFeature, d, New List(Of PutTextItem))
     End Function
 
     Private Function Festfit3D(ByRef cmd As Command, obType As OBTYPE, sID As String, curCSVFeature As ClsCSVFeature, hits As List(Of String)) As String
@@ -548,8 +553,9 @@ Public Module Schreibe_DMISLikeToPP
         Return cmd.ID
     End Function
 
-    ''' <summary>Projects the measured hole points into the nominal plane (or sPlaneID); returns the IDs of the projected points.</summary>
+    ''' <summary>Projects the measured hole points into the nominal plane (or sPlaneID); returns the IDs of the projected points, which are also the feature's projected hits from then on.</summary>
     Public Function Schreibe_ProjektionDerLochGruenPunkteInSollebene(ByRef cmd As Command, sComment As String, curCSVFeature As ClsCSVFeature, hits As ClsVWHits, sPlaneID As String) As List(Of String)
+        curCSVFeature.Hitpattern.VWLochMessung.ProjectedPointsOnPlaneID.Clear()
         Schreibe_KommentarNoReport(cmd, sComment & " " & curCSVFeature.CSVFeatureName, curCSVFeature.ArmAssignment)
         If String.IsNullOrEmpty(sPlaneID) Then
             sPlaneID = Schreibe_CONST_FEATURE_2(cmd, OBTYPE.CO_FEATURE, m_FeatureCenter.ToLocalCoordinates(cmd), m_PlaneNormalVector.ToLocalCoordinates(cmd), New List(Of String), curCSVFeature.ArmAssignment, GetID.GetNextID(curCSVFeature, GetID.ENUM_GETNEXTID_TYPE.PLANE), curCSVFeature, Nothing, False).ID
@@ -618,13 +624,14 @@ Public Module Schreibe_DMISLikeToPP
         Return m
     End Function
 
-    ''' <summary>Dark green hole: measures the hole hits at measuring depth and fits the feature from them.</summary>
+    ''' <summary>Dark green hole: measures the hole hits at measuring depth under their IDs and fits a circle from them under the next circle ID;
+    ''' with sID (the search run's circle) the hits get new point IDs.</summary>
     Public Function Schreibe_FeatureMessungLochDunkelgruen_DMISLike(ByRef cmd As Command, curCSVFeature As ClsCSVFeature, Optional sID As String = Nothing) As String
         Dim ids As New List(Of String)
         For Each h As ClsVWHit In curCSVFeature.Hitpattern.VWLochMessung.FeatHits
-            ids.Add(ClsSharedSchreibeFeature.ContactVectorPoint(cmd, h.VP.ToLocalCoordinates(cmd), curCSVFeature.ArmAssignment, h.ID).ID)
+            ids.Add(ClsSharedSchreibeFeature.ContactVectorPoint(cmd, h.VP.ToLocalCoordinates(cmd), curCSVFeature.ArmAssignment, If(sID Is Nothing, h.ID, GetID.GetNextID(curCSVFeature, GetID.ENUM_GETNEXTID_TYPE.POINT))).ID)
         Next
-        Return Schreibe_ConstructedCircle_Festfit3D(cmd, If(sID, curCSVFeature.CSVFeatureName), curCSVFeature, ids)
+        Return Schreibe_ConstructedCircle_Festfit3D(cmd, If(sID, GetID.GetNextID(curCSVFeature, GetID.ENUM_GETNEXTID_TYPE.CIRCLE)), curCSVFeature, ids)
     End Function
 
     ''' <summary>Search run 2: CNC search for the hole centre, a circle from the feature hits, then an alignment levelled on the measured

@@ -153,8 +153,12 @@ Public Module Module_AusrichtungTransOffset_VW_HIT
 End Module
 
 Public Module Module_Ausrichtung_Lochnebenachse
-    ''' <summary>Rotates the secondary axis onto the nominal orient direction of the hole.</summary>
+    ''' <summary>Rotates the secondary axis onto the nominal orient direction of the hole; only where the current alignment has the level step that rotation builds on.</summary>
     Public Function Schreibe_Ausrichtung_Lochnebenachse(ByRef cmd As Command, curCSVFeature As ClsCSVFeature) As String
+        Dim c As Command = cmd.Parent.CurrentAlignment
+        Do While c IsNot Nothing AndAlso c.Type <> OBTYPE.LEVEL_ALIGN AndAlso c.Type <> OBTYPE.END_ALIGN AndAlso c.Next()
+        Loop
+        If c Is Nothing OrElse c.Type <> OBTYPE.LEVEL_ALIGN Then Return String.Empty
         Return New ClsWriteAlignment(curCSVFeature).EindrehenAufSollLochrichtungNebenachse(cmd)
     End Function
 End Module
@@ -162,13 +166,7 @@ End Module
 ''' <summary>Pre-alignment of a hole from its position hits: a circle from the hits, origin in its centre.</summary>
 Public Class ClsVorausrichtungÜberLochmessung
     Public Function Schreibe_Ausrichtung_VorausrichtungÜberLochmessung(ByRef cmd As Command, curCSVFeature As ClsCSVFeature, hits As ClsVWHits) As String
-        Dim ids As New List(Of String)
-        For Each h As ClsVWHit In hits
-            ids.Add(ClsSharedSchreibeFeature.ContactVectorPoint(cmd, h.VP.ToLocalCoordinates(cmd), curCSVFeature.ArmAssignment, GetNextID(curCSVFeature, ENUM_GETNEXTID_TYPE.POINT)).ID)
-        Next
-        Dim sCircle As String = Schreibe_ConstructedCircle_Festfit3D(cmd, GetNextID(curCSVFeature, ENUM_GETNEXTID_TYPE.CIRCLE), curCSVFeature, ids)
-        Dim hit As New ClsVWHit(curCSVFeature.Point, curCSVFeature.Vector, sCircle)
-        Return Schreibe_AusrichtungTransOffset_VW_HIT(cmd, curCSVFeature, hit, TRANS_OFFSET_MODE.CIRCLE_MODE)
+        Return New NS_WritePCDCommandsFromCSVFeature.ClsSchreibeMeasCircle(curCSVFeature).VorausrichtungNachVW10126(cmd, hits)
     End Function
 End Class
 
@@ -182,17 +180,19 @@ Public Class ClsSchreibeStandardpart
     End Function
 End Class
 
-''' <summary>Writes one CSV feature through its measuring principle (J1 → J2).</summary>
+''' <summary>Writes one CSV feature through its measuring principle.</summary>
 Public Class ClsSchreibeCSVFeature
     Public Function Schreibe_CSVFeature(item As ViewModelBase_Feature, curCSVFeature As ClsCSVFeature, ByRef cmd As Command, IsReplace As Boolean, StatusbarInfo As ClsStatusBarInfo, progress As IProgress(Of ClsStatusBarInfo)) As Boolean
         Dim wrapper As New ClsCommandWrapper(cmd, Nothing)
+        ' The IDs of search run 1 and of the measured plane belong to the feature written before.
+        m_RefAlignmentID_SL1 = String.Empty : m_AlignmentID_SL1_1 = String.Empty : m_AlignmentID_SL1_2 = String.Empty : m_IDMeasPlane = String.Empty
         Dim bRet As Boolean = New ClsMessprinzipInEinzelschritten(progress).InEinzelschritten(cmd, curCSVFeature, wrapper, m_AsyncWorker)
         item.IsFeatureCouldNotBeWritten = Not bRet
         Return bRet
     End Function
 End Class
 
-''' <summary>Writes one operation (OPR) by its operation type (J1 → J3), after the probe tip for it (ClsSchreibeTip).</summary>
+''' <summary>Writes one operation (OPR) by its operation type, after the probe tip for it (ClsSchreibeTip).</summary>
 Public Class ClsSchreibeOPR
     Public Function Schreibe_OPR(item As ViewModelBase_Feature, curOPR As CSV_OPR, ByRef cmd As Command, IsReplace As Boolean, StatusbarInfo As ClsStatusBarInfo, progress As IProgress(Of ClsStatusBarInfo)) As Boolean
         Dim nBefore As Integer = cmd.Parent.Count

@@ -58,7 +58,7 @@ Namespace WriteFeaturesToPP
                 Dim PrehitCMD As Double = Schreibe_DMISLikeToPP.GetCurrentPrehit(cmd)
                 Dim sMethod As String = curCSVFeature.GetMessStrategyName()
                 Dim csvFeatureCommandsWriter As New ClsWritePCDCommandsFromCSVFeature(curCSVFeature, curCSVFeature.AsyncBackgroundWorker)
-                Dim cc As New ClsWriteAlignment(curCSVFeature)
+                Dim cc As New oWriteAlignmentCommandsForVW(curCSVFeature)
 
                 ' The UID of the search-run-2 IF block is kept so that, at the end, the cursor can
                 ' be put back behind that block. Everything written in between goes wherever the
@@ -480,6 +480,7 @@ Namespace WriteFeaturesToPP
                 ' Stored for later use as the reference alignment of search run 1.
                 m_RefAlignmentID_SL1 = GetID.GetCurrentAlignmentID(curCSVFeature)
                 Dim RefAligment As String = cmds.CurrentAlignment.ID
+                m_AlignmentID_LearnMode = RefAligment
                 ' The text of this setting becomes the first parameter of the learned alignment.
                 Dim strIDSetting As PCDLRN.Variable = cmd.SolveExpression("GETSETTING(" & Chr(34) & "LangStr(57002)" & Chr(34) & ")")
                 Dim strAlignmentID As String = GetID.GetNextID(curCSVFeature, GetID.ENUM_GETNEXTID_TYPE.AUSRICHTUNG)
@@ -498,7 +499,6 @@ Namespace WriteFeaturesToPP
                 Schreibe_DMISLikeToPP.Sub_AssignArm(cmd, curCSVFeature.ArmAssignment, False)
                 cmd.Marked = True
                 cmd.PutText(strAlignmentID, PCDLRN.ENUM_FIELD_TYPES.PCDFIELD_STRING, 0)  ' Messebene bekommt einen neuen Namen
-                m_AlignmentID_LearnMode = strAlignmentID
                 cmd.PutText(sParameter(0), PCDLRN.ENUM_FIELD_TYPES.PCDFIELD_VAR_NUMERIC_INPUT_2, 1)
                 cmd.PutText(sParameter(1), PCDLRN.ENUM_FIELD_TYPES.PCDFIELD_VAR_NUMERIC_INPUT_2, 2)
                 cmd.SetToggleString(2, PCDLRN.ENUM_FIELD_TYPES.PCDFIELD_ALIG_MODE, 0)
@@ -615,7 +615,7 @@ Namespace WriteFeaturesToPP
             Catch ex As Exception
                 ' Unlike the two functions above, errors here go through the shared exception
                 ' message routine.
-                Call ClsWriteFeaturesToPP.GenericExeptionMessage(ex, "Schreibe_Suchlauf1_VariableSL1")
+                Call GenericExeptionMessage(ex, "Schreibe_Suchlauf1_VariableSL1")
             End Try
         End Sub
 

@@ -669,7 +669,7 @@ Namespace WriteFeaturesToPP
                         Schreibe_KommentarNoReport(cmd, {"Schritt 35: Projektion der Istpunkte 7, 9, 11, 13, 15 und 17 auf die Sollebene 1"}, curCSVFeature, ENUM_SCHRITT.Schritt35)
                         ' GK projects the six hit points of the polygonal hole and evaluates them
                         ' as a circle, using the same step pattern as CK and HK.
-                        ProjPointsLoch = CurrentCSVFeature.SchreibeProjection.PunkteInEbene(cmd, CurClsVWEdgePoints.FeatureHitsIDList, ErsteProjEbene.ID)
+                        ProjPointsLoch = CurrentCSVFeature.SchreibeProjection.PunkteInEbene(cmd, CurClsVWEdgePoints.FeatureHitsList, ErsteProjEbene.ID)
 
                         Schreibe_KommentarNoReport(cmd, {"Schritt 36: Erzeugung eines Kreises aus den Projektionspunkten 1 bis 6"}, curCSVFeature, ENUM_SCHRITT.Schritt36)
                         VWVectorPoint1 = Schreibe_CONST_FEATURE_2(cmd, CType(521, OBTYPE), m_FeatureCenter, m_FeatureNormalVector, ProjPointsLoch, curCSVFeature.ArmAssignment, String.Empty, curCSVFeature, New List(Of PutTextItem), False)
@@ -728,7 +728,7 @@ Namespace WriteFeaturesToPP
                         ErsteProjEbene = CurrentCSVFeature.SchreibeGenericFeature.EbeneInSollLochrichtung(cmd, Nothing)
 
                         Schreibe_KommentarNoReport(cmd, KommentarSchritt29, curCSVFeature, ENUM_SCHRITT.Schritt29)
-                        ProjPointsLoch = CurrentCSVFeature.SchreibeProjection.PunkteInEbene(cmd, CurClsVWEdgePoints.FeatureHitsIDList, ErsteProjEbene.ID)
+                        ProjPointsLoch = CurrentCSVFeature.SchreibeProjection.PunkteInEbene(cmd, CurClsVWEdgePoints.FeatureHitsList, ErsteProjEbene.ID)
 
                         Schreibe_KommentarNoReport(cmd, KommentarSchritt30, curCSVFeature, ENUM_SCHRITT.Schritt30)
                         VWVectorPoint1 = Schreibe_CONST_FEATURE_2(cmd, CType(521, OBTYPE), m_FeatureCenter, m_FeatureNormalVector, ProjPointsLoch, curCSVFeature.ArmAssignment, String.Empty, curCSVFeature, New List(Of PutTextItem), False)
@@ -819,7 +819,7 @@ Namespace WriteFeaturesToPP
                                     Dim ebenedurchMPASLPoint As New Plane(NormaleAufEbene.Point, NormaleAufEbene.Vector, "")
 
                                     Dim ProjizierterPunktauMPASLPoint As Point = Point3.ProjectPointToPlane(clsVWPointSuchl.Point, ebenedurchMPASLPoint)
-                                    Dim PunktProj As Command = Schreibe_CONST_FEATURE_2(cmd, CType(512, OBTYPE), ProjizierterPunktauMPASLPoint, ebenedurchMPASLPoint.Vector, ListPunkteFlaech1, curCSVFeature.ArmAssignment, String.Empty, curCSVFeature, New List(Of PutTextItem), False)
+                                    Dim PunktProj As Command = Schreibe_CONST_FEATURE_2(cmd, CType(512, OBTYPE), ProjizierterPunktauMPASLPoint, CType(ebenedurchMPASLPoint, Line).Vector, ListPunkteFlaech1, curCSVFeature.ArmAssignment, String.Empty, curCSVFeature, New List(Of PutTextItem), False)
 
                                     ' Stored on the edge point; the second projection pass
                                     ' overwrites it with the ID of the projection onto the second

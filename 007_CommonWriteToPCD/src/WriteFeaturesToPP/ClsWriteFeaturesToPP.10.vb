@@ -264,7 +264,7 @@ Namespace WriteFeaturesToPP
         ''' Shows a modal WPF message box with the exception text, a blank line and the caller name,
         ''' then waits for OK. The Try/Catch around it lets callers continue after an error.
         ''' </summary>
-        Public Shared Sub GenericExeptionMessage(ByVal locEx As Exception, ByVal sSubOrFunctionName As String)
+        Public Sub GenericExeptionMessage(ByVal locEx As Exception, ByVal sSubOrFunctionName As String)
             Try
                 MessageBox.Show(locEx.Message & vbNewLine & vbNewLine & sSubOrFunctionName, My.Application.Info.ProductName, MessageBoxButton.OK, MessageBoxImage.Warning)
             Catch ex As Exception

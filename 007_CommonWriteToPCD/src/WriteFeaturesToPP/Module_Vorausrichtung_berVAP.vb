@@ -164,7 +164,7 @@ Public Module Module_VorausrichtungÜberVAP
             Dim myVWLOCHMES As New VWLochmessung.ClsVWHit(myVectorPoint.Point, myVectorPoint.Vector, Point1.ID)
             ' The shift uses the transformed point and the ID of the measured point, so the
             ' coordinate system is moved into that point.
-            myClsWrite.SchreibeVWAusrichtung.TransAlignVWHitRelevanteAchse(cmd, myVWLOCHMES)
+            myClsWrite.SchreibeVWAusrichtung.AusrichtungTransOffsetAufVWHIT(cmd, myVWLOCHMES)
 
         Catch ex As Exception
             ' Any exception is shown to the operator and then swallowed. Commands inserted before
