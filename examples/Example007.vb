@@ -74,8 +74,9 @@ Module Example007
     ''' The VW run ("007 vw [CSV file]"): with the company setting Teltara each feature and operation of the CSV file
     ''' (default data\vw.csv, one feature a measuring principle group) is written on its own through
     ''' ClsWriteFeaturesToPP, and a line lists whether it was written, the number of commands it added and the kind
-    ''' of the command named after it, and the probe tip written for it. A principle that gives a message shows it in
-    ''' a message box.
+    ''' of the command named after it, the probe tip written for it and the alignments it recalls; a last line names
+    ''' the IDs borne by more than one command (a recall bears the ID of the alignment it recalls, so recalls are
+    ''' left out). A principle that gives a message shows it in a message box.
     ''' </summary>
     Private Sub RunVW(pcd As PCDLRN.Application, cmd As PCDLRN.Command, args As String())
         Dim csvFile = If(args.Length > 0, args(0), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "vw.csv"))
@@ -91,10 +92,16 @@ Module Example007
             Dim n As Integer = cmds.Count
             writer.Schreibe_CSVFeaturesInsMessprogramm({item}.ToList(), all, cmd, False, True, False, Nothing)
             Dim feature As PCDLRN.Command = cmds.Item(f.ID)
-            Dim tip As PCDLRN.Command = Enumerable.Range(n + 1, cmds.Count - n).Select(Function(i) cmds.Item(i)).FirstOrDefault(Function(c) c.IsActiveTip)
+            Dim added = Enumerable.Range(n + 1, cmds.Count - n).Select(Function(i) cmds.Item(i)).ToList()
+            Dim tip As PCDLRN.Command = added.FirstOrDefault(Function(c) c.IsActiveTip)
+            Dim recalls = added.Where(Function(c) c.Type = PCDLRN.OBTYPE.RECALL_ALIGN).Select(Function(c) c.ID).ToList()
             Console.WriteLine($"{f.ID} ({f.GetCSVFeature.VWMP}): {If(item.IsFeatureCouldNotBeWritten, "not written", "written")}, {cmds.Count - n} commands" &
-                              $"{If(feature Is Nothing, "", ", the feature a " & feature.TypeDescription)}{If(tip Is Nothing, "", ", tip " & tip.ActiveTipCommand.TipID)}")
+                              $"{If(feature Is Nothing, "", ", the feature a " & feature.TypeDescription)}{If(tip Is Nothing, "", ", tip " & tip.ActiveTipCommand.TipID)}" &
+                              $"{If(recalls.Count = 0, "", ", recalls " & String.Join(", ", recalls))}")
         Next
+        Dim sharedIDs = Enumerable.Range(1, cmds.Count).Select(Function(i) cmds.Item(i)).Where(Function(c) c.ID <> "" AndAlso c.Type <> PCDLRN.OBTYPE.RECALL_ALIGN).
+                     GroupBy(Function(c) c.ID).Where(Function(g) g.Count() > 1).Select(Function(g) g.Key).ToList()
+        Console.WriteLine($"IDs of more than one command: {If(sharedIDs.Count = 0, "none", String.Join(", ", sharedIDs))}")
     End Sub
 
 End Module
