@@ -63,8 +63,8 @@ Public Class ClsWritePCDCommandsFromCSVFeature
             Case Else : Return Schreibe_AutoVectorFeature(CSVFeature, cmd, p.X, p.Y, p.Z, v.I, v.J, v.K, String.Empty, CSVFeature.CSVFeatureName)
         End Select
         Dim f As FeatCmd = ClsSharedSchreibeFeature.Schreibe_FeatureWithIPDefaults(CSVFeature, obType, cmd).FeatureCommand
-        f.PutData(New Point(Val(CSVFeature.Var1), 0, 0).ToPCDPointData, FDATA_LENGTH, FDAT_ALL, FCOORD_GLOBAL)
-        If Not String.IsNullOrEmpty(CSVFeature.Var2) Then f.PutData(New Point(Val(CSVFeature.Var2), 0, 0).ToPCDPointData, FDATA_STATION, FDAT_ALL, FCOORD_GLOBAL)
+        f.PutData(New Point(ClsCSVFeatures.ToDouble(CSVFeature.Var1), 0, 0).ToPCDPointData, FDATA_LENGTH, FDAT_ALL, FCOORD_GLOBAL)
+        If Not String.IsNullOrEmpty(CSVFeature.Var2) Then f.PutData(New Point(ClsCSVFeatures.ToDouble(CSVFeature.Var2), 0, 0).ToPCDPointData, FDATA_STATION, FDAT_ALL, FCOORD_GLOBAL)
         Dim o As Vektor3 = CSVFeature.OrientVector
         If obType = OBTYPE.object_longhole Then f.PutVector(FVECTOR_NORMAL_VECTOR_SEC, FDAT_ALL, o.I, o.J, o.K)
         Return cmd

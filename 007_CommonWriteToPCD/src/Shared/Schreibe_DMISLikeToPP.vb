@@ -439,7 +439,7 @@ Public Module Schreibe_DMISLikeToPP
     ''' <summary>Offsets the origin along the level axis by the sheet thickness (bIsStart) or back to the top side.</summary>
     Public Function Schreibe_Ausrichtung_Offset_Thickness(ByRef cmd As Command, curCSVFeature As ClsCSVFeature, bIsStart As Boolean, bWithThickness As Boolean, bTwoWay As Boolean) As String
         Dim arm As ENUM_ARMASSIGNMENT = curCSVFeature.ArmAssignment
-        Dim dOffset As Double = Val(curCSVFeature.Thick)
+        Dim dOffset As Double = ClsCSVFeatures.ToDouble(curCSVFeature.Thick)
         If bTwoWay Then dOffset /= 2
         If Not bIsStart Then dOffset = -dOffset
         Dim sID As String = GetID.GetNextID(curCSVFeature, GetID.ENUM_GETNEXTID_TYPE.AUSRICHTUNG)
@@ -589,7 +589,7 @@ Public Module Schreibe_DMISLikeToPP
 
     Public Function Schreibe_AutoVectorFeature_WithACTLThickness(curCSVFeature As ClsCSVFeature, ByRef cmd As Command, X As Double, Y As Double, Z As Double, I As Double, J As Double, K As Double, sRmeas As String, sID As String) As Command
         Schreibe_AutoVectorFeature(curCSVFeature, cmd, X, Y, Z, I, J, K, sRmeas, sID)
-        cmd.FeatureCommand.Thickness = Val(curCSVFeature.Thick)
+        cmd.FeatureCommand.Thickness = ClsCSVFeatures.ToDouble(curCSVFeature.Thick)
         Return Done(cmd)
     End Function
 
@@ -613,7 +613,7 @@ Public Module Schreibe_DMISLikeToPP
     Public Function Berechne_AlleVWLochPunkteInCADReference(curCSVFeature As ClsCSVFeature, cmd As Command) As ClsVWLochMessung
         Initialize_GlobalObjects(curCSVFeature, cmd)
         Dim m As ClsVWLochMessung = curCSVFeature.Berechne_AlleVWLochPunkteInCADReference(New ClsCommandWrapper(cmd, Nothing))
-        m.PrehitDistance = Val(If(curCSVFeature.PCDType = "SLOT", curCSVFeature.Var2, curCSVFeature.Var1)) / 2 - m_TheoProbeRad
+        m.PrehitDistance = ClsCSVFeatures.ToDouble(If(curCSVFeature.PCDType = "SLOT", curCSVFeature.Var2, curCSVFeature.Var1)) / 2 - m_TheoProbeRad
         m.PrehitDistanceFlipped = m.PrehitDistance
         Return m
     End Function
@@ -691,14 +691,19 @@ Public Module Schreibe_DMISLikeToPP
         Return Done(cmd)
     End Function
 
-    ''' <summary>The X, Y, Z and 3D distances between the two features of a DIST operation.</summary>
+    ''' <summary>The X, Y, Z and 3D distances between the two features of a DIST operation, with the bounds of the feature's
+    ''' tolerances 10, 11, 12 and 4 (the types ClsWriteFeaturesToPP.6 reads for them).</summary>
     Public Function Schreibe_AlleVierAbstandMerkmale(ByRef cmd As Command, curOPR As CSV_OPR, curCSVFeature As ClsCSVFeature, Is2D As Boolean) As Command
         Dim f1 As String = GiveMe.TheFeatureNameFromPartProgram(curOPR.FeatureInExecutionOrder(0), cmd.Parent)
         Dim f2 As String = GiveMe.TheFeatureNameFromPartProgram(curOPR.FeatureInExecutionOrder(1), cmd.Parent)
-        For Each sAxis As String In {"X", "Y", "Z"}
-            Schreibe_Abstand(cmd, sAxis & "_" & curOPR.Name, f1, f2, curCSVFeature, If(Is2D, "2D", "3D"), sAxis)
+        For Each a In {({"X", "X", "10"}), ({"Y", "Y", "11"}), ({"Z", "Z", "12"}), ({"3D", "NONE", "4"})}
+            Schreibe_Abstand(cmd, a(0) & "_" & curOPR.Name, f1, f2, curCSVFeature, If(Is2D, "2D", "3D"), a(1))
+            Dim tol As CSV_TOL = curCSVFeature.TG?.TolItems?.FindByType(a(2))
+            If tol Is Nothing Then Continue For
+            If Not String.IsNullOrEmpty(tol.Upper) Then cmd.PutText(tol.Upper.Replace(","c, "."c), ENUM_FIELD_TYPES.UPPER_TOLERANCE, 0)
+            If Not String.IsNullOrEmpty(tol.Lower) Then cmd.PutText(tol.Lower.Replace(","c, "."c), ENUM_FIELD_TYPES.LOWER_TOLERANCE, 0)
         Next
-        Return Schreibe_Abstand(cmd, "3D_" & curOPR.Name, f1, f2, curCSVFeature, If(Is2D, "2D", "3D"), "NONE")
+        Return cmd
     End Function
 #End Region
 

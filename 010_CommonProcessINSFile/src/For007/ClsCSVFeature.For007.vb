@@ -127,7 +127,12 @@ Partial Public Module ProcessINSFile
                 _IDFullNameInPP = value
             End Set
         End Property
-        Public Property IDInAttachPP As String
+        ''' <summary>The ID the feature stands under in the part program it is written to: the full ID it is written under.</summary>
+        Public ReadOnly Property IDInAttachPP As String
+            Get
+                Return IDFullNameInPP
+            End Get
+        End Property
         Public Property CSVInputLine As String
         Public Property CSVSettings As oCSVSettings
         Public Property ArmAssignment As ENUM_ARMASSIGNMENT = ENUM_ARMASSIGNMENT.arm1

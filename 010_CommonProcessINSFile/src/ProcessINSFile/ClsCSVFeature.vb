@@ -99,15 +99,17 @@ Partial Public Module ProcessINSFile
         ''' for a kind CoreView export does not support.
         ''' </summary>
         Public Function ExportToCoreView(sw As TextWriter) As Boolean
-            Dim position = String.Join(", ", X, Y, Z, I, J, K)
+            ' The reader hands numbers on in the current culture; DMIS takes a decimal point.
+            Dim Dmis = Function(values As String()) String.Join(", ", values.Select(Function(v) v?.Replace(Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator, ".")))
+            Dim position = Dmis({X, Y, Z, I, J, K})
             Select Case PCDType
                 Case "POINT"
                     sw.WriteLine($"F({CSVFeatureName}) = FEAT / POINT, CART, {position}")
                 Case "CIRCLE"
-                    sw.WriteLine($"F({CSVFeatureName}) = FEAT / CIRCLE, INNER, CART, {position}, {Var1}")
+                    sw.WriteLine($"F({CSVFeatureName}) = FEAT / CIRCLE, INNER, CART, {position}, {Dmis({Var1})}")
                 Case "SLOT"
                     Dim form = If(Attr1 = "FLAT", "FLAT", "ROUND")
-                    sw.WriteLine($"F({CSVFeatureName}) = FEAT / CPARLN, INNER, {form}, CART, {position}, {I1}, {J1}, {K1}, {Var1}, {Var2}")
+                    sw.WriteLine($"F({CSVFeatureName}) = FEAT / CPARLN, INNER, {form}, CART, {position}, {Dmis({I1, J1, K1, Var1, Var2})}")
                 Case Else
                     Return False
             End Select

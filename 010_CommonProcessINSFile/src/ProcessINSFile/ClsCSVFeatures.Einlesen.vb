@@ -15,7 +15,7 @@ Partial Public Module ProcessINSFile
         '''   TXT;feature;comment line
         '''   TOL;feature;type;name;lower;upper;outputflag(0/1)[;axis letter]
         '''   MST;feature;strategy name;value
-        '''   OPR;name;operation type;main feature[;feature...]   (the main feature is its first feature)
+        '''   OPR;name;operation type;feature[;feature...]   (its main feature is the FEAT of its name, else its first feature)
         ''' A record names only features read before it. A wrong record throws a FormatException
         ''' naming the file and line.
         ''' </summary>
@@ -53,11 +53,11 @@ Partial Public Module ProcessINSFile
                         Dim aFeature As New ClsCSVFeature With {
                             .ID = Field(1), .CSVFeatureName = Field(1), .CSVFullFileName = sFileName,
                             .CSVFeatureType = Field(2), .VWMP = Field(3),
-                            .X = Field(4), .Y = Field(5), .Z = Field(6),
-                            .IUnflipped = Field(7), .JUnflipped = Field(8), .KUnflipped = Field(9),
-                            .I1 = Field(10), .J1 = Field(11), .K1 = Field(12),
-                            .I2 = Field(13), .J2 = Field(14), .K2 = Field(15),
-                            .Var1 = Field(16), .Var2 = Field(17), .Thick = Field(18), .Attr1 = Field(19),
+                            .X = Number(Field(4)), .Y = Number(Field(5)), .Z = Number(Field(6)),
+                            .IUnflipped = Number(Field(7)), .JUnflipped = Number(Field(8)), .KUnflipped = Number(Field(9)),
+                            .I1 = Number(Field(10)), .J1 = Number(Field(11)), .K1 = Number(Field(12)),
+                            .I2 = Number(Field(13)), .J2 = Number(Field(14)), .K2 = Number(Field(15)),
+                            .Var1 = Number(Field(16)), .Var2 = Number(Field(17)), .Thick = Number(Field(18)), .Attr1 = Field(19),
                             .RoleName = Field(20), .Orient = Field(21), .IsMarkedForFlipVector = Field(22) = "1",
                             .ParentCSV_SET = currentSet, .Parent = CSVFeatures, .CSVSettings = _CSVSettings, .CSVInputLine = line}
                         aFeature.I = Flip(aFeature.IUnflipped, aFeature.IsMarkedForFlipVector)
@@ -74,8 +74,14 @@ Partial Public Module ProcessINSFile
 
                     Case "TOL"
                         Feature(1).TG.TolItems.Add(New CSV_TOL With {
-                            .Type = Field(2), .Name = Field(3), .Lower = Field(4), .Upper = Field(5),
+                            .Type = Field(2), .Name = Field(3), .Lower = Number(Field(4)), .Upper = Number(Field(5)),
                             .OutputFlag = Field(6), .AxisLetter = Field(7)})
+                        ' The IXVIVAN_IPP distances read their bounds as TolCharacteristic1-4: the tolerance types 4 (3D), 10, 11, 12 (X, Y, Z).
+                        Dim n = Array.IndexOf({"4", "10", "11", "12"}, Field(2)) + 1
+                        If n > 0 Then
+                            Feature(1).ImportDictionary($"TolCharacteristic{n}.LowerToleranceValue") = Number(Field(4))
+                            Feature(1).ImportDictionary($"TolCharacteristic{n}.UpperToleranceValue") = Number(Field(5))
+                        End If
 
                     Case "MST"
                         Feature(1).MST.ParamPairs.Add(New oParamPair(Field(2), Field(3)))
@@ -89,7 +95,8 @@ Partial Public Module ProcessINSFile
                             aOPR.Pairs.Add(New oPair With {.RoleName = Feature(index).RoleName, .FeatureName = Field(index), .CSVFeature = Feature(index)})
                         Next
                         If aOPR.FeatureInExecutionOrder.Count = 0 Then Throw New FormatException($"{sFileName}, line {lineNumber}: operation without features")
-                        aOPR.CSVFeature = aOPR.FeatureInExecutionOrder(0)
+                        ' A feature of the operation's own name, read before it, is the operation's feature; else its first feature.
+                        aOPR.CSVFeature = If(CSVFeatures.FindCSVFeatureByName(aOPR.Name), aOPR.FeatureInExecutionOrder(0))
                         aOPR.AssociateImageFromOPRType()
                         CSVFeatures.AllCSVFeaturesAndOperations.Add(aOPR)
 
@@ -104,7 +111,15 @@ Partial Public Module ProcessINSFile
         ''' </summary>
         Private Shared Function Flip(value As String, isFlipped As Boolean) As String
             If Not isFlipped OrElse value = "" Then Return value
-            Return (0 - ToDouble(value)).ToString(CultureInfo.InvariantCulture)
+            Return (0 - ToDouble(value)).ToString(CultureInfo.CurrentCulture)
+        End Function
+
+        ''' <summary>
+        ''' A number of the file (decimal point) as the model hands it on: with the decimal separator of the
+        ''' current culture, which CDbl and ToDouble read.
+        ''' </summary>
+        Private Shared Function Number(value As String) As String
+            Return value.Replace(".", CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
         End Function
 
     End Class

@@ -78,6 +78,7 @@ Partial Public Module ProcessINSFile
             Dim members As New HashSet(Of ClsCSVFeature)
             For Each opr In AllCSVFeaturesAndOperations.OfType(Of CSV_OPR)()
                 members.UnionWith(opr.FeatureInExecutionOrder)
+                members.Add(opr.CSVFeature)
             Next
 
             Dim count = AllCSVFeaturesAndOperations.Count
@@ -128,11 +129,11 @@ Partial Public Module ProcessINSFile
         End Function
 
         ''' <summary>
-        ''' A CSV number (decimal point); an empty value is 0.
+        ''' A number of a CSV feature (as the reader hands it on, in the current culture); an empty value is 0.
         ''' </summary>
-        Friend Shared Function ToDouble(value As String) As Double
+        Public Shared Function ToDouble(value As String) As Double
             If String.IsNullOrEmpty(value) Then Return 0
-            Return Double.Parse(value, CultureInfo.InvariantCulture)
+            Return Double.Parse(value, CultureInfo.CurrentCulture)
         End Function
 
     End Class
