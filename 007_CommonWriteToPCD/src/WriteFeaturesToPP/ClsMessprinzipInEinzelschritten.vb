@@ -133,7 +133,7 @@ Public Class ClsMessprinzipInEinzelschritten
             '   Es macht keinen Unterschied ob der Freihalteweg davor oder dahinter gefahren wird. Die Koordinaten im Programmcode sind identisch.
             ' - Damit der Freihalteweg VOR dem Feature in der PP-Datei platziert wird - VOR dem Feature einfügen.
             ' ###########################################################################################################################################################
-            ClsWriteFeaturesToPP.Write_AvoidanceMove(cmd, curCSVFeature, ENUM_AUTOMOVE.BeforeStart)
+            ClsWriteFeaturesToPP.Write_AvoidanceMove(cmd, curCSVFeature, ENUM_AUTOMOVE.CABEFORE)
 
             Dim CSV As oCSVSettings = curCSVFeature.Parent.CSVSettings
             ' The local copy is changed by the group setting and by RPS features; the settings
@@ -566,7 +566,7 @@ NextStepCreateDimensions:
 
             ' This pairs with the CABEFORE move at the start. It is written after the last command
             ' of the feature or its dimensions.
-            ClsWriteFeaturesToPP.Write_AvoidanceMove(cmd, curCSVFeature, ENUM_AUTOMOVE.AfterEnd)
+            ClsWriteFeaturesToPP.Write_AvoidanceMove(cmd, curCSVFeature, ENUM_AUTOMOVE.CAAFTER)
 
             ' I, J and K are reset from the unflipped values whether or not they were flipped
             ' above, so the CSV feature leaves this method with its original vector strings. The

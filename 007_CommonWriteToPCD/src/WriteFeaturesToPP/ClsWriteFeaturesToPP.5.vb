@@ -145,7 +145,7 @@ Namespace WriteFeaturesToPP
                     For Each eo In curSET.OperationsOrFeatures
                         ' Dispatch compares the exact full type name. A subclass or a type in
                         ' another namespace falls to Case Else and is not counted.
-                        Select Case eo.GetType().FullName.Replace("+", ".")
+                        Select Case eo.GetType().FullName
                             Case "Common.ProcessINSFile.ProcessINSFile.CSV_OPR"
                                 Dim curOPR = TryCast(eo, CSV_OPR)
                                 ' Counts the OPR's features only when the set has marked features.

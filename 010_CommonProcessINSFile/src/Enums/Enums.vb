@@ -160,7 +160,9 @@ Partial Public Module ProcessINSFile
     Public Enum ENUM_AUTOMOVE
         None = 0
         BeforeStart = 1
+        CABEFORE = 1
         AfterEnd = 2
+        CAAFTER = 2
         BeforeLaseCutAfterStart = 3
     End Enum
 
