@@ -1,3 +1,4 @@
+Imports System.Collections.ObjectModel
 Imports PCDLRN
 Imports Common.BasisKlassen
 Imports Common.Math.WAI
@@ -182,20 +183,58 @@ Public Class ClsSchreibeStandardpart
     End Function
 End Class
 
-''' <summary>Writes one CSV feature through its measuring principle (J1 → J2).</summary>
+''' <summary>Writes one CSV feature through its measuring principle (J1 → J2); the commands it wrote go to its RecentAddedCommandsList.</summary>
 Public Class ClsSchreibeCSVFeature
     Public Function Schreibe_CSVFeature(item As ViewModelBase_Feature, curCSVFeature As ClsCSVFeature, ByRef cmd As Command, IsReplace As Boolean, StatusbarInfo As ClsStatusBarInfo, progress As IProgress(Of ClsStatusBarInfo)) As Boolean
+        Dim before As HashSet(Of Long) = CommandUIDs(cmd.Parent)
         Dim wrapper As New ClsCommandWrapper(cmd, Nothing)
         Dim bRet As Boolean = New ClsMessprinzipInEinzelschritten(progress).InEinzelschritten(cmd, curCSVFeature, wrapper, m_AsyncWorker)
+        AddWrittenCommands(cmd.Parent, before, curCSVFeature.RecentAddedCommandsList)
         item.IsFeatureCouldNotBeWritten = Not bRet
         Return bRet
     End Function
+
+    ''' <summary>The unique ID of a command, hi and lo in one number.</summary>
+    Friend Shared Function UID(c As Command) As Long
+        Dim hi, lo As Integer
+        c.GetUniqueID(hi, lo)
+        Return (CLng(hi) << 32) Or (lo And &HFFFFFFFFL)
+    End Function
+
+    Friend Shared Function CommandUIDs(cmds As Commands) As HashSet(Of Long)
+        Return New HashSet(Of Long)(Enumerable.Range(1, cmds.Count).Select(Function(i) UID(cmds.Item(i))))
+    End Function
+
+    ''' <summary>The commands written since the UIDs before were taken; those the list does not hold yet (a probe tip adds itself) are added to it.</summary>
+    Friend Shared Function AddWrittenCommands(cmds As Commands, before As HashSet(Of Long), list As ObservableCollection(Of ClsCommandWrapper)) As List(Of Command)
+        Dim held As New HashSet(Of Long)(list.Select(Function(w) UID(w.Cmd)))
+        Dim written As New List(Of Command)
+        For i As Integer = 1 To cmds.Count
+            Dim c As Command = cmds.Item(i)
+            If before.Contains(UID(c)) Then Continue For
+            written.Add(c)
+            If Not held.Contains(UID(c)) Then list.Add(New ClsCommandWrapper(c, cmds, i))
+        Next
+        Return written
+    End Function
 End Class
 
-''' <summary>Writes one operation (OPR) by its operation type (J1 → J3), after the probe tip for it (ClsSchreibeTip).</summary>
+''' <summary>
+''' Writes one operation (OPR) by its operation type (J1 → J3), after the probe tip for it (ClsSchreibeTip). Its features the
+''' part program does not hold yet are written first, each as a feature is written (VWG_EDGE writes its pairs itself).
+''' </summary>
 Public Class ClsSchreibeOPR
     Public Function Schreibe_OPR(item As ViewModelBase_Feature, curOPR As CSV_OPR, ByRef cmd As Command, IsReplace As Boolean, StatusbarInfo As ClsStatusBarInfo, progress As IProgress(Of ClsStatusBarInfo)) As Boolean
-        Dim nBefore As Integer = cmd.Parent.Count
+        Dim cmds As Commands = cmd.Parent
+        Dim before As HashSet(Of Long) = ClsSchreibeCSVFeature.CommandUIDs(cmds)
+        For Each f As ClsCSVFeature In curOPR.FeatureInExecutionOrder
+            If curOPR.OperationType = "VWG_EDGE" OrElse Not f.IsFeatureSupported OrElse cmds.Item(f.IDFullNameInPP(cmds)) IsNot Nothing Then Continue For
+            f.IsWrittenAs = New ClsWriteMode(f, cmd)
+            f.AutoMoveType = If(My.Settings.IsMoveAfter, ENUM_AUTOMOVE.AfterEnd, ENUM_AUTOMOVE.BeforeStart)
+            f.AutoMoveDistance = My.Settings.MoveDistance
+            Call New ClsMessprinzipInEinzelschritten(progress).InEinzelschritten(cmd, f, New ClsCommandWrapper(cmd, Nothing), m_AsyncWorker)
+        Next
+        Dim beforeOPR As HashSet(Of Long) = ClsSchreibeCSVFeature.CommandUIDs(cmds)
         ClsWriteFeaturesToPP.Write_AvoidanceMove(cmd, curOPR, ENUM_AUTOMOVE.BeforeStart)
         Call New ClsSchreibeTip().BasedOnOPR(m_AllCSVFeatures, cmd, curOPR)
         Dim sName As String = curOPR.Name
@@ -217,7 +256,9 @@ Public Class ClsSchreibeOPR
             Case Else : ClsWriteFeaturesToPP.Schreibe_VA_VB_VC(cmd, curOPR)
         End Select
         ClsWriteFeaturesToPP.Write_AvoidanceMove(cmd, curOPR, ENUM_AUTOMOVE.AfterEnd)
-        Dim bRet As Boolean = cmd.Parent.Count > nBefore
+        ' Written when a command the operation itself wrote carries its name (moves and tip carry none).
+        Dim bRet As Boolean = ClsSchreibeCSVFeature.AddWrittenCommands(cmds, before, curOPR.RecentAddedCommandsList).
+            Any(Function(c) Not beforeOPR.Contains(ClsSchreibeCSVFeature.UID(c)) AndAlso If(c.ID, "").Contains(curOPR.Name))
         item.IsFeatureCouldNotBeWritten = Not bRet
         Return bRet
     End Function
