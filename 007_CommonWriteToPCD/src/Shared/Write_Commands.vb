@@ -39,10 +39,10 @@ End Module
 
 Namespace WriteAusrichtungNS
 Public Module Module_RMEASAusrichtung
-    ''' <summary>VE: alignment relative to the first feature of the operation (level, origin in it).</summary>
+    ''' <summary>VE: alignment relative to the reference point, the second feature of the operation (level, origin in it).</summary>
     Public Function Schreibe_AlignmentForVE(ByRef cmd As Command, curOPR As CSV_OPR) As String
         Dim arm As ENUM_ARMASSIGNMENT = curOPR.ArmAssignment
-        Dim sRef As String = GiveMe.TheFeatureNameFromPartProgram(curOPR.FeatureInExecutionOrder(0), cmd.Parent)
+        Dim sRef As String = GiveMe.TheFeatureNameFromPartProgram(curOPR.FeatureInExecutionOrder(1), cmd.Parent)
         Dim sID As String = "VE_" & curOPR.Name
         Dim cur As Command = cmd.Parent.CurrentAlignment
         NewCmd(cmd, OBTYPE.START_ALIGN, arm)
