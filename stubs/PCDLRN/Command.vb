@@ -333,7 +333,7 @@ Public Class Command
 
     Public ReadOnly Property DimensionCommand As DimensionCmd
         Get
-            If R.Dimn Is Nothing Then R.Dimn = New DimensionCmd()
+            If R.Dimn Is Nothing Then R.Dimn = New DimensionCmd(Me)
             Return R.Dimn
         End Get
     End Property
@@ -384,7 +384,6 @@ End Class
 Public Class FeatCmd
     Private ReadOnly Owner As Command
     Private ReadOnly Data As New Dictionary(Of String, Double())
-    Friend ReadOnly InputFeatures As New List(Of String)
     Friend ReadOnly InputOffsets As New Dictionary(Of Integer, Double)
 
     Friend Sub New(owner As Command)
@@ -428,7 +427,7 @@ Public Class FeatCmd
     Public Property UsePin As Boolean
 
     ' One store with the fields: the point (DATA_XYZ, FDATA_CENTROID, PutPoint FPTYP_POINT) is the fields X, Y, Z, the vector (DATA_IJK,
-    ' FDATA_VECTOR, PutVector FVTYP_NORMAL) the fields I, J, K; nominal in eFeatK_Nom*, measured (FDATA_MEAS) in MEAS_*, and a measured
+    ' FDATA_VECTOR, PutVector FVTYP_NORMAL or FVECTOR_VECTOR) the fields I, J, K; nominal in eFeatK_Nom*, measured (FDATA_MEAS) in MEAS_*, and a measured
     ' read answers the nominal until measured values are put. Other data is kept apart by type and data set. Coordinate system,
     ' alignment and plane are taken as given.
     Private Shared ReadOnly Nominal As ENUM_FIELD_TYPES()() = {
@@ -490,7 +489,7 @@ Public Class FeatCmd
     End Function
 
     Public Function PutVector(type As FVECTOR_TYPES, dataSet As FDATA_DATASET, i As Double, j As Double, k As Double) As Boolean
-        If type = FVECTOR_TYPES.FVTYP_NORMAL Then Write(1, dataSet, i, j, k) Else Data("V" & CInt(type) & "/" & CInt(dataSet)) = {0, 0, 0, i, j, k}
+        If type = FVECTOR_TYPES.FVTYP_NORMAL OrElse type = FVECTOR_TYPES.FVECTOR_VECTOR Then Write(1, dataSet, i, j, k) Else Data("V" & CInt(type) & "/" & CInt(dataSet)) = {0, 0, 0, i, j, k}
         Return True
     End Function
 
@@ -502,8 +501,13 @@ Public Class FeatCmd
     Public Sub Evaluate(Optional type As EVALUATION_TYPES = 0)
     End Sub
 
+    ' The input features are the command's REF_ID fields 1, 2, ... in the order added.
     Public Sub AddInputFeatures(ids As String())
-        InputFeatures.AddRange(ids)
+        Dim n As Integer = 1
+        While Owner.GetText(ENUM_FIELD_TYPES.REF_ID, n) <> "" : n += 1 : End While
+        For Each id As String In ids
+            Owner.PutText(id, ENUM_FIELD_TYPES.REF_ID, n) : n += 1
+        Next
     End Sub
 
     Public Sub SetInputOffset(index As Integer, value As Double)
@@ -512,9 +516,30 @@ Public Class FeatCmd
 End Class
 
 Public Class DimensionCmd
+    Private ReadOnly Owner As Command
+
+    Friend Sub New(owner As Command)
+        Me.Owner = owner
+    End Sub
+
     Public Property Id As String
+    ' The two features are the command's REF_ID fields 1 and 2.
     Public Property Feat1 As String
+        Get
+            Return Owner.GetText(ENUM_FIELD_TYPES.REF_ID, 1)
+        End Get
+        Set(value As String)
+            Owner.PutText(value, ENUM_FIELD_TYPES.REF_ID, 1)
+        End Set
+    End Property
     Public Property Feat2 As String
+        Get
+            Return Owner.GetText(ENUM_FIELD_TYPES.REF_ID, 2)
+        End Get
+        Set(value As String)
+            Owner.PutText(value, ENUM_FIELD_TYPES.REF_ID, 2)
+        End Set
+    End Property
     Public Property Nominal As Double
     Public Property Plus As Double
     Public Property Minus As Double
