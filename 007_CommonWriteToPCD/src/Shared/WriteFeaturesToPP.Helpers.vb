@@ -248,17 +248,18 @@ Public Class ClsSchreibeOPR
                     ClsWriteFeaturesToPP.SchreibeAutoSurfaceFeatureForVWContourPoint(cmd, sRmeas, p, curOPR.ArmAssignment)
                 Next
             Case sName.Contains("_VA") : ClsWriteFeaturesToPP.Schreibe_VA_AlsGenericFeature(cmd, curOPR)
+            Case sName.Contains("_VH") : ClsWriteFeaturesToPP.Schreibe_VH(cmd, curOPR)
             Case sName.Contains("_VB") : ClsWriteFeaturesToPP.Schreibe_VB(cmd, curOPR)
             Case sName.Contains("_VE") : ClsWriteFeaturesToPP.Schreibe_VE(cmd, curOPR)
-            Case sName.Contains("_VH") : ClsWriteFeaturesToPP.Schreibe_VH(cmd, curOPR)
             Case curOPR.OperationType = "DIST" AndAlso curOPR.CSVFeature?.CSVSettings?.Firma.ToString.StartsWith("IXVIVAN")
                 ClsWriteFeaturesToPP.Schreibe_DistanceDimensionIXVIVAN(cmd, curOPR)
             Case Else : ClsWriteFeaturesToPP.Schreibe_VA_VB_VC(cmd, curOPR)
         End Select
         ClsWriteFeaturesToPP.Write_AvoidanceMove(cmd, curOPR, ENUM_AUTOMOVE.AfterEnd)
-        ' Written when a command the operation itself wrote carries its name (moves and tip carry none).
+        ' Written when a command the operation itself wrote carries its name, or that of a feature (VWG_EDGE's contour points);
+        ' moves and the tip carry none.
         Dim bRet As Boolean = ClsSchreibeCSVFeature.AddWrittenCommands(cmds, before, curOPR.RecentAddedCommandsList).
-            Any(Function(c) Not beforeOPR.Contains(ClsSchreibeCSVFeature.UID(c)) AndAlso If(c.ID, "").Contains(curOPR.Name))
+            Any(Function(c) Not beforeOPR.Contains(ClsSchreibeCSVFeature.UID(c)) AndAlso (If(c.ID, "").Contains(curOPR.Name) OrElse curOPR.Features.Contains(c.ID)))
         item.IsFeatureCouldNotBeWritten = Not bRet
         Return bRet
     End Function
