@@ -77,6 +77,32 @@ Public Class ConvertToBFC006Tests
     End Sub
 
     <Fact>
+    Public Sub Operations_OwnFeatureMembersAndReferencesAsTheWritersReadThem()
+        Dim culture = Globalization.CultureInfo.CurrentCulture
+        Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim all = ReadCSV(Path.Combine(AppContext.BaseDirectory, "data", "operations.csv"))
+            Dim op = Function(name As String) DirectCast(all.FindCSVFeatureOrOPRByName(name, all.AllCSVFeaturesAndOperationsInExecutionOrder), CSV_OPR)
+
+            ' Operations are written on their own; their features and a feature of an operation's name are not.
+            Assert.Equal({"DIST_1", "SYM_1", "PLN_1", "PROJ_1", "CUT_1", "DP_VB1", "DA_VA1", "AL_VE1", "DH_VH1", "PIT_2", "PIT_3", "PIT_4", "FRM_1"},
+                         all.AllCSVFeaturesAndOperationsInExecutionOrder.Select(Function(x) x.ID))
+            ' The feature of the operation's name is its feature (the midpoint written for SYM, read with CDbl); else its first.
+            Assert.Same(all.FindCSVFeatureByName("SYM_1"), op("SYM_1").CSVFeature)
+            Assert.Equal(120.0, CDbl(op("SYM_1").CSVFeature.X))
+            Assert.Same(op("AL_VE1").FeatureInExecutionOrder(0), op("AL_VE1").CSVFeature)
+            ' The members stand in the part program under their IDs.
+            Assert.Equal({"P1", "P2", "P3", "P4"}, op("PIT_4").FeatureInExecutionOrder.Select(Function(f) f.IDInAttachPP))
+            ' IXVIVAN_IPP distances: TolCharacteristic1 is the 3D tolerance (type 4), 2 to 4 are X, Y, Z (10 to 12).
+            Dim tols = op("DIST_1").CSVFeature.ImportDictionary
+            Assert.Equal({"-0.5", "0.2", "0.3", "0.4"}, {"1.Lower", "2.Upper", "3.Upper", "4.Upper"}.Select(Function(k) tols($"TolCharacteristic{k}ToleranceValue").Replace(","c, "."c)))
+            Assert.False(tols.ContainsKey("TolCharacteristic5.LowerToleranceValue"))
+        Finally
+            Globalization.CultureInfo.CurrentCulture = culture
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub CoreViewExport_RefusesUnsupportedKindsAndEmptyOperations()
         Dim all = ReadLines("FEAT;HEX_1;HEX;GA;1;2;3;0;0;1", "FEAT;P;PT;BA;1;2;3;0;0;1", "OPR;O;VWG_EDGE;P;HEX_1")
         Dim sw As New StringWriter
