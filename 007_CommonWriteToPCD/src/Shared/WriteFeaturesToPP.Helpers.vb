@@ -232,7 +232,7 @@ Public Class ClsSchreibeOPR
             f.IsWrittenAs = New ClsWriteMode(f, cmd)
             f.AutoMoveType = If(My.Settings.IsMoveAfter, ENUM_AUTOMOVE.AfterEnd, ENUM_AUTOMOVE.BeforeStart)
             f.AutoMoveDistance = My.Settings.MoveDistance
-            Call New ClsMessprinzipInEinzelschritten(progress).InEinzelschritten(cmd, f, New ClsCommandWrapper(cmd, Nothing), m_AsyncWorker)
+            Call New ClsSchreibeCSVFeature().Schreibe_CSVFeature(New ViewModelBase_Feature With {.FeatureOrOperation = f, .ID = f.ID}, f, cmd, IsReplace, StatusbarInfo, progress)
         Next
         Dim beforeOPR As HashSet(Of Long) = ClsSchreibeCSVFeature.CommandUIDs(cmds)
         ClsWriteFeaturesToPP.Write_AvoidanceMove(cmd, curOPR, ENUM_AUTOMOVE.BeforeStart)
