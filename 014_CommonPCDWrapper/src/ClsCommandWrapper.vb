@@ -76,7 +76,8 @@ Public Class ClsCommandWrapper
     Public Function GetCurrentPrehit() As Double
         For i As Integer = Parent.IndexOf(Cmd) To 1 Step -1
             Dim C As Command = Parent.Item(i)
-            If C.Type = OBTYPE.MODAL_PREHITDIST Then Return Val(C.GetText(ENUM_FIELD_TYPES.FLD_DISTANCE, 0))
+            Dim d As Double ' the text as written, in the machine's culture
+            If C.Type = OBTYPE.MODAL_PREHITDIST Then Return If(Double.TryParse(C.GetText(ENUM_FIELD_TYPES.FLD_DISTANCE, 0), d), d, 0)
         Next
         Return 0
     End Function
