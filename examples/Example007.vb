@@ -57,7 +57,7 @@ Module Example007
         Dim fields = [Enum].GetValues(GetType(PCDLRN.ENUM_FIELD_TYPES)).Cast(Of PCDLRN.ENUM_FIELD_TYPES).Distinct().ToList()
         For i As Integer = 1 To pp.Commands.Count
             Dim c As PCDLRN.Command = pp.Commands.Item(i)
-            Dim texts = From f In fields From n In Enumerable.Range(0, 3) Let t = c.GetText(f, n)
+            Dim texts = From f In fields From n In Enumerable.Range(0, 5) Let t = c.GetText(f, n)
                         Where t <> "" AndAlso f <> PCDLRN.ENUM_FIELD_TYPES.ID AndAlso f <> PCDLRN.ENUM_FIELD_TYPES.FEAT_ID_FIELD Select $"{f}[{n}]={t}"
             Dim move = If(c.IsMove AndAlso c.MoveCommand.XYZ IsNot Nothing, $" XYZ=({c.MoveCommand.XYZ.X}, {c.MoveCommand.XYZ.Y}, {c.MoveCommand.XYZ.Z})", "")
             ' An auto feature's diameter or slot length is its length data, a slot's width its station data.
