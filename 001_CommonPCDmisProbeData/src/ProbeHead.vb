@@ -11,7 +11,7 @@ Public Class ProbeHead
 #Region "Private Fields"
 
 	Private _ProbedatItem As ProbedatItem
-	Private _AutojointDictionary As Dictionary(Of String, Autojoint)
+	Private _AutojointDictionary As Dictionary(Of String, Autojoint) = New Dictionary(Of String, Autojoint)
 
 #End Region 'Private Fields
 
@@ -27,8 +27,8 @@ Public Class ProbeHead
 
 		Try
 
-			' An early return leaves ProbedatItem and AutojointDictionary Nothing. AutojointA,
-			' AutojointB and ToString need both to be set.
+			' An early return leaves ProbedatItem Nothing and AutojointDictionary empty. ToString
+			' needs ProbedatItem to be set.
 			If ProbeHeadProbedatItem Is Nothing OrElse ProbeHeadProbedatItem.ListOfLinesPerItem Is Nothing Then Return
 
 			Me.ProbedatItem = ProbeHeadProbedatItem
