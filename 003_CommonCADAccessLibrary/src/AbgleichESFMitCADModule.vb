@@ -28,11 +28,12 @@ Friend Module AbgleichESFMitCADModule
 
     ''' <summary>
     ''' Entry point for matching the current ESF command with CAD. Each call creates a new worker
-    ''' and wires fresh handlers. Setup errors are shown in a message box and are not rethrown, so
-    ''' callers never see an exception.
+    ''' and wires fresh handlers; a call while a run is still busy returns at once. Setup errors
+    ''' are shown in a message box and are not rethrown, so callers never see an exception.
     ''' </summary>
     Public Sub MatchESFWithCAD_FromBackgroundWorker(_CadAccessViewModel As CadAccessViewModel, Optional ByVal IsVerifySelectedOnly As Boolean = False)
         Try
+            If i_AsyncWorker IsNot Nothing AndAlso i_AsyncWorker.IsBusy Then Return
             i_AsyncWorker = New BackgroundWorker
 
             ' The cursor resource is optional. When it is missing, every later cursor step is
@@ -67,7 +68,7 @@ Friend Module AbgleichESFMitCADModule
                 i_AsyncWorker.CancelAsync()
             Else
                 If i_Cursor IsNot Nothing Then
-                    i_Cursor = Cursors.Wait
+                    Mouse.OverrideCursor = Cursors.Wait
                 End If
 
                 i_AsyncWorker.RunWorkerAsync()
@@ -190,7 +191,7 @@ Friend Module AbgleichESFMitCADModule
                                                       CadAccessViewModel.VWContourPoint.R1RunoutPoint.Point.Z,
                                                       CadAccessViewModel.VWContourPoint.R1RunoutPoint.PlaneVector.I,
                                                       CadAccessViewModel.VWContourPoint.R1RunoutPoint.PlaneVector.J,
-                                                      CadAccessViewModel.VWContourPoint.SliceCADPlane.K,
+                                                      CadAccessViewModel.VWContourPoint.R1RunoutPoint.PlaneVector.K,
                                                       _cmdESF)
 
                     If CadAccessViewModel.VWContourPoint.R1RunoutPoint IsNot Nothing Then
@@ -277,7 +278,7 @@ Friend Module AbgleichESFMitCADModule
             Else
                 ' "Ready" is shown only after a run that was not cancelled, and only when the
                 ' localization provides Activity.
-                If Localize.Activity IsNot Nothing Then
+                If Localize IsNot Nothing AndAlso Localize.Activity IsNot Nothing AndAlso StatusBarView IsNot Nothing Then
                     StatusBarView.Hauptaktivität.Text = Localize.Activity.Ready
                 End If
             End If
@@ -300,7 +301,7 @@ Friend Module AbgleichESFMitCADModule
             End If
 
             If i_Cursor IsNot Nothing Then
-                i_Cursor = Cursors.Arrow
+                Mouse.OverrideCursor = Nothing
             End If
         End Try
     End Sub
