@@ -158,7 +158,7 @@ Public Class ClsHelixToolkitDrawing
                             ' The normal direction follows vertex order. It points toward the
                             ' side from which the three points appear counterclockwise.
                             Dim n = Vector3D.CrossProduct(v1, v2)
-                            n.Normalize()
+                            If n.Length > 0 Then n.Normalize()
 
                             ' Schreibe Normal als Float
                             bw.Write(CSng(n.X))
@@ -282,15 +282,15 @@ Public Class ClsHelixToolkitDrawing
             Dim t0 = thetaDiv + j
             Dim t1 = thetaDiv + ((j + 1) Mod thetaDiv)
 
-            ' Dreieck 1: [b0, t0, b1]
+            ' Dreieck 1: [b0, b1, t0]
             triangleIndices.Add(b0)
-            triangleIndices.Add(t0)
             triangleIndices.Add(b1)
+            triangleIndices.Add(t0)
 
-            ' Dreieck 2: [b1, t0, t1]
+            ' Dreieck 2: [b1, t1, t0]
             triangleIndices.Add(b1)
-            triangleIndices.Add(t0)
             triangleIndices.Add(t1)
+            triangleIndices.Add(t0)
         Next
 
         Return New MeshGeometry3D() With {
@@ -335,13 +335,13 @@ Public Class ClsHelixToolkitDrawing
             Dim i1 As Integer = 2 + j
             Dim i2 As Integer = 2 + ((j + 1) Mod thetaDiv)
             triangleIndices.Add(0) ' Spitze
-            ' Side triangles list the ring as i2, i1 and base triangles as i1, i2, so the two
+            ' Side triangles list the ring as i1, i2 and base triangles as i2, i1, so the two
             ' sets face in opposite directions.
-            triangleIndices.Add(i2)
             triangleIndices.Add(i1)
+            triangleIndices.Add(i2)
             triangleIndices.Add(1)  ' Basis-Zentrum
-            triangleIndices.Add(i1)
             triangleIndices.Add(i2)
+            triangleIndices.Add(i1)
         Next
 
         Return New MeshGeometry3D() With {
