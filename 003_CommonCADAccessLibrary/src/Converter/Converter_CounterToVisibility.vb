@@ -72,7 +72,7 @@ Public Class Converter_CounterToVisibility
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object _
           Implements System.Windows.Data.IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_CountToVisibility - ConvertBack()")
+        Return Binding.DoNothing
     End Function
 
 
