@@ -117,6 +117,9 @@ Public Class AnalyzeCADSectionView
             ' Nothing for any other view type.
             CadPointsListCollectionView = TryCast(CollectionViewSource.GetDefaultView(oC), ListCollectionView)
 
+            WrittenCommandsList = New List(Of ClsUID)
+            WrittenCommandsObservableCollection = New ObservableCollection(Of ClsUID)(WrittenCommandsList)
+            WrittenCommandsListCollectionView = TryCast(CollectionViewSource.GetDefaultView(WrittenCommandsObservableCollection), ListCollectionView)
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, "AnalyzeCADSectionView - Sub New(2)", MessageBoxButton.OK, MessageBoxImage.Warning)
@@ -593,9 +596,10 @@ Public Class AnalyzeCADSectionView
             Next
 
             If _DirectionType = ENUM_DIRECTION.MINUS Then
-                ' The MINUS pass reverses the whole shared list, including points added by earlier
-                ' passes, not just its own points.
-                CadPointsViewList = RevertCadPointList(CadPointsViewList)
+                ' The MINUS pass reverses only its own points and puts them in front of the points
+                ' added by earlier passes.
+                CadPointsViewList.RemoveRange(CadPointsViewList.Count - tmpCadPointViewList.Count, tmpCadPointViewList.Count)
+                CadPointsViewList.InsertRange(0, RevertCadPointList(tmpCadPointViewList))
             End If
 
             tmpCadPointViewList = CadPointsViewList
@@ -779,9 +783,10 @@ Public Class AnalyzeCADSectionView
                 End If
             Next
 
-            ' Only the observable collection is cleared. WrittenCommandsList keeps its entries,
-            ' and the write command builds the collection from that list again.
+            ' The observable collection and WrittenCommandsList are both cleared, and the write
+            ' command builds the collection from that list again.
             WrittenCommandsObservableCollection.Clear()
+            WrittenCommandsList.Clear()
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, "AnalyzeCADSectionView - Command_DeleteCommands()", MessageBoxButton.OK, MessageBoxImage.Warning)
