@@ -632,7 +632,7 @@ Public Class CADPointView
 
                                             Case "VWBP"
                                                 _SectionCutPlane = Me.CadSliceViewFromESF.R1.RunoutPointFromCADView.RunoutPoint.GetSectionCutPlane()
-                                                Me.ComputedPointOnCAD = ComputeDP3ForBD(_SectionCutPlane)
+                                                Me.ComputedPointOnCAD = ComputeDP5ForBP(New ListCollectionView(Me.ComputedCADPoinViewList), _SectionCutPlane)
                                             Case Else
                                                 Throw New Exception("Now yet supported for DP5: " + Me.VWFeature.MP)
                                         End Select
