@@ -304,23 +304,34 @@ Namespace ViewModel
         i_AsyncWorker.ReportProgress(0, statusBarInfo)
 
       Catch ex As Exception
-        Windows.MessageBox.Show(ex.Message, "bwAsync_DoWork_SchreibeCADPunkte", MessageBoxButton.OK, MessageBoxImage.Warning)
+        Throw
       End Try
     End Sub
 
     Private Sub bwAsync_RunWorkerCompleted_SchreibeCADPunkte(ByVal sender As Object, ByVal e As RunWorkerCompletedEventArgs)
       Try
-        ' DoWork catches its own exceptions, so a failure there shows its message from the worker
-        ' thread and the run still arrives here without e.Error.
+        ' Delete works from this collection, so it gets the UIDs written by this run, also by a
+        ' run that failed part way.
+        If WrittenCommandsList IsNot Nothing Then
+          For Each _WrittenUID As ClsUID In WrittenCommandsList
+            WrittenCommandsObservableCollection.Add(_WrittenUID)
+          Next
+        End If
+        ' DoWork passes its exceptions on, so a failure there arrives here in e.Error.
         If e.Error IsNot Nothing Then
+          Dim statusBarInfo As New ClsStatusBarInfo
+          statusBarInfo.Message = "Ready"
+          statusBarInfo.IsIndeterminate = False
+          statusBarInfo.PGBMaximum = 100
+          statusBarInfo.Value = 0
+          statusBarInfo.Visibility = Visibility.Hidden
+          WeakReferenceMessenger.Default.Send(New BasisKlassen.Messages.UpdateStatusBarMessage(statusBarInfo))
           Windows.MessageBox.Show(e.Error.Message)
         ElseIf e.Cancelled = True Then
           'wurde abgebrochen
           i_AsyncWorker = Nothing
         Else
           'erfolgreich.
-          ' Delete works from this collection, so it gets the UIDs written by this run.
-          For Each _UID In WrittenCommandsList : WrittenCommandsObservableCollection.Add(_UID) : Next
           i_AsyncWorker = Nothing
         End If
       Catch ex As Exception
@@ -348,6 +359,9 @@ Namespace ViewModel
 
     Private Sub Eval_Command_WriteCadPoints()
       Try
+        If i_AsyncWorker IsNot Nothing AndAlso i_AsyncWorker.IsBusy Then
+          Exit Sub
+        End If
         i_AsyncWorker = New BackgroundWorker
         AddHandler i_AsyncWorker.ProgressChanged, AddressOf bwAsync_ProgressChanged_SchreibeCADPunkte
         AddHandler i_AsyncWorker.RunWorkerCompleted, AddressOf bwAsync_RunWorkerCompleted_SchreibeCADPunkte
