@@ -295,10 +295,10 @@ Partial Public Class CadAccessPlungedHoleViewModel
 
                     If _FoundRunoutPointView IsNot Nothing Then
                         If Not _FoundRunoutPointView.IsPointAlreadyPresentInList(_RunoutPointViews) Then
-                            If Me.CADSliceView.R1.RunoutPointFromCADView IsNot Nothing Then
+                            If _CADPlane IsNot Nothing Then
                                 ' A candidate is kept only if it lies closer than 1 to the section
-                                ' cut plane of the stored R1 runout point. Without a stored runout
-                                ' point, every new candidate is kept.
+                                ' cut plane of the stored R1 runout point. Without a section cut
+                                ' plane, every new candidate is kept.
                                 If Math.WAI.Structures.Point3.DistancePointPlane(_FoundRunoutPointView.Point, _CADPlane) < 1 Then
                                     _RunoutPointViews.Add(_FoundRunoutPointView)
                                 End If
@@ -452,8 +452,8 @@ Partial Public Class CadAccessPlungedHoleViewModel
             CadPointObservableCollection = New ObservableCollection(Of CADPointView)(_cadPointViews)
             CadPointsListCollectionView = TryCast(CollectionViewSource.GetDefaultView(CadPointObservableCollection), ListCollectionView)
 
-            AddHandler Me.ContourPointsCollectionView.CurrentChanged, Sub(s, e)
-                                                                      End Sub
+            RemoveHandler Me.ContourPointsCollectionView.CurrentChanged, AddressOf Me.ContourPointsCollectionView_CurrentChanged
+            AddHandler Me.ContourPointsCollectionView.CurrentChanged, AddressOf Me.ContourPointsCollectionView_CurrentChanged
 
             Return ReturnValue
 
@@ -466,6 +466,9 @@ Partial Public Class CadAccessPlungedHoleViewModel
         Return ReturnValue
 
     End Function
+
+    Private Sub ContourPointsCollectionView_CurrentChanged(s As Object, e As EventArgs)
+    End Sub
 
 #End Region
 
