@@ -111,6 +111,7 @@ Namespace ViewModel
 
         Private Sub ReadESFFeature(obj As Object)
             Dim myMethodeName As String = $"{NameOf(CadAccessViewModel)} - {NameOf(Command_ReadESFFeature)}"
+            Dim esfDialogCmd As PCDLRN.Command = Nothing
             Try
                 SwitchCursor(Cursors.Wait)
                 ' Contour points and runout points are cleared first. A failed read then leaves
@@ -149,6 +150,7 @@ Namespace ViewModel
                 ' further down uses the same condition, so open and close stay paired.
                 If CADSettingsView.OpenESFDialog Then
                     DispatcherTimer_ESFDialog.IsEnabled = True
+                    esfDialogCmd = cmd
                     cmd.Dialog2(esfDialog)
                 End If
 
@@ -247,6 +249,10 @@ Namespace ViewModel
             Catch ex As Exception
                 ' There is no Finally here, so the cursor must also be reset on this path.
                 SwitchCursor(Cursors.Arrow)
+                If esfDialogCmd IsNot Nothing Then
+                    DispatcherTimer_ESFDialog.IsEnabled = False
+                    WeakReferenceMessenger.Default.Send(Of CloseESFDialog)(New CloseESFDialog(esfDialogCmd, Get_PCDProcessHandle()))
+                End If
                 MessageBox.Show(ex.Message, myMethodeName, MessageBoxButton.OK, MessageBoxImage.Warning)
             End Try
         End Sub
