@@ -147,7 +147,7 @@ Namespace ViewModel
 
                 Next
 
-                If CADSliceView IsNot Nothing Then
+                If CADSliceView IsNot Nothing AndAlso PCDCmd IsNot Nothing Then
 
                     If CADSliceView.R1.RunoutPointFromCADView IsNot Nothing Then
 
@@ -197,7 +197,7 @@ Namespace ViewModel
 
                 End If
 
-                If CADSliceView IsNot Nothing Then
+                If CADSliceView IsNot Nothing AndAlso PCDCmd IsNot Nothing Then
 
                     If CADSliceView.R2 IsNot Nothing Then
 
@@ -247,7 +247,7 @@ Namespace ViewModel
                 ' This read-back comes after Compute, so these values replace the ones read before
                 ' the recompute. The pre-compute read-back of R1 also fetches the slice plane
                 ' vector; this second pass fetches it again.
-                If CADSliceView IsNot Nothing Then
+                If CADSliceView IsNot Nothing AndAlso PCDCmd IsNot Nothing Then
 
                     If CADSliceView.R1.RunoutPointFromCADView IsNot Nothing Then
 
@@ -275,7 +275,7 @@ Namespace ViewModel
 
                 End If
 
-                If CADSliceView IsNot Nothing Then
+                If CADSliceView IsNot Nothing AndAlso PCDCmd IsNot Nothing Then
 
                     If CADSliceView.R2 IsNot Nothing Then
 
