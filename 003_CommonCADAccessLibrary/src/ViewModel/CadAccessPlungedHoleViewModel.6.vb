@@ -118,7 +118,7 @@ Namespace ViewModel
                     ' A command the user has already removed from the program finds nothing here,
                     ' and the If below skips it, so deleting twice does not fail.
                     currentCommand = myCommands.FindByUniqueID(uid.Hi, uid.Lo)
-                    myCommands.InsertionPointAfter(currentCommand)
+                    If currentCommand IsNot Nothing Then myCommands.InsertionPointAfter(currentCommand)
 
                     If currentCommand IsNot Nothing Then currentCommand.Remove()
                 Next
@@ -126,6 +126,7 @@ Namespace ViewModel
                 ' Clearing the observable collection empties the bound list. The same IDs cannot
                 ' then be deleted a second time from this view.
                 Me.WrittenCommandsObservableCollection.Clear()
+                Me.WrittenCommandsList.Clear()
 
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "CADAccessViewModel - Command_DeleteCommands()", MessageBoxButton.OK,
@@ -336,8 +337,8 @@ Namespace ViewModel
                                 vbCrLf & "Tolerance = " & $"{myOperationCADSliceView.Tolerance:F3}" &
                                 vbCrLf, "Current Parameter", MessageBoxButton.OK, MessageBoxImage.Warning)
 
-                ' The wait cursor covers the CAD call and the wrapping. The arrow is set back only
-                ' after the list view has been assigned.
+                ' The wait cursor covers the CAD call and the wrapping. The arrow is set back
+                ' after the list view has been assigned, or in the catch on failure.
                 Me.SwitchCursor(Cursors.Wait)
 
                 Dim myTempCadPolyLinesOnSurface As CadPolyLinesOnSurface = Cad.CADSlice(Me.PCDFeatureView.X, Me.PCDFeatureView.Y,
@@ -360,6 +361,7 @@ Namespace ViewModel
                 Me.CadPolyLinesOnSurfaceView = New CadPolyLinesOnSurfaceView(myTempCadPolyLinesOnSurface, Me.CADSettingsView, Me.PCDFeatureView.Cmd)
 
             Catch ex As Exception
+                Me.SwitchCursor(Cursors.Arrow)
                 MessageBox.Show(ex.Message, "CADAccessViewModel - Command_CADSlice()", MessageBoxButton.OK,
                                 MessageBoxImage.Warning)
             End Try
@@ -436,6 +438,7 @@ Namespace ViewModel
                 Me.CadPolyLinesOnSurfaceView = New CadPolyLinesOnSurfaceView(myTempCadPolyLinesOnSurface, Me.CADSettingsView, Me.PCDFeatureView.Cmd)
 
             Catch ex As Exception
+                Me.SwitchCursor(Cursors.Arrow)
                 MessageBox.Show(ex.Message, header, MessageBoxButton.OK, MessageBoxImage.Warning)
             End Try
         End Sub
@@ -512,6 +515,7 @@ Namespace ViewModel
                 Me.SwitchCursor(Cursors.Arrow)
 
             Catch ex As Exception
+                Me.SwitchCursor(Cursors.Arrow)
                 MessageBox.Show(ex.Message, header, MessageBoxButton.OK, MessageBoxImage.Error)
             End Try
         End Sub
