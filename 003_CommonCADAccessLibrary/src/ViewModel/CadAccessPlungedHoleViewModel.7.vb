@@ -201,6 +201,7 @@ Partial Public Class CadAccessPlungedHoleViewModel
 						Me.SwitchCursor(Cursors.Arrow)
 						Me.CadPolyLinesOnSurfaceView = New CadPolyLinesOnSurfaceView(myCadPolyLinesOnSurface, Me.CADSettingsView, PCDFeatureView.Cmd)
 					Catch ex As Exception
+						Me.SwitchCursor(Cursors.Arrow)
 						MessageBox.Show(ex.Message, lc, MessageBoxButton.OK, MessageBoxImage.Exclamation)
 					End Try
 	End Sub
