@@ -95,14 +95,16 @@ Namespace ViewModel
                 Me.ProjectedPointView = New PCDFeatureView()
 
                 If Me.IsShowMessage Then
-                    MessageBox.Show("X = " & String.Format("{0:F3}", Me.PCDFeatureView.X).PadLeft(12) &
+                    If MessageBox.Show("X = " & String.Format("{0:F3}", Me.PCDFeatureView.X).PadLeft(12) &
                                     vbNewLine & "Y = " & String.Format("{0:F3}", Me.PCDFeatureView.Y).PadLeft(12) &
                                     vbNewLine & "Z = " & String.Format("{0:F3}", Me.PCDFeatureView.Z).PadLeft(12) &
                                     vbNewLine & vbNewLine & Me.SelectedGeometryFilter.ToString &
                                     vbNewLine & Me.SelectedCadVectorOption.ToString &
                                     vbNewLine & Me.SelectedCadSurfaceBoundaryOption.ToString &
                                     vbNewLine,
-                                    "Current Parameter", MessageBoxButton.OKCancel, MessageBoxImage.Exclamation)
+                                    "Current Parameter", MessageBoxButton.OKCancel, MessageBoxImage.Exclamation) = MessageBoxResult.Cancel Then
+                        Exit Sub
+                    End If
                 End If
 
                 Dim ENUM_CAD_RESULT As ENUM_CAD_RESULT = Me.Cad.CADIntersectPlane(Me.PCDFeatureView.X, Me.PCDFeatureView.Y, Me.PCDFeatureView.Z, Me.PCDFeatureView.I, Me.PCDFeatureView.J, Me.PCDFeatureView.K, Me.SelectedGeometryFilter, Me.SelectedCadVectorOption, Me.SelectedCadSurfaceBoundaryOption, Me.ProjectedPointView.X, Me.ProjectedPointView.Y, Me.ProjectedPointView.Z, Me.ProjectedPointView.I, Me.ProjectedPointView.J, Me.ProjectedPointView.K, ICadHandle)
@@ -173,6 +175,7 @@ Namespace ViewModel
                 ' settings and the feature's command.
                 Me.CadPolyLinesOnSurfaceView = New CadPolyLinesOnSurfaceView(CadPolyLinesOnSurface_, Me.CADSettingsView, Me.PCDFeatureView.Cmd)
             Catch ex As Exception
+                SwitchCursor(Cursors.Arrow)
                 MessageBox.Show(ex.Message, "CADAccessViewModel - Command_CADSlice()", MessageBoxButton.OK, MessageBoxImage.Exclamation)
             End Try
         End Sub
@@ -338,7 +341,9 @@ Namespace ViewModel
                     For Each Entry As KeyValuePair(Of PCDLRN.ENUM_CAD_COLLECTIONS, PCDLRN.CadPolyLinesOnSurface) In MyCadPolyLinresOnSurfaceSim
                         Dim MyValue As PCDLRN.CadPolyLinesOnSurface = Entry.Value
                         Dim MyClsWrapperCADPolyLinesOnSurface As New Common.PCDWrapper.ClsWrapperCADPolyLinesOnSurface(Entry.Value, Nothing)
-                        Me.FirstCADCollection = Entry.Key
+                        If Me.ListOfCadPolyLinesOnSurfaceListCollectionView.Count = 0 Then
+                            Me.FirstCADCollection = Entry.Key
+                        End If
                         MyClsWrapperCADPolyLinesOnSurface.EnumCadCollections = Entry.Key
                         Dim MyObservableCollection As ObservableCollection(Of ClsWrapperCADPolyLineOnSurface) = New ObservableCollection(Of ClsWrapperCADPolyLineOnSurface)(MyClsWrapperCADPolyLinesOnSurface)
                         Dim MyListCollectionView As ListCollectionView = TryCast(CollectionViewSource.GetDefaultView(MyObservableCollection), ListCollectionView)
