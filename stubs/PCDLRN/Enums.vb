@@ -323,6 +323,7 @@ End Enum
 Public Enum ENUM_PLANE_TYPE
     IPT_PLANE_ALL = 1001
     PLANE_BACK = 2
+    PLANE_BOTTOM = 3
     PLANE_FRONT = 5
     PLANE_LEFT = 4
     PLANE_RIGHT = 1

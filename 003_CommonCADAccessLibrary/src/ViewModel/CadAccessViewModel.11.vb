@@ -92,7 +92,7 @@ Namespace ViewModel
                             p.XYZ(0, System.Math.Cos(PositionAnWinkel * System.Math.PI / 180) * KreisRadius, System.Math.Sin(PositionAnWinkel * System.Math.PI / 180) * KreisRadius)
                         Case PCDLRN.ENUM_PLANE_TYPE.PLANE_BACK, PCDLRN.ENUM_PLANE_TYPE.PLANE_FRONT
                             p.XYZ(System.Math.Cos(PositionAnWinkel * System.Math.PI / 180) * KreisRadius, 0, System.Math.Sin(PositionAnWinkel * System.Math.PI / 180) * KreisRadius)
-                        Case PCDLRN.ENUM_PLANE_TYPE.PLANE_TOP
+                        Case PCDLRN.ENUM_PLANE_TYPE.PLANE_TOP, PCDLRN.ENUM_PLANE_TYPE.PLANE_BOTTOM
                             p.XYZ(System.Math.Cos(PositionAnWinkel * System.Math.PI / 180) * KreisRadius, System.Math.Sin(PositionAnWinkel * System.Math.PI / 180) * KreisRadius, 0)
                     End Select
 
@@ -212,21 +212,21 @@ Namespace ViewModel
                 Dim InitialieCommand As PCDLRN.Command = PPCommands.CurrentCommand
 
                 Dim WrittenCommandsList As List(Of ClsUID) = New List(Of ClsUID)
+                Dim curCommand As PCDLRN.Command = InitialieCommand
 
                 ' Every loop pass above either adds one entry to both NormalePoints and HitPoints
                 ' or throws, so the two lists share an index. Each index writes the outward point
                 ' first and then the point stepped back toward the feature.
                 For i As Integer = 0 To HitPoints.Count - 1 Step 1
                     Dim vp As Common.Math.WAI.VectorPoint = NormalePoints(i)
-                    Dim curCommand As PCDLRN.Command
-                    ' Every command in the pattern is placed relative to the command that was
-                    ' current before writing started.
-                    curCommand = Write.AddAVectorPointtoThePP(String.Empty, vp.Point.X.ToString, vp.Point.Y.ToString, vp.Point.Z.ToString, vp.Vector.I.ToString, vp.Vector.J.ToString, vp.Vector.K.ToString, InitialieCommand)
+                    ' Every command in the pattern is placed after the one written before it,
+                    ' starting from the command that was current before writing started.
+                    curCommand = Write.AddAVectorPointtoThePP(String.Empty, vp.Point.X.ToString, vp.Point.Y.ToString, vp.Point.Z.ToString, vp.Vector.I.ToString, vp.Vector.J.ToString, vp.Vector.K.ToString, curCommand)
                     WrittenCommandsList.Add(New ClsUID(curCommand))
 
                     Dim vpNull As Common.Math.WAI.Point = NULLSchnittpunkteAufKreis(i)
                     vp = HitPoints(i)
-                    curCommand = Write.AddAVectorPointtoThePP(String.Empty, vp.Point.X.ToString, vp.Point.Y.ToString, vp.Point.Z.ToString, vp.Vector.I.ToString, vp.Vector.J.ToString, vp.Vector.K.ToString, InitialieCommand)
+                    curCommand = Write.AddAVectorPointtoThePP(String.Empty, vp.Point.X.ToString, vp.Point.Y.ToString, vp.Point.Z.ToString, vp.Vector.I.ToString, vp.Vector.J.ToString, vp.Vector.K.ToString, curCommand)
                     WrittenCommandsList.Add(New ClsUID(curCommand))
                 Next
 
@@ -359,6 +359,7 @@ Namespace ViewModel
 
             Catch ex As Exception
 
+                SwitchCursor(Cursors.Arrow)
                 MessageBox.Show(ex.Message, cName, MessageBoxButton.OK, MessageBoxImage.Warning)
             End Try
 
