@@ -61,9 +61,10 @@ Namespace ViewModel
                                 ' outer close.
                                 Cmd = UID.Group.CloseGroupAndPositionCursonBehindEndGroupCommand
                                 WGroupCadPolyLinesOnSurface.CloseGroupAndPositionCursonBehindEndGroupCommand()
-                                SwitchCursor(Cursors.Arrow)
                             Catch ex As Exception
                                 MessageBox.Show(ex.Message, Methodenname, MessageBoxButton.OK, MessageBoxImage.Warning)
+                            Finally
+                                SwitchCursor(Cursors.Arrow)
                             End Try
                         End Sub,
                         Function(parameter) CanWriteCadPoints(parameter))
@@ -102,9 +103,10 @@ Namespace ViewModel
                                 Next
                                 Cmd = UID.Group.CloseGroupAndPositionCursonBehindEndGroupCommand
                                 WGroupCadPolyLinesOnSurface.CloseGroupAndPositionCursonBehindEndGroupCommand()
-                                SwitchCursor(Cursors.Arrow)
                             Catch ex As Exception
                                 MessageBox.Show(ex.Message, Methodenname, MessageBoxButton.OK, MessageBoxImage.Warning)
+                            Finally
+                                SwitchCursor(Cursors.Arrow)
                             End Try
                         End Sub,
                         Function(parameter) CanWriteCadPoints(parameter))
@@ -140,9 +142,10 @@ Namespace ViewModel
                                 Next
                                 Cmd = UID.Group.CloseGroupAndPositionCursonBehindEndGroupCommand
                                 WGroupCadPolyLinesOnSurface.CloseGroupAndPositionCursonBehindEndGroupCommand()
-                                SwitchCursor(Cursors.Arrow)
                             Catch ex As Exception
                                 MessageBox.Show(ex.Message, Methodenname, MessageBoxButton.OK, MessageBoxImage.Warning)
+                            Finally
+                                SwitchCursor(Cursors.Arrow)
                             End Try
                         End Sub,
                         Function(parameter) CanWriteCadPoints(parameter))
