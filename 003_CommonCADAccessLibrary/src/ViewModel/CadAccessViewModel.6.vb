@@ -113,7 +113,7 @@ Namespace ViewModel
                        Not _RunoutPointView.IsPointAlreadyPresentInList(_RunoutPointViewList) Then
 
                             'also check if the runoutPoint is in the same plane
-                            If CADSliceView.R1.RunoutPointFromCADView IsNot Nothing Then
+                            If _SectionCutPlane IsNot Nothing Then
                                 If Common.Math.WAI.Structures.Point3.DistancePointPlane(_RunoutPointView.Point, _SectionCutPlane) < 1.0 Then
                                     _RunoutPointViewList.Add(_RunoutPointView)
                                 End If
@@ -178,8 +178,10 @@ Namespace ViewModel
                         If _MessprinzipVW = "VWBK" Then
                             ' You may use this, if closest to plane does not work very well
                             Dim _RunoutPointView = FindRunoutPointWithClosestDistanceToEdge(_RunoutPointViewList)
-                            _RunoutPoint = _RunoutPointView.RunoutPoint
-                            _CADPointView = _RunoutPointView.CADPointView
+                            If _RunoutPointView IsNot Nothing Then
+                                _RunoutPoint = _RunoutPointView.RunoutPoint
+                                _CADPointView = _RunoutPointView.CADPointView
+                            End If
 
                         Else
                             Dim _RunoutPointView = FindRunoutPointClosestToPlane(_RunoutPointFromFeatureToAnalyze, _RunoutPointViewList)
@@ -261,8 +263,8 @@ Namespace ViewModel
                 CadPointObservableCollection = New ObservableCollection(Of CADPointView)(CadPoints)
                 CadPointsListCollectionView = TryCast(CollectionViewSource.GetDefaultView(CadPointObservableCollection), ListCollectionView)
 
-                AddHandler ContourPointsCollectionView.CurrentChanged, Sub(s, e)
-                                                                       End Sub
+                RemoveHandler ContourPointsCollectionView.CurrentChanged, AddressOf ContourPointsCollectionView_CurrentChanged
+                AddHandler ContourPointsCollectionView.CurrentChanged, AddressOf ContourPointsCollectionView_CurrentChanged
                 Return _RunoutPoint
 
             Catch ex As Exception
@@ -274,6 +276,9 @@ Namespace ViewModel
             Return _RunoutPoint
 
         End Function
+
+        Private Sub ContourPointsCollectionView_CurrentChanged(s As Object, e As EventArgs)
+        End Sub
 
         ''' <summary>
         ''' Checks that the feature point lies on the CAD model. It returns the input runout point
