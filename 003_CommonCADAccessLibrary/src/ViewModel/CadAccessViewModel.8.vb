@@ -70,6 +70,7 @@ Partial Public Class CadAccessViewModel
             SwitchCursor(Cursors.Arrow)
 
         Catch ex As Exception
+            SwitchCursor(Cursors.Arrow)
             MessageBox.Show(ex.Message, strMethodeName, MessageBoxButton.OK, MessageBoxImage.Warning)
         End Try
     End Sub
@@ -98,7 +99,7 @@ Partial Public Class CadAccessViewModel
                 If value?.VWFeature IsNot Nothing Then
                     With (value.VWFeature)
                         'Texte Points have no mp -> point.Mp = Nothing
-                        If (Not .MP.StartsWith("VWB")) OrElse (Not String.IsNullOrEmpty(value.DesiredPoint)) Then
+                        If .MP IsNot Nothing AndAlso ((Not .MP.StartsWith("VWB")) OrElse (Not String.IsNullOrEmpty(value.DesiredPoint))) Then
                             Select Case .MP
                                 Case "VWAA"
                                 Case "VWBA"         'Sphere
@@ -151,7 +152,7 @@ Partial Public Class CadAccessViewModel
             Next
 
             'Slice
-            If CADSliceView IsNot Nothing Then
+            If CADSliceView IsNot Nothing AndAlso cmd IsNot Nothing Then
                 ' All runout data goes to cmd, which is the command of the last feature handled in
                 ' the loop above; R1 and R2 therefore end up on that one command.
                 If CADSliceView.R1.RunoutPointFromCADView IsNot Nothing Then
@@ -246,7 +247,7 @@ Partial Public Class CadAccessViewModel
 
             ' The runout values are read again here because the reads before Compute return what
             ' was just written, not what the command derived from it.
-            If CADSliceView IsNot Nothing AndAlso CADSliceView.R1.RunoutPointFromCADView IsNot Nothing Then
+            If cmd IsNot Nothing AndAlso CADSliceView IsNot Nothing AndAlso CADSliceView.R1.RunoutPointFromCADView IsNot Nothing Then
                 CADSliceView.R1.RunoutPointFromFeatureView.X = CType(cmd.GetToolkitData("RUNOUTPNT1THEOCENTER.X"), Double)
                 CADSliceView.R1.RunoutPointFromFeatureView.Y = CType(cmd.GetToolkitData("RUNOUTPNT1THEOCENTER.Y"), Double)
                 CADSliceView.R1.RunoutPointFromFeatureView.Z = CType(cmd.GetToolkitData("RUNOUTPNT1THEOCENTER.Z"), Double)
@@ -271,7 +272,7 @@ Partial Public Class CadAccessViewModel
                 ' vector are all up to date.
                 CADSliceView.R1.UpdateDeltaView()
             End If
-            If CADSliceView IsNot Nothing AndAlso CADSliceView.R2 IsNot Nothing AndAlso CADSliceView.R2.RunoutPointFromCADView IsNot Nothing Then
+            If cmd IsNot Nothing AndAlso CADSliceView IsNot Nothing AndAlso CADSliceView.R2 IsNot Nothing AndAlso CADSliceView.R2.RunoutPointFromCADView IsNot Nothing Then
                 CADSliceView.R2.RunoutPointFromFeatureView.X = CType(cmd.GetToolkitData("RUNOUTPNT2THEOCENTER.X"), Double)
                 CADSliceView.R2.RunoutPointFromFeatureView.Y = CType(cmd.GetToolkitData("RUNOUTPNT2THEOCENTER.Y"), Double)
                 CADSliceView.R2.RunoutPointFromFeatureView.Z = CType(cmd.GetToolkitData("RUNOUTPNT2THEOCENTER.Z"), Double)
