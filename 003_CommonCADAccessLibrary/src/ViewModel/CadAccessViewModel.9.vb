@@ -298,8 +298,8 @@ Partial Public Class CadAccessViewModel
                 WrittenCommandsList.Add(New ClsUID(lCommandAxPP))
             Next
 
-            ' This is a new copy of WrittenCommandsList. DeleteCommands reads and clears only this
-            ' copy.
+            ' This is a new copy of WrittenCommandsList. DeleteCommands reads this copy and clears
+            ' both lists.
             WrittenCommandsObservableCollection = New ObservableCollection(Of ClsUID)(WrittenCommandsList)
 
             WrittenCommandsListCollectionView = TryCast(CollectionViewSource.GetDefaultView(WrittenCommandsObservableCollection), ListCollectionView)
@@ -324,8 +324,8 @@ Partial Public Class CadAccessViewModel
             For Each ClsUID As ClsUID In WrittenCommandsObservableCollection
                 If ClsUID Is Nothing Then Continue For
                 lCommandAxPP = CommandsAxPP.FindByUniqueID(ClsUID.Hi, ClsUID.Lo)
-                CommandsAxPP.InsertionPointAfter(lCommandAxPP)
                 If lCommandAxPP IsNot Nothing Then
+                    CommandsAxPP.InsertionPointAfter(lCommandAxPP)
                     lCommandAxPP.Remove()
                 End If
             Next
@@ -333,6 +333,7 @@ Partial Public Class CadAccessViewModel
 
             ' The list is cleared so a second call does not try to remove the same commands again.
             WrittenCommandsObservableCollection.Clear()
+            WrittenCommandsList.Clear()
 
 
         Catch ex As Exception
