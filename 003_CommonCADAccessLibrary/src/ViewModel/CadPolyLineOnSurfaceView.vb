@@ -165,14 +165,16 @@ Public Class CadPolyLineOnSurfaceView
 				Dim listOfAddedItems As New List(Of ClsUID)
 				Dim progress As New Progress(Of ClsStatusBarInfo)(AddressOf Me.ReportProgress)
 				' The UIDs are collected on the worker thread and published only after the Await.
-				' On cancellation or error, WrittenCommandsObservableCollection keeps its previous
-				' content.
+				' On cancellation or error, the UIDs of the commands written so far are still
+				' appended to WrittenCommandsObservableCollection.
+				Try
 				Await Task.Run(
 						Sub()
 							Dim wasVisible As Boolean = Cmd.Application.Visible
 							If wasVisible = True Then
-								Cmd.Application.Visible = True
+								Cmd.Application.Visible = False
 							End If
+							Try
 							Dim parent As Commands = Cmd.Parent
 							Dim cmd1 As Command = parent.FindByUniqueID(UID.Hi, UID.Lo)
 							parent.InsertionPointAfter(cmd1)
@@ -207,16 +209,21 @@ Public Class CadPolyLineOnSurfaceView
 								listOfAddedItems.Add(New ClsUID(cmd1))
 
 							Next
+							Finally
 							If wasVisible = True Then
 								Cmd.Application.Visible = True
 							End If
+							End Try
 							DirectCast(progress, IProgress(Of ClsStatusBarInfo)).Report(New ClsStatusBarInfo() With {.Message = "Ready", .IsIndeterminate = False, .PGBMaximum = 100, .Visibility = Windows.Visibility.Hidden, .Value = 0})
 
 						End Sub, cancellationToken)
-				' A new collection and view replace the old ones, so bindings update through the
-				' WrittenCommandsListCollectionView setter.
-				WrittenCommandsObservableCollection = New ObservableCollection(Of ClsUID)(listOfAddedItems)
-				WrittenCommandsListCollectionView = TryCast(CollectionViewSource.GetDefaultView(WrittenCommandsObservableCollection), ListCollectionView)
+				Finally
+					' The new UIDs are appended to the existing collection, so bindings update
+					' through the collection and earlier UIDs are kept.
+					For Each addedUID As ClsUID In listOfAddedItems
+						WrittenCommandsObservableCollection.Add(addedUID)
+					Next
+				End Try
 
 			Catch ex As OperationCanceledException
 
@@ -273,10 +280,11 @@ Public Class CadPolyLineOnSurfaceView
 																					 Try
 																						 ' Starting a write cancels whatever uses the current
 																						 ' token. That includes point creation started by the
-																						 ' constructor, in which case the write returns early
-																						 ' if no points exist yet.
+																						 ' constructor, in which case the points are created
+																						 ' again before the write if none exist yet.
 																						 _cts?.Cancel() ' Cancel previous task if running
 																						 _cts = New CancellationTokenSource()
+																						 If CadPointsListCollectionView Is Nothing Then Await ErstelleCADPunkteAsync(_cts.Token)
 																						 Await SchreibeCADPunkteAsync(_cts.Token)
 
 																					 Catch ex As Exception
