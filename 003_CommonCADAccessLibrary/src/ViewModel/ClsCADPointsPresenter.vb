@@ -450,9 +450,8 @@ Namespace ViewModel
 
                 ' Must run after LCVCADPointsOfInterest and CAD are set above, since both are read
                 ' there.
-                ExamineLineForFinalMoves(SectionCutPlane)
-
-                ComputeAutoMoveDistances = True
+                ComputeAutoMoveDistances = ExamineLineForFinalMoves(SectionCutPlane)
+                _CAD.Parent.Application.StatusBar = StandardText
                 Trace.WriteLine($"{ConstClassName} - Sub New() Done at : {Common.BasisKlassen.DateHelper.GetFormattedTime()}")
             Catch ex As Exception
                 Trace.WriteLine($"{strMethodeName} Exception => {ex.Message}")
@@ -520,9 +519,15 @@ Namespace ViewModel
                     Dim SortedLCVWithPointsOfInterest As ListCollectionView = New ListCollectionView(Me.Where(Function(x) x.IsPointOnLineOfInterest).ToArray)
                     SortedLCVWithPointsOfInterest.SortDescriptions.Add(New SortDescription("D1", ListSortDirection.Ascending))
 
+                    For Each cadPoint As ClsWrapperCadPointOnSurface In LCV_AllCADPoints.SourceCollection
+                        cadPoint.IsHighestPoint = False
+                        cadPoint.IsFinalMoveUpPossible = False
+                        cadPoint.IsFinalMoveDownPossible = False
+                    Next
+
                     Dim HighestCADPoint As ClsWrapperCadPointOnSurface = FindHighestCADPoint(SortedLCVWithPointsOfInterest, MoveLineUpVektor)
-                    ' IsHighestPoint is only ever set here and never cleared, so a flag from an
-                    ' earlier run stays on its point.
+                    ' IsHighestPoint is only ever set here and is cleared on every point just
+                    ' above, so a flag from an earlier run does not stay on its point.
                     If HighestCADPoint IsNot Nothing Then
                         HighestCADPoint.IsHighestPoint = True
                     End If
@@ -552,7 +557,7 @@ Namespace ViewModel
         ''' Walks the view in its current sort order, so the caller chooses the search direction by
         ''' sorting first. For each point it builds the move line from _PrehitOrRetractPoint to that
         ''' point's foot on the auto move line and stores it in the up or down slot. Returns Nothing
-        ''' when the view is Nothing or empty, when no hit is found, or at the early stop below.
+        ''' when the view is Nothing or empty, when no hit is found, or at the early stops below.
         ''' </summary>
         Function FindFinalMoveOnAutoMoveLine(_SortedLCVWithPointsOfInterest As ListCollectionView, _PrehitOrRetractPoint As Point, _dPrehit As Double, _IsSearchMoveUp As Boolean) As ClsWrapperCadPointOnSurface
             Dim ResultPoint As ClsWrapperCadPointOnSurface = Nothing
@@ -625,6 +630,8 @@ Namespace ViewModel
                                 ' a) last 'FinalMove' will be renamed to 'Move'
                                 ' b) now we rename the start point of the current LineMovePFPrehitToOnAutoLine to 'FinalMove' 
                                 ' return this point if found and exit function
+                                ' A hit on the first point leaves no point before it: no final move.
+                                If Index = 0 Then Return Nothing
                                 ResultPoint = SortedLCVWithPointsOfInterest.GetItemAt(Index - 1)
                                 If _IsSearchMoveUp Then
                                     ResultPoint.IsFinalMoveUpPossible = True
