@@ -23,7 +23,7 @@ Namespace ViewModel
         End Sub
 
         Public Sub New(_CadSettingsView As CadAccessSettingsViewModel, _PartProgram As PCDLRN.PartProgram, _PCDFeatureSet As ClsPCDFeatureSet)
-            Dim DoFunctionName As String = "ConstClassName - Sub New(1)"
+            Dim DoFunctionName As String = $"{ConstClassName} - Sub New(1)"
             Try
                 Me.CadSettingsView = _CadSettingsView
                 Me.PP = _PartProgram
