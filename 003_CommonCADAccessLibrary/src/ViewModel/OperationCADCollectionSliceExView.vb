@@ -114,6 +114,7 @@ Namespace ViewModel
 
             Set(ByVal value As Double)
                 CADAccessSettings.TessellationFactor = value
+                Me.CADAccessSettings.XMLSerialize(SettingsReader.FilePath)
                 OnPropertyChanged("TessellationFactor")
             End Set
         End Property
