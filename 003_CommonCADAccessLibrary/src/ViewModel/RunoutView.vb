@@ -34,6 +34,7 @@ Public Class RunoutView
         End Get
         Set(ByVal Value As RunoutPointView)
             _RunoutPointFromFeatureView = Value
+            If _RunoutPointFromCADView IsNot Nothing Then UpdateDeltaView()
             Me.OnPropertyChanged("RunoutPointFromFeatureView")
         End Set
     End Property
@@ -55,8 +56,8 @@ Public Class RunoutView
             IFromCAD = Value.PlaneVectorView.I
             JFromCAD = Value.PlaneVectorView.J
             KFromCAD = Value.PlaneVectorView.K
-            ' The delta is recomputed only when the CAD side is set, not when the feature side is.
-            ' Set RunoutPointFromFeatureView first.
+            ' The delta is recomputed when the CAD side is set, and when the feature side is set
+            ' after the CAD side.
             UpdateDeltaView()
             Me.OnPropertyChanged("RunoutPointFromCADView")
         End Set
