@@ -28,7 +28,7 @@ Public Class Converter_PCDToIsChecked__
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_PCDToIsChecked - ConvertBack()")
+        Return Binding.DoNothing
     End Function
 
 End Class
