@@ -31,7 +31,7 @@ Public Class Converter_PPToIsChecked__
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_PPToIsChecked - ConvertBack()")
+        Return Binding.DoNothing
     End Function
 
 End Class
