@@ -18,6 +18,23 @@ Public Class TreeViewHelper
 
             ' This copies user selections back into the attached property, so bindings see them.
             AddHandler view.SelectedItemChanged, AddressOf Test
+            AddHandler view.Unloaded, AddressOf OnViewUnloaded
+        End Sub
+
+        Private Sub OnViewUnloaded(sender As Object, e As RoutedEventArgs)
+            RemoveHandler view.SelectedItemChanged, AddressOf Test
+            RemoveHandler view.Unloaded, AddressOf OnViewUnloaded
+            If behaviors.ContainsKey(view) AndAlso behaviors(view) Is Me Then behaviors.Remove(view)
+            AddHandler view.Loaded, AddressOf OnViewLoaded
+        End Sub
+
+        Private Sub OnViewLoaded(sender As Object, e As RoutedEventArgs)
+            RemoveHandler view.Loaded, AddressOf OnViewLoaded
+            If Not behaviors.ContainsKey(view) Then
+                behaviors.Add(view, Me)
+                AddHandler view.SelectedItemChanged, AddressOf Test
+                AddHandler view.Unloaded, AddressOf OnViewUnloaded
+            End If
         End Sub
 
         Private Sub Test(sender As Object, e As RoutedPropertyChangedEventArgs(Of Object))
@@ -35,7 +52,7 @@ Public Class TreeViewHelper
     End Class
 
     ''' <summary>
-    ''' Each TreeView gets one behavior, made on its first value change. Entries are never removed.
+    ''' Each TreeView gets one behavior, made on its first value change. Entries are removed when the TreeView unloads and restored when it loads again.
     ''' </summary>
     Private Shared behaviors As Dictionary(Of DependencyObject, TreeViewSelectedItemBehavior) = New Dictionary(Of DependencyObject, TreeViewSelectedItemBehavior)()
 
