@@ -103,10 +103,9 @@ Public Class ViewModel_AutoCone
     <Category("Hit pattern")> <Browsable(True)>
     Public ReadOnly Property NumHitsPerRow As Integer
         Get
-            ' Division with "/" yields a Double, which is rounded to Integer on return using
-            ' banker's rounding. For example, 10 hits over 4 rows gives 2.5, which becomes 2. Zero
-            ' rows gives infinity or NaN, and the conversion then throws OverflowException.
-            Return NumHits / NumRows
+            ' Integer division with "\" truncates, so 10 hits over 4 rows gives 2. Zero rows gives 0.
+            If NumRows = 0 Then Return 0
+            Return NumHits \ NumRows
         End Get
     End Property
 
