@@ -10,7 +10,7 @@ Public Class ViewModel_PCDAlignment
     Private ReadOnly _PCDCmd As PCDLRN.Command
 
     Public Sub New(PCDCmd As Common.PCDWrapper.ClsCommandWrapper, parent As ViewModel_TreeView_Base)
-        MyBase.New(PCDCmd, Nothing)
+        MyBase.New(PCDCmd, parent)
 
         _PCDCmd = PCDCmd
         _PCDAlignCmnd = PCDCmd.AlignmentCommand
@@ -133,10 +133,10 @@ Public Class ViewModel_PCDAlignment
 
     Public ReadOnly Property Offset As String
         Get
-            ' "N3" gives three decimals with culture group separators. Commas are removed after
+            ' "N3" gives three decimals with culture group separators. Group separators are removed after
             ' padding, so the width can fall below 10. For example, 1234.5 becomes " 1,234.500"
             ' and then " 1234.500", nine characters.
-            Return _PCDAlignCmnd.Offset.ToString("N3").PadLeft(10).Replace(",", "")
+            Return _PCDAlignCmnd.Offset.ToString("N3").PadLeft(10).Replace(System.Globalization.NumberFormatInfo.CurrentInfo.NumberGroupSeparator, "")
         End Get
     End Property
 
