@@ -38,6 +38,7 @@ Public Class ViewModel_PCDCommands
         ' PartProgram and Application. It then starts the worker.
         Try
 
+            If i_AsyncWorker IsNot Nothing AndAlso i_AsyncWorker.IsBusy Then Return
             i_AsyncWorker = New BackgroundWorker
 
             AddHandler i_AsyncWorker.ProgressChanged, AddressOf bwAsync_ProgressChanged
@@ -110,6 +111,7 @@ Public Class ViewModel_PCDCommands
     Private _WCommandsWrapper As PCDWrapper.ClsCommandsWrapper
     ' Backing field for commandsWrapper
     Private _IsModified As Boolean
+    Private ReadOnly _ProgressLock As New Object
 
     ' Backing field for IsModified property
 #End Region
@@ -174,7 +176,7 @@ Public Class ViewModel_PCDCommands
                     End Select
                 Next
 
-                If _ListOfToolkitCommands.Count > 0 Then
+                If _ListOfToolkitCommands.Count > 0 AndAlso System.Diagnostics.Debugger.IsAttached Then
                     System.Diagnostics.Debugger.Break()
                 End If
 
@@ -293,8 +295,6 @@ Public Class ViewModel_PCDCommands
             Dim strElapsedTime As String = timeSpan.Hours.ToString().PadLeft(2, "0"c) + ":" + timeSpan.Minutes.ToString().PadLeft(2, "0"c) + ":" + timeSpan.Seconds.ToString().PadLeft(2, "0"c)
 
             Dim ClsDiSt As ClsStatusBarInfo = TryCast(e.UserState, ClsStatusBarInfo)
-
-            If Not Pcd Is Nothing Then Pcd.Visible = True
 
 
         Catch ex As Exception
@@ -450,14 +450,16 @@ Public Class ViewModel_PCDCommands
         Try
             Dim _ReadArea As ClsReadArea = _ThreadWorkObject.ReadArea
             For i = _ReadArea.StartIndex To _ReadArea.EndIndex
-                iCount += 1
                 Dim CommandWrapper = WCommandsWrapper.Item(i - 1)
+                SyncLock _ProgressLock
+                iCount += 1
                 StatusbarInfo.AnyKindOfObject = CommandWrapper
                 StatusbarInfo.Value = iCount
 
                 ' Same rule as the progress constructor: report every step below 200 commands,
                 ' otherwise every UpdateIntervalValue-th value of the shared counter.
                 If WCommandsWrapper.Count < 200 Then i_AsyncWorker.ReportProgress(iCount, StatusbarInfo) Else If iCount Mod UpdateIntervalValue = 0 Then i_AsyncWorker.ReportProgress(iCount, StatusbarInfo) ' Update after every 'Number of commands' steps
+                End SyncLock
 
                 Create_Children(CommandWrapper, Me, i_AsyncWorker)
             Next
