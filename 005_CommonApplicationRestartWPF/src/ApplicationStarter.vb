@@ -68,10 +68,11 @@ Friend Module ApplicationStarter
                 End If
 
                 ' --- keep UI responsive using the WPF Dispatcher ---
-                For index As Integer = 1 To ApplicationStarterPresenter.SleepInterval
+                Dim waitWatch As Stopwatch = Stopwatch.StartNew()
+                Do While waitWatch.ElapsedMilliseconds < ApplicationStarterPresenter.SleepInterval
                     Thread.Sleep(1)
                     DoEvents()
-                Next
+                Loop
 
                 sMethodDisplay = $"{sMethodName}  Sleepinterval : {ApplicationStarterPresenter.SleepInterval}"
                 Trace.WriteLine(sMethodDisplay)
