@@ -107,6 +107,7 @@ Public Class ClsExportToCoreView
                         ' Every item is counted, including items of neither type, so the count
                         ' always reaches the total.
                         counter += 1
+                        info = New ClsStatusBarInfo()
                         info.Message = text & " " & item.ID & " ... " & counter & " of " & icsvFeaturesCount
                         ' For example, 3 of 8 gives 37.5, which CInt rounds to 38. An empty
                         ' list never enters the loop, so there is no division by zero.
