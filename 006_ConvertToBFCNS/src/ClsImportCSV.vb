@@ -149,7 +149,9 @@ Public Class ClsImportCSV
             Return Nothing
         Finally
             ' Restores the cursor on every exit path, including cancellation.
-            Window_Main.Cursor = Cursors.Arrow
+            If Window_Main IsNot Nothing Then
+                Window_Main.Cursor = Cursors.Arrow
+            End If
         End Try
 
     End Function
