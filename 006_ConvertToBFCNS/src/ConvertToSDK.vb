@@ -310,10 +310,12 @@ Public Class ConvertToSDK
        If CurCSV_OPR IsNot Nothing Then
         Dim CurrentMMF_SurfacePoint As MMF_SurfacePoint = DirectCast(MMF_ExtendedSurfacePoint.GetInputData(RshKernel.Feature.VWMM.MSurfacePointTypeId.VWMM_SP_FORMB_3D), MMF_SurfacePoint)
 
-        If CurrentMMF_SurfacePoint IsNot Nothing Then
-         newCurrentICSVFeature.Orient = CurrentMMF_SurfacePoint.GetName
-        Else
-         newCurrentICSVFeature.Orient = Nothing
+        If CurCSV_OPR.CSVFeature IsNot Nothing Then
+         If CurrentMMF_SurfacePoint IsNot Nothing Then
+          CurCSV_OPR.CSVFeature.Orient = CurrentMMF_SurfacePoint.GetName
+         Else
+          CurCSV_OPR.CSVFeature.Orient = Nothing
+         End If
         End If
 
         If CurCSV_OPR.CSVFeature IsNot Nothing Then
@@ -641,10 +643,9 @@ Public Class ConvertToSDK
    Fill_NominalPointXYZAndNominalPointXYZ(CSVFeature, NominalPointXYZ, NominalVectorIJK, RefVectorIJK)
    Dim axisDir As New RshKernel.Math.MGVectorT(Of Double)(CSVFeature.I1, CSVFeature.J1, CSVFeature.K1)
 
-   ' This is an implicit conversion, not GetDoubleFromString. An empty or non-numeric Var1 or
-   ' Var2 throws here, the catch below shows a message, and Nothing is returned.
-   Dim Depth As Double = CSVFeature.Var1
-   Dim Width As Double = CSVFeature.Var2
+   ' An empty Var1 or Var2 gives 0; a non-numeric one shows a message and gives 0.
+   Dim Depth As Double = GetDoubleFromString(CSVFeature.Var1)
+   Dim Width As Double = GetDoubleFromString(CSVFeature.Var2)
 
    Dim nominalSquareSlot As New MFSquareSlot()
    ' As in DG, Var2 is passed in the width position and Var1 in the position after it.
@@ -729,10 +730,9 @@ Public Class ConvertToSDK
 
    For Each curMeasurePoint In OPR.FeatureInExecutionOrder
     Dim curfeature As RshKernel.Feature.IMMFeature
-    ' List.Find returns the first feature whose name contains the point's name, so a longer name
-    ' that merely includes it can be taken instead of an exact match. Only points converted
+    ' List.Find returns the first feature whose name equals the point's name. Only points converted
     ' earlier in the input order can be found this way.
-    curfeature = _IMMFeatureList.Find(Function(x) x.GetName.Contains(curMeasurePoint.CSVFeatureName))
+    curfeature = _IMMFeatureList.Find(Function(x) String.Equals(x.GetName, curMeasurePoint.CSVFeatureName))
 
     Dim currentMMF_SurfacePoint = TryCast(curfeature, MMF_SurfacePoint)
     ' If nothing matched, or the match is not a surface point, a new surface point is built from
@@ -1158,8 +1158,8 @@ Public Class ConvertToSDK
 
    Dim newCurrentICSVFeature As New ProcessINSFile.ClsCSVFeature()
    Fill_CSVFeatureFromMMFeature(newCurrentICSVFeature, curMMF_SquareSlot) ' mmfeature to ICSVfeature
-   newCurrentICSVFeature.Var1 = MFSquareSlot.GetWidth.ToString("F3")
-   newCurrentICSVFeature.Var2 = MFSquareSlot.GetLength.ToString("F3")
+   newCurrentICSVFeature.Var1 = MFSquareSlot.GetLength.ToString("F3")
+   newCurrentICSVFeature.Var2 = MFSquareSlot.GetWidth.ToString("F3")
 
    EG_ConvertToCSVFeature = newCurrentICSVFeature
   Catch ex As Exception
@@ -1178,9 +1178,9 @@ Public Class ConvertToSDK
 
    Dim newCurrentICSVFeature As New ProcessINSFile.ClsCSVFeature()
    Fill_CSVFeatureFromMMFeature(newCurrentICSVFeature, curMMF_RoundSlot) ' mmfeature to ICSVfeature
-   ' Var1 receives the width and Var2 the length.
-   newCurrentICSVFeature.Var1 = MFRoundSlot.GetWidth().ToString("F3")
-   newCurrentICSVFeature.Var2 = MFRoundSlot.GetLength().ToString("F3")
+   ' Var1 receives the length and Var2 the width.
+   newCurrentICSVFeature.Var1 = MFRoundSlot.GetLength().ToString("F3")
+   newCurrentICSVFeature.Var2 = MFRoundSlot.GetWidth().ToString("F3")
 
    Dx_ConvertToCSVFeature = newCurrentICSVFeature
   Catch ex As Exception
@@ -1235,6 +1235,8 @@ Public Class ConvertToSDK
 
    Dim currentcurrentICSVFeature As New ProcessINSFile.ClsCSVFeature()
    Fill_CSVFeatureFromMMFeature(currentcurrentICSVFeature, curMMF_Cylinder) ' mmfeature to ICSVfeature
+   currentcurrentICSVFeature.Var1 = (nominalCylinder.GetRadius() * 2).ToString("F3")
+   currentcurrentICSVFeature.Var2 = nominalCylinder.GetLength().ToString("F3")
 
    LD_ConvertToCSVFeature = currentcurrentICSVFeature
   Catch ex As Exception
@@ -1565,6 +1567,7 @@ Public Class ConvertToSDK
    Dim currentMMF_RoundSlot = TryCast(MM_Feature, MMF_RoundSlot)
    Dim currentMMF_SquareSlot = TryCast(MM_Feature, MMF_SquareSlot)
    Dim currentMMF_SurfacePoint = TryCast(MM_Feature, MMF_SurfacePoint)
+   Dim currentMMF_Cone = TryCast(MM_Feature, MMF_Cone)
 
 
    Dim NominalPointXYZ As RshKernel.Point.MGPointT(Of Double)
@@ -1607,6 +1610,12 @@ Public Class ConvertToSDK
     NominalPointXYZ = currentMMF_SquareSlot.getNominal().GetCenter()
     NominalVectorIJK = currentMMF_SquareSlot.getNominal().GetNormalDir.Value
     NominalPlaneIJK = currentMMF_SquareSlot.getNominal().GetXDir.Value
+   End If
+
+   If Not currentMMF_Cone Is Nothing Then
+    NominalPointXYZ = currentMMF_Cone.getNominal().GetCenter()
+    NominalVectorIJK = currentMMF_Cone.getNominal().GetNormalDir.Value
+    NominalPlaneIJK = currentMMF_Cone.getNominal().GetXDir.Value
    End If
 
    If Not currentMMF_SurfacePoint Is Nothing Then
