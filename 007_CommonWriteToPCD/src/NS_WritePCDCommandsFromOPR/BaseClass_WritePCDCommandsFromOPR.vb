@@ -438,6 +438,8 @@ Namespace NS_WritePCDCommandsFromOPR
         m_CadToPartDMISMatrix.TransformDataForward(bPointData, PCDLRN.ENUM_TRANSFORMATION_TYPES.TRANSFORM_POINT, PCDLRN.ENUM_PLANE_TYPE.ZMINUS)
         p = Point3.ConvertPointData(bPointData)
 
+        Cmds.InsertionPointAfter(Cmd)
+
         Cmd = Cmds.Add(PCDLRN.OBTYPE.PCD_ESTUP_MOVE, True)
         WriteFeaturesToPP.Schreibe_DMISLikeToPP.Sub_AssignArm(Cmd, CSVFeature.ArmAssignment, False)
 
@@ -698,6 +700,9 @@ Namespace NS_WritePCDCommandsFromOPR
                  ENUM_VWMP.INTERSECTION_SLOT_1SIDES_LEFT
 
               WriteFeaturesToPP.Schreibe_DMISLikeToPP.Schreibe_CONST_FEATURE(cmd, PCDLRN.OBTYPE.PCD_FEAT_DSLOT, aProjectedlistOfIds.ToList, CSVFeature.ArmAssignment, sUseCSVFeatureID, CSVFeature, Nothing, False)
+
+            Case Else
+              Return String.Empty
 
           End Select
 
