@@ -213,7 +213,7 @@ Namespace NS_WritePCDCommandsFromOPR
     			' if and else.
     			cmd.SetExpression("SL1==" & 1, 134)
     			cmds.InsertionPointAfter(cmd)
-    			Dim MoveToApproachFeature As Point = FeatureMoves.GetCentralMoveToApproachFeatureFlipDependent.ToLocalCoordinates(cmd)
+    			Dim MoveToApproachFeature As Point = FeatureMoves?.GetCentralMoveToApproachFeatureFlipDependent.ToLocalCoordinates(cmd)
     			' Without a central approach point, a fallback move to the element centre at the
     			' approach distance along the surface vector is written.
     			If MoveToApproachFeature IsNot Nothing Then
