@@ -220,10 +220,10 @@ Public Class ClsWriteAlignment
             ' the rotate command.
             Dim sLasLineID As String = cmdReference.id
             ' Walks forward from the current alignment's START_ALIGN to the END_ALIGN that closes
-            ' it and keeps the last LEVEL_ALIGN seen inside. The current alignment must be closed
-            ' by an END_ALIGN, because the loop has no other exit.
+            ' it and keeps the last LEVEL_ALIGN seen inside. The loop also stops at the end of the
+            ' program when no END_ALIGN follows.
             Do
-                cmdReference.Next()
+                If Not cmdReference.Next() Then Exit Do
                 Select Case cmdReference.Type
                     Case PCDLRN.OBTYPE.LEVEL_ALIGN
                         LevelAlignCmd = cmdReference.AlignmentCommand
@@ -692,7 +692,7 @@ Public Class ClsWriteAlignment
             Dim LevelAlignCmd As PCDLRN.AlignCmnd = Nothing
             Dim sLasLineID As String = cmdReference.id
             Do
-                cmdReference.Next()
+                If Not cmdReference.Next() Then Exit Do
                 Select Case cmdReference.Type
                     Case PCDLRN.OBTYPE.LEVEL_ALIGN
                         LevelAlignCmd = cmdReference.AlignmentCommand
