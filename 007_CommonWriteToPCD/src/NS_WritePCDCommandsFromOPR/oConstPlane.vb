@@ -225,6 +225,7 @@ Namespace NS_WritePCDCommandsFromOPR
                             'OK
                         Else
                             Dim sText As String = "This Plane Type is not yet supported: " & s
+                            MessageBox.Show(sText)
 
                         End If
 
