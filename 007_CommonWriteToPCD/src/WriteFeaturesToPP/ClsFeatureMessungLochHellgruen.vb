@@ -19,7 +19,8 @@ Public Class ClsFeatureMessungLochHellgruen
     End Sub
 
     ''' <summary>
-    ''' Returns sMeasFeatureID on success and an empty string after any exception. cmd is ByRef, so
+    ''' Returns sMeasFeatureID on success, and an empty string after any exception or when no
+    ''' feature is written for the standard part type. cmd is ByRef, so
     ''' on success the caller's cmd ends on the feature-name command added at the end. Depth is
     ''' ByVal, so a depth computed here does not reach the caller.
     ''' </summary>
@@ -148,9 +149,9 @@ Public Class ClsFeatureMessungLochHellgruen
                             Schreibe_KommentarNoReport(cmd, "$$ BEFEHLSFOLGE KRAGENRUNGLOCH MESSUNG " & curCSVFeature.MST.StrategyName & " FUER " & curCSVFeature.CSVFeatureName, curCSVFeature.ArmAssignment)
                             cmd = curCmnds.Add(PCDLRN.OBTYPE.Aux_Pt_OBTYPE, True)
                             Sub_AssignArm(cmd, curCSVFeature.ArmAssignment, False)
-                        ' If the part type is not Schaft, Gewindeteil or Senkschraube, no command
-                        ' is added, and cmd is still the command passed in when the fields below
-                        ' are written.
+                        ' If the part type is not Schaft, Gewindeteil or Senkschraube, no feature
+                        ' is added; a lowered prehit and retract are restored and the method
+                        ' returns an empty string.
                         Case "VWG_LE"   ' Final Line Scan
                             '26) Gewinde   NMW04-01 Außengewinde  nur Gewindeanfang und Gewindeende sowie den Innendurchmesser messen
                             Select Case curCSVFeature.Normteil.Typ
@@ -159,11 +160,14 @@ Public Class ClsFeatureMessungLochHellgruen
                                     Schreibe_KommentarNoReport(cmd, "$$ BEFEHLSFOLGE NORMTEIL-GEWINDE MESSUNG FUER " & curCSVFeature.CSVFeatureName, curCSVFeature.ArmAssignment)
                                     cmd = curCmnds.Add(PCDLRN.OBTYPE.Aux_Pt_OBTYPE, True)
                                     Sub_AssignArm(cmd, curCSVFeature.ArmAssignment, False)
+                                Case Else
+                                    sMeasFeatureID = String.Empty
+                                    GoTo RestoreLimits
                             End Select
 
                         Case "VWG_LD"
                             ' Only a Gewindestift adds a plane command. With any other part type,
-                            ' cmd stays the command passed in.
+                            ' the method returns an empty string, as for VWG_LE.
                             Select Case curCSVFeature.Normteil.Typ
                                 Case NORMTEILTYP.Gewindestift
                                     '26) Gewinde   NMW04-01 Außengewinde  nur Gewindeanfang und Gewindeende sowie den Innendurchmesser messen
@@ -232,6 +236,9 @@ Public Class ClsFeatureMessungLochHellgruen
                                             vecLotFußpunkt = Structures.Vektor3.GetOrthoganalProjectedVector(knoten4_Innendurchmesser.Point.ToVector, FeatureNormalVector)
                                             Depth = -(vecLotFußpunkt.Lenght - Durchmesser / 2)
                                     End Select
+                                Case Else
+                                    sMeasFeatureID = String.Empty
+                                    GoTo RestoreLimits
                             End Select
                         Case "VWG_LB"
                             useTrajectory = True
@@ -408,6 +415,7 @@ Public Class ClsFeatureMessungLochHellgruen
             'PP-Programmierung für das Prehit bzw. für den Retract
             cmd = curCmnds.FindByUniqueID(FeatNameUID.Hi, FeatNameUID.Lo)
 
+RestoreLimits:
             ' The limit is restored only if this class lowered it. Clearing the flag lets the next
             ' feature lower it again.
             If m_IsPrehitWasSetToASmalerValue = True AndAlso isPrehitRetractMode = False Then
