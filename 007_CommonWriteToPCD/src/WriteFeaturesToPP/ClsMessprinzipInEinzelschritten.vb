@@ -243,7 +243,6 @@ Public Class ClsMessprinzipInEinzelschritten
                                                                               LocalAccObjectNames,
                                                                               curCSVFeature.ID)
                         Case Else
-                            Stop
 
                             ' An unknown operation ends in the catch below, and the feature is
                             ' reported as not written.
@@ -252,7 +251,6 @@ Public Class ClsMessprinzipInEinzelschritten
                 Else
                     Dim cIPELine As IppDmsNS.IPE_Line = curCSVFeature.IppDmsFeature.IPELine
                     If cIPELine Is Nothing = False Then
-                        Stop
                         ' #########################################################################################################
                         ' We cannot determine the statrpoint of the vector and therefore the lenght of the vector
                         ' The IppDMS-Database that is exported by Catia does not contain this value.            
@@ -488,9 +486,11 @@ NextStepCreateDimensions:
 
                                 ''' Rückwärtskompatibel, nur ausführen, wenn es nicht in der PP-Datei ist
                                 If curCSVFeature.IsInReplaceByFeatureMode OrElse
-                                    VerifyIf.IsFeaturePresentInPP(Parent, curCSVFeature) = False Then cmd = LocalMitIPPObject.Schreibe_AutoFeature(cmd)
-                                cmd.ID = curCSVFeature.CSVFeatureName
-                                Schreibe_DMISLikeToPP.Schreibe_ZugehörendesQualitätskriteriumFürCSVFeature(cmd, curCSVFeature, Nothing, ENUM_DIM_OUTPUTTYPE.PCD_BOTH, Nothing)
+                                    VerifyIf.IsFeaturePresentInPP(Parent, curCSVFeature) = False Then
+                                    cmd = LocalMitIPPObject.Schreibe_AutoFeature(cmd)
+                                    cmd.ID = curCSVFeature.CSVFeatureName
+                                    Schreibe_DMISLikeToPP.Schreibe_ZugehörendesQualitätskriteriumFürCSVFeature(cmd, curCSVFeature, Nothing, ENUM_DIM_OUTPUTTYPE.PCD_BOTH, Nothing)
+                                End If
 
                             Case "VWG_HM"
                                 ' ############################################################################################################################
