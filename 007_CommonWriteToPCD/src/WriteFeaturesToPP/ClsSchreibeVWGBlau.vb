@@ -1014,6 +1014,7 @@ Namespace WriteFeaturesToPP
                 Successful = True
 
             Catch exc As Exception
+                Successful = False
                 System.Windows.MessageBox.Show(exc.Message, CurrentSubName, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Warning)
             Finally
                 ' Runs on every exit, including the early Exit Try paths and exceptions, so the
