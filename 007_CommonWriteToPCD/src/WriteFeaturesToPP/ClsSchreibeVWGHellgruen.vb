@@ -446,7 +446,7 @@ Namespace WriteFeaturesToPP
                                 Dim resResultSlot As String = GetID.GetNextID(curCSVFeature, GetID.ENUM_GETNEXTID_TYPE.SLOT)
                                 resMeasFeature = FeatureMessungLochHellgruen.SchreibeMeasFeature(cmd, curCSVFeature, curCSVFeature.MeasureDepth, LochMessung.FeatHits, resResultSlot)
                             Case Else
-                                FeatureMessungLochHellgruen.SchreibeMeasFeature(cmd, curCSVFeature, curCSVFeature.MeasureDepth, LochMessung.FeatHits, curCSVFeature.CSVFeatureName)
+                                resMeasFeature = FeatureMessungLochHellgruen.SchreibeMeasFeature(cmd, curCSVFeature, curCSVFeature.MeasureDepth, LochMessung.FeatHits, curCSVFeature.CSVFeatureName)
                         End Select
 
                 End Select
