@@ -723,8 +723,9 @@ Namespace WriteFeaturesToPP
                     ' one.
                     cmds.InsertionPointAfter(cmd)
 
-                    ' Only type 648 creates a new command here; for any other value, cmd still
-                    ' refers to the previously used command when the lines below run.
+                    ' Only type 648 creates a new command here; types 649 to 651 are skipped, and
+                    ' for any other value cmd still refers to the previously used command when the
+                    ' lines below run.
                     Select Case oneALNFeature.PCDFeaturetyp
 
                         Case 648
@@ -733,10 +734,13 @@ Namespace WriteFeaturesToPP
                             cmd.PutText(oneALNFeature.DVal.ToString(), PCDLRN.ENUM_FIELD_TYPES.FLD_DISTANCE, 0)
 
                         Case 649
+                            Continue For
 
                         Case 650
+                            Continue For
 
                         Case 651
+                            Continue For
 
                     End Select
 
