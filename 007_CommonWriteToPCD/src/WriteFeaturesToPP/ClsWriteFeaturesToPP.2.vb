@@ -153,7 +153,7 @@ Namespace WriteFeaturesToPP
                             Case NORMTEILTYP.vdaSPS
                                 Select Case WriteMode.IsWrittenAS
                                     Case ClsWriteMode.ENUM_WRITTEN_AS.nothingPMP, ClsWriteMode.ENUM_WRITTEN_AS.nothingCMD, ClsWriteMode.ENUM_WRITTEN_AS.nothing
-                                        Debugger.Break()
+                                        If Debugger.IsAttached Then Debugger.Break()
                                         If Localize IsNot Nothing Then
                                             item.ReasonWhyFeatureCouldNotBeWritten = String.Format("{0} - {1} ({2})", WriteMode.IsWrittenAS, ResourceCSVConverter.TheAssignedNormteilTypIsNotSupported_ToolTip, NORMTEILTYP.vdaSPS)
                                         End If
@@ -184,7 +184,7 @@ Namespace WriteFeaturesToPP
                             If CSVOperation.CSVFeature.Hitpattern IsNot Nothing Then
                                 Dim VWLochMessung As ClsVWLochMessung = CSVOperation.CSVFeature.Hitpattern.VWLochMessung
                                 If VWLochMessung IsNot Nothing Then
-                                    If VWLochMessung.MP.HasErrorsDuringAccessCAD Then
+                                    If VWLochMessung.MP IsNot Nothing AndAlso VWLochMessung.MP.HasErrorsDuringAccessCAD Then
                                         Dim sError As String = String.Empty
                                         Dim sCaption As String = String.Empty
                                         Dim sQuestion As String = String.Empty
