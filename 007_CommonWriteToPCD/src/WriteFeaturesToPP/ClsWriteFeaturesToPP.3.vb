@@ -308,8 +308,6 @@ Partial Public Class ClsWriteFeaturesToPP
                 cmd.SetToggleString(1, CType(794, PCDLRN.ENUM_FIELD_TYPES), 0) '794 
                 cmd.ReDraw()
 
-                SchreibeAbhängigeEbeneImElement(Cornerpunkt)
-
                 '**** Cornerpunkt ****
                 'Befehle : Ebene aufnehmen
                 cmds.InsertionPointAfter(cmd)
@@ -492,6 +490,7 @@ Partial Public Class ClsWriteFeaturesToPP
                 '******************************************************************************************************************
                 'Setzen Chk-h-rps.Chg=1
                 '******************************************************************************************************************
+                cmds.InsertionPointAfter(cmd)
                 cmd = cmds.Add(CType(195, PCDLRN.OBTYPE), True)
                 Dim lpFDC As PCDLRN.FlowControlCmd
                 lpFDC = cmd.FlowControlCommand()
