@@ -309,7 +309,7 @@ Namespace WriteFeaturesToPP
             Try
 
 
-                If (curEl.T1 <> "" And curEl.T1 <> "" And curEl.T1 <> "") Then
+                If (curEl.T1 <> "" Or curEl.T2 <> "" Or curEl.T3 <> "") Then
 
 
                     cmds.InsertionPointAfter(cmd)
