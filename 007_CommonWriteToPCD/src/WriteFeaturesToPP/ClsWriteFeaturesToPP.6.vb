@@ -448,9 +448,9 @@ Namespace WriteFeaturesToPP
                         sIDP1 = curOPR.FeatureInExecutionOrder(1).IDFullNameInPP
                         sIDP2 = curOPR.FeatureInExecutionOrder(0).IDFullNameInPP
 
-                        ' This method writes only for operation names containing "_VB". Any other
+                        ' This method writes only for operation names containing "_VH". Any other
                         ' name writes nothing.
-                        If curOPR.Name.Contains("_VB") Then
+                        If curOPR.Name.Contains("_VH") Then
 
                             Dim cmdPunkte As PCDLRN.Command = Nothing
                             ' Unlike Schreibe_VB, the projected point ID here is built from the
