@@ -351,7 +351,9 @@ Namespace WriteFeaturesToPP
 
             Try
 
+                Dim prevCmd As PCDLRN.Command = cmd
                 SchreibeAutoElementKoordinatenUndVektor(curEl, bDualArm)
+                If cmd Is prevCmd Then Exit Sub
 
                 ' HF_ String ggf. vor Namen setzen
                 If Not HFString Is Nothing Then
