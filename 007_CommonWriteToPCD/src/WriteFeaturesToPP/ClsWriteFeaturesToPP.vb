@@ -460,15 +460,14 @@ Public Partial Class ClsWriteFeaturesToPP
                 Loop While count <= 10
 
                 Dim bIsAlignExists As Boolean = False
-                ' Checks the command right after the part command. Only an alignment with ID "WKS"
-                ' and file "WKS.ALN", compared case-insensitively, counts as already saved; this
-                ' compares against the literal "WKS", not sAlgnID.
+                ' Checks the command right after the part command. Only an alignment with ID sAlgnID
+                ' and file "WKS.ALN", compared case-insensitively, counts as already saved.
                 FoundAlign.[Next]()
                 If FoundAlign.Type = OBTYPE.ALIGNMENT_CMD Then
                     Dim AlignCmd As AlignCmd = FoundAlign.AlignmentCommand
                     Dim sAlignCode As String = FoundAlign.GetText(ENUM_FIELD_TYPES.AFTER_TYPE_FIELD)
                     Dim sAlignName As String = FoundAlign.GetText(ENUM_FIELD_TYPES.ALIGNNAME_FIELD)
-                    If String.Equals(sAlignCode.ToUpper, "WKS") AndAlso String.Equals(sAlignName.ToUpper, "WKS.ALN") Then
+                    If String.Equals(sAlignCode.ToUpper, sAlgnID.ToUpper) AndAlso String.Equals(sAlignName.ToUpper, "WKS.ALN") Then
                         bIsAlignExists = True
                     End If
                 End If
