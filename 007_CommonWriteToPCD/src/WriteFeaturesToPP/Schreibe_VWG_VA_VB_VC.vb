@@ -128,7 +128,8 @@ Public Class ClsSchreibeTip
                         lastComentID = cmd.ActiveTipCommand.TipID
                     End If
                     ' Because cmd is ByRef, the caller's reference now points at the new tip
-                    ' command instead of the feature command it passed in.
+                    ' command, if it is kept, instead of the feature command it passed in.
+                    Dim prevCmd As Command = cmd
                     cmd = curCMDS.Add(60, True) 'Achtung cmd wird ersetzt!
                     With cmd.ActiveTipCommand
                         .SetShankVector(tip_vektor.I, tip_vektor.J, tip_vektor.K)
@@ -138,6 +139,7 @@ Public Class ClsSchreibeTip
                         ' it is removed and not tracked.
                         If String.Equals(.TipID, lastComentID) Then
                             cmd.Remove()
+                            cmd = prevCmd
                         Else
                             ' Only tip commands that are kept go into RecentAddedCommandsList.
                             Dim curCommandgWrap As New ClsCommandWrapper(cmd, Nothing)
