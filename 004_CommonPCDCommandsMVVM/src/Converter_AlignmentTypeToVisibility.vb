@@ -38,7 +38,7 @@ Public Class Converter_AlignmentTypeToVisibility
 
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_PPToIsChecked - ConvertBack()")
+        Return Binding.DoNothing
     End Function
 
 End Class
@@ -63,7 +63,7 @@ Public Class Converter_Test
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_PPToIsChecked - ConvertBack()")
+        Return Binding.DoNothing
     End Function
 
 End Class
@@ -104,7 +104,7 @@ Public Class Converter_Arm1AssignmentToVisibility
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_Arm1AssignmentToVisibility - ConvertBack()")
+        Return Binding.DoNothing
     End Function
 
 
@@ -145,7 +145,7 @@ Public Class Converter_Arm2AssignmentToVisibility
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_Arm2AssignmentToVisibility - ConvertBack()")
+        Return Binding.DoNothing
     End Function
 
 
@@ -191,7 +191,7 @@ Public Class Converter_ArmAssignmentToBackColorBrush
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_ArmAssignmentToBackColor - ConvertBack()")
+        Return Binding.DoNothing
     End Function
 
 
@@ -324,7 +324,7 @@ Public Class Converter_CommandTypeToVisibility
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_PPToIsChecked - ConvertBack()")
+        Return Binding.DoNothing
     End Function
 
 End Class
@@ -356,7 +356,7 @@ Public Class Converter_ERuleToVisibility
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_ERuleToVisibility - ConvertBack()")
+        Return Binding.DoNothing
     End Function
 
 
@@ -382,7 +382,7 @@ Public Class Converter_PCDCommandToImage
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.ConvertBack
-        Return New NotImplementedException(String.Format("{0} - {1}", NameOf(Converter_PCDCommandToImage), NameOf(ConvertBack)))
+        Return Binding.DoNothing
     End Function
 
 End Class
@@ -414,7 +414,7 @@ Public Class Converter_IsDimensionToVisibility
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_IsDimensionToVisibility - ConvertBack()")
+        Return Binding.DoNothing
     End Function
 
 End Class
@@ -440,7 +440,7 @@ Public Class Converter_IsNothingToVisibility
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_IsNothingToVisibility - ConvertBack()")
+        Return Binding.DoNothing
     End Function
 
 
@@ -478,7 +478,7 @@ Public Class Converter_ObtypeTo_SlotVector_Visibility
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return New NotImplementedException("Converter_ObtypeTo_SlotVector_Visibility - ConvertBack()")
+        Return Binding.DoNothing
     End Function
 
 End Class
@@ -532,7 +532,7 @@ Public Class Converter_ViewModelToImage
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.ConvertBack
-        Return New NotImplementedException(String.Format("{0} - {1}", NameOf(Converter_ViewModelToImage), NameOf(ConvertBack)))
+        Return Binding.DoNothing
     End Function
 
 End Class
