@@ -20,7 +20,7 @@ Public Class ClsPCDFeatureSet
     ''' </summary>
     Public Sub New(ByVal _WCmd As ClsCommandWrapper)
         MyBase.New(_WCmd)
-        Dim _Caption = "ConstClassName - Sub New(2)"
+        Dim _Caption = $"{ConstClassName} - Sub New(2)"
         Try
             Me._PCDFeatures = New List(Of ClsPCDFeature)
 
