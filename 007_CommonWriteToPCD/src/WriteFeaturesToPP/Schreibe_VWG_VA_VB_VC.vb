@@ -393,9 +393,9 @@ Public Class ClsSchreibeVx
                     OPR_Feature_1 = curOPR.FeatureInExecutionOrder.Item(1).IDFullNameInPP
                     OPR_Feature_2 = curOPR.FeatureInExecutionOrder.Item(0).IDFullNameInPP
 
-                    ' Only names containing "_VB" produce output. Here the projected point is
+                    ' Only names containing "_VH" produce output. Here the projected point is
                     ' named after the point feature, not after the operation.
-                    If curOPR.Name.Contains("_VB") Then
+                    If curOPR.Name.Contains("_VH") Then
                         Dim cmd1 As Command = Nothing
                         cmd1 = WriteVOpr.Schreibe_ProjezierterPunkt(cmd, "PP_" & OPR_Feature_2, OPR_Feature_2, OPR_Feature_1)
                         Schreibe_DMISLikeToPP.Schreibe_Abstand(cmd1, curOPR.Name, cmd1.ID, OPR_Feature_2, curOPR.CSVFeature, "3D", "NONE")
