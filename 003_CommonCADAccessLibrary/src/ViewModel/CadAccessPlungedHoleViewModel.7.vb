@@ -369,8 +369,8 @@ Partial Public Class CadAccessPlungedHoleViewModel
 						Throw New Exception("VM_PCDLRN.PP Is Nothing")
 					End If
 					Dim myCommands As PCDLRN.Commands = Me.PP.Commands
-					' The current command is captured once, and every inserted point is placed
-					' relative to it.
+					' Each inserted point is placed after the one written before it, starting
+					' from the command that was current before writing started.
 					Dim myCurrentCommand As PCDLRN.Command = myCommands.CurrentCommand
 					Dim myUIDList As New List(Of ClsUID)
 					' The surface, alignment and hit lists are filled in lock step, one entry per
@@ -399,8 +399,9 @@ Partial Public Class CadAccessPlungedHoleViewModel
 																myHitPoint.Vector.I.ToString,
 																myHitPoint.Vector.J.ToString,
 																myHitPoint.Vector.K.ToString,
-																	  myCurrentCommand)
+																	  myAddVectorPoint)
 						myUIDList.Add(New ClsUID(myAddVectorPoint))
+						myCurrentCommand = myAddVectorPoint
 					Next
 					' Answering No keeps all inserted commands in the part program.
 					Dim myResult As MessageBoxResult = MessageBox.Show("Delete Commands?", "Delete", MessageBoxButton.YesNo, MessageBoxImage.Error)
