@@ -96,8 +96,9 @@ Namespace ViewModel
 
                         ' A feature whose MP starts with "VWB" is skipped when it has no
                         ' DesiredPoint. Every other MP goes through, and with an empty
-                        ' DesiredPoint it uses the bare key names.
-                        If Not aPlungedHoleINSData.MP.StartsWith("VWB") OrElse Not String.IsNullOrEmpty(aCADPointView.DesiredPoint) Then
+                        ' DesiredPoint it uses the bare key names. A text point has no MP
+                        ' (Nothing) and is skipped as well.
+                        If aPlungedHoleINSData.MP IsNot Nothing AndAlso (Not aPlungedHoleINSData.MP.StartsWith("VWB") OrElse Not String.IsNullOrEmpty(aCADPointView.DesiredPoint)) Then
 
                             Select Case aPlungedHoleINSData.MP
 
