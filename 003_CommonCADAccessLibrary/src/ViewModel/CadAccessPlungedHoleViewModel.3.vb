@@ -375,8 +375,10 @@ Partial Public Class CadAccessPlungedHoleViewModel
                 Case Else                     'More then two RPFound try to find in close vicinity of edge if measured point BK otherwise more then 2
                     If MessprinzipToCompare = "VWBK" Then
                         Dim _RP_0 As RunoutPointView = FindRunoutPointWithClosestDistanceToEdge(_RunoutPointViews)
-                        ReturnValue = _RP_0.RunoutPoint
-                        _RunoutCADPointView = _RP_0.CADPointView
+                        If _RP_0 IsNot Nothing Then
+                            ReturnValue = _RP_0.RunoutPoint
+                            _RunoutCADPointView = _RP_0.CADPointView
+                        End If
                     Else
                         Dim _RP_0 As RunoutPointView = FindRunoutPointClosestToPlane(_RunoutPointFromFeatureToAnalyze, _RunoutPointViews)
 
