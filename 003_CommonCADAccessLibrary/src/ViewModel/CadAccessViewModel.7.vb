@@ -171,6 +171,7 @@ Namespace ViewModel
 
         Private Sub ReadESFFeature(obj As Object)
             Const MethodName As String = ConstClassName & " - " & "Command_ReadESFFeature"
+            Dim esfDialogCmd As PCDLRN.Command = Nothing
 
             Try
                 SwitchCursor(Cursors.Wait)
@@ -217,6 +218,7 @@ Namespace ViewModel
                 ' through the message sent after the points are built, under the same setting.
                 If CADSettingsView.OpenESFDialog = True Then
                     DispatcherTimer_ESFDialog.IsEnabled = True
+                    esfDialogCmd = cmd
                     cmd.Dialog2(ESFDialog)
                 End If
 
@@ -347,6 +349,10 @@ Namespace ViewModel
                 SwitchCursor(Cursors.Arrow)
             Catch ex As Exception
                 SwitchCursor(Cursors.Arrow)
+                If esfDialogCmd IsNot Nothing Then
+                    DispatcherTimer_ESFDialog.IsEnabled = False
+                    WeakReferenceMessenger.Default.Send(New Messages.CloseESFDialog(esfDialogCmd, PCDConnect.PCDConnect.Get_PCDProcessHandle()))
+                End If
                 MessageBox.Show(ex.Message,
                                 MethodName,
                                 MessageBoxButton.OK,
