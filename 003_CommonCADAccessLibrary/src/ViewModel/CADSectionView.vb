@@ -208,10 +208,11 @@ Namespace ViewModel
 
 #Region "Eval Methods UICommands"
     Private Sub bwAsync_DoWork_SchreibeCADPunkte(ByVal sender As Object, ByVal e As DoWorkEventArgs)
+      Dim AppVisible As Boolean = False
       Try
-        Dim AppVisible As Boolean = Cmd.Application.Visible
+        AppVisible = Cmd.Application.Visible
         If AppVisible = True Then
-          Cmd.Application.Visible = True
+          Cmd.Application.Visible = False
         End If
         ' Each run starts a new list, so UIDs written by an earlier run are no longer held in
         ' WrittenCommandsList.
@@ -304,6 +305,7 @@ Namespace ViewModel
         i_AsyncWorker.ReportProgress(0, statusBarInfo)
 
       Catch ex As Exception
+        If AppVisible = True Then Cmd.Application.Visible = True
         Throw
       End Try
     End Sub
