@@ -166,7 +166,7 @@ Partial Public Module ProcessINSFile
         BeforeLaseCutAfterStart = 3
     End Enum
 
-    ''' <summary>The arm a command is written for (004 names ARM_MASTER/ARM_SLAVE, 007 arm1/arm2/Slave).</summary>
+    ''' <summary>The arm a command is written for (the command tree, Common.PCDCommandsMVVM, names ARM_MASTER/ARM_SLAVE; the writers, Common.WriteToPCD, arm1/arm2/Slave).</summary>
     Public Enum ENUM_ARMASSIGNMENT
         arm1 = 1
         ARM_MASTER = 1
