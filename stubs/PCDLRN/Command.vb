@@ -2,10 +2,10 @@
 
 ' What one command holds; a Command is a cursor onto one of these (Prev/Next move it).
 Friend Class Rec
-    Friend T As OBTYPE
+    Friend Type As OBTYPE
     Friend Hi, Lo, Arm As Integer
     Friend Marked, ShowIDOnCad, Skipped As Boolean
-    Friend ReadOnly F As New Dictionary(Of String, String)
+    Friend ReadOnly Fields As New Dictionary(Of String, String)
     Friend ReadOnly Toolkit As New Dictionary(Of String, Object)
     Friend Feat As FeatCmd, Dimn As DimensionCmd, Align As AlignCmnd, Move As MoveCmd
     Friend Flow As FlowControlCmd, Comm As Comment, Tip As ActiveTipCmd, Inner As ToolkitInternalCommands
@@ -19,7 +19,7 @@ Friend Class Rec
     Friend ReadOnly Property Id As String
         Get
             Dim s As String = Nothing
-            Return If(F.TryGetValue(Key(ENUM_FIELD_TYPES.ID, 0), s), s, "")
+            Return If(Fields.TryGetValue(Key(ENUM_FIELD_TYPES.ID, 0), s), s, "")
         End Get
     End Property
 
@@ -27,7 +27,7 @@ Friend Class Rec
     ' X constructed feature, U auto (DCC) feature, F other feature, "" none.
     Friend ReadOnly Property Kind As String
         Get
-            Select Case T
+            Select Case Type
                 Case OBTYPE.START_ALIGN, OBTYPE.END_ALIGN, OBTYPE.LEVEL_ALIGN, OBTYPE.ROTATE_ALIGN, OBTYPE.ROTATE_OFFSET_ALIGN,
                      OBTYPE.TRANS_ALIGN, OBTYPE.TRANSOFF_ALIGN, OBTYPE.RECALL_ALIGN, OBTYPE.ALIGNMENT_CMD, OBTYPE.ALIGNMENT_LOC_ROT,
                      OBTYPE.ALIGNRECALL_ROTATE, OBTYPE.AlignSave, OBTYPE.ALIGNEND, OBTYPE.AlignTransAlign, OBTYPE.AlignTransoffAlign
@@ -96,7 +96,7 @@ Public Class Command
 
     Public ReadOnly Property Type As OBTYPE
         Get
-            Return R.T
+            Return R.Type
         End Get
     End Property
 
@@ -131,7 +131,7 @@ Public Class Command
     ' The host describes each command in words; the stand-in gives the name of its type.
     Public ReadOnly Property TypeDescription As String
         Get
-            Return R.T.ToString()
+            Return R.Type.ToString()
         End Get
     End Property
 
@@ -151,13 +151,13 @@ Public Class Command
 
     ' Field values by field type and index; toggles and expressions are kept as their text.
     Public Function PutText(value As String, field As ENUM_FIELD_TYPES, Optional index As Integer = 0) As Boolean
-        R.F(Rec.Key(field, index)) = value
+        R.Fields(Rec.Key(field, index)) = value
         Return True
     End Function
 
     Public Function GetText(field As ENUM_FIELD_TYPES, Optional index As Integer = 0) As String
         Dim s As String = Nothing
-        Return If(R.F.TryGetValue(Rec.Key(field, index), s), s, "")
+        Return If(R.Fields.TryGetValue(Rec.Key(field, index), s), s, "")
     End Function
 
     Public Function GetFieldValue(field As ENUM_FIELD_TYPES, Optional index As Integer = 0) As String

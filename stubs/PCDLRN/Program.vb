@@ -100,7 +100,7 @@ End Class
 ' The program's command list: 1-based, new commands go after the insertion point, which then moves onto them.
 Public Class Commands
     Friend ReadOnly L As New List(Of Rec)
-    Private Ip As Rec
+    Private InsertionPoint As Rec
     Private LastUid As Integer
     Private Shared LastProgram As Integer
     Private ReadOnly Hi As Integer = Threading.Interlocked.Increment(LastProgram)
@@ -117,15 +117,15 @@ Public Class Commands
         End Get
     End Property
 
-    Private Function H(r As Rec) As Command
+    Private Function Wrap(r As Rec) As Command
         Return If(r Is Nothing, Nothing, New Command(Me, r))
     End Function
 
     ' By ID (a String) or by 1-based position; Nothing when absent. Item is also called as a statement, so it is a method and At the default.
     Public Function Item(index As Object) As Command
-        If TypeOf index Is String Then Return If(CStr(index) = "", Nothing, H(L.FindLast(Function(r) String.Equals(r.Id, CStr(index), StringComparison.OrdinalIgnoreCase))))
+        If TypeOf index Is String Then Return If(CStr(index) = "", Nothing, Wrap(L.FindLast(Function(r) String.Equals(r.Id, CStr(index), StringComparison.OrdinalIgnoreCase))))
         Dim i As Integer = CInt(index)
-        Return If(i >= 1 AndAlso i <= L.Count, H(L(i - 1)), Nothing)
+        Return If(i >= 1 AndAlso i <= L.Count, Wrap(L(i - 1)), Nothing)
     End Function
 
     Default Public ReadOnly Property At(index As Object) As Command
@@ -136,37 +136,37 @@ Public Class Commands
 
     Friend Function NewRec(type As OBTYPE) As Rec
         LastUid += 1
-        Return New Rec With {.T = If(type = OBTYPE.TRANS_OFFSET_ALIGN, OBTYPE.TRANSOFF_ALIGN, type), .Hi = Hi, .Lo = LastUid, .Arm = CInt(Parent.CurrentArm)}
+        Return New Rec With {.Type = If(type = OBTYPE.TRANS_OFFSET_ALIGN, OBTYPE.TRANSOFF_ALIGN, type), .Hi = Hi, .Lo = LastUid, .Arm = CInt(Parent.CurrentArm)}
     End Function
 
     Public Function Add(type As OBTYPE, Optional autoPosition As Boolean = True) As Command
         Dim r As Rec = NewRec(type)
-        L.Insert(If(Ip Is Nothing, L.Count, L.IndexOf(Ip) + 1), r)
-        Ip = r
+        L.Insert(If(InsertionPoint Is Nothing, L.Count, L.IndexOf(InsertionPoint) + 1), r)
+        InsertionPoint = r
         ' A new tip command starts with the tip in force before it: its ID and its diameter (THEO_DIA_FIELD, which the host puts).
         If type = OBTYPE.ACTIVE_TIP Then
-            Dim before As Rec = L.Take(L.IndexOf(r)).LastOrDefault(Function(p) p.T = OBTYPE.ACTIVE_TIP)
+            Dim before As Rec = L.Take(L.IndexOf(r)).LastOrDefault(Function(p) p.Type = OBTYPE.ACTIVE_TIP)
             r.Tip = New ActiveTipCmd With {.TipID = If(before?.Tip?.TipID, "")}
             Dim d As String = Nothing
-            If before IsNot Nothing AndAlso before.F.TryGetValue(Rec.Key(ENUM_FIELD_TYPES.THEO_DIA_FIELD, 0), d) Then r.F(Rec.Key(ENUM_FIELD_TYPES.THEO_DIA_FIELD, 0)) = d
+            If before IsNot Nothing AndAlso before.Fields.TryGetValue(Rec.Key(ENUM_FIELD_TYPES.THEO_DIA_FIELD, 0), d) Then r.Fields(Rec.Key(ENUM_FIELD_TYPES.THEO_DIA_FIELD, 0)) = d
         End If
-        Return H(r)
+        Return Wrap(r)
     End Function
 
     ' A removed command is in no list: the insertion point stays where the removal left it.
     Public Sub InsertionPointAfter(cmd As Command)
-        If cmd Is Nothing OrElse L.Contains(cmd.R) Then Ip = cmd?.R
+        If cmd Is Nothing OrElse L.Contains(cmd.R) Then InsertionPoint = cmd?.R
     End Sub
 
     Friend Sub Remove(r As Rec)
         Dim i As Integer = L.IndexOf(r)
         If i < 0 Then Return
-        If Ip Is r Then Ip = If(i > 0, L(i - 1), Nothing)
+        If InsertionPoint Is r Then InsertionPoint = If(i > 0, L(i - 1), Nothing)
         L.RemoveAt(i)
     End Sub
 
     Public Function FindByUniqueID(hi As Integer, lo As Integer) As Command
-        Return H(L.Find(Function(r) r.Hi = hi AndAlso r.Lo = lo))
+        Return Wrap(L.Find(Function(r) r.Hi = hi AndAlso r.Lo = lo))
     End Function
 
     ' 1-based position, 0 when the command is not in this list.
@@ -176,24 +176,24 @@ Public Class Commands
 
     Public ReadOnly Property LastCommand As Command
         Get
-            Return H(L.LastOrDefault())
+            Return Wrap(L.LastOrDefault())
         End Get
     End Property
 
     Public ReadOnly Property CurrentCommand As Command
         Get
-            Return H(If(Ip, L.LastOrDefault()))
+            Return Wrap(If(InsertionPoint, L.LastOrDefault()))
         End Get
     End Property
 
     ' The last alignment start or recall at or before the insertion point.
     Public ReadOnly Property CurrentAlignment As Command
         Get
-            Dim i As Integer = If(Ip Is Nothing, L.Count - 1, L.IndexOf(Ip))
-            Do While i >= 0 AndAlso L(i).T <> OBTYPE.START_ALIGN AndAlso L(i).T <> OBTYPE.RECALL_ALIGN
+            Dim i As Integer = If(InsertionPoint Is Nothing, L.Count - 1, L.IndexOf(InsertionPoint))
+            Do While i >= 0 AndAlso L(i).Type <> OBTYPE.START_ALIGN AndAlso L(i).Type <> OBTYPE.RECALL_ALIGN
                 i -= 1
             Loop
-            Return If(i < 0, Nothing, H(L(i)))
+            Return If(i < 0, Nothing, Wrap(L(i)))
         End Get
     End Property
 End Class
