@@ -61,7 +61,7 @@ Public Class DmisMatrix
         u = {u(0) / l, u(1) / l, u(2) / l}
         Dim w() As Double = Cross(v, u)
         Dim axes() As PointData = {P(u(0), u(1), u(2)), P(w(0), w(1), w(2)), P(v(0), v(1), v(2))}
-        Dim a As Integer = Select1(plane)
+        Dim a As Integer = LevelAxisIndex(plane)
         PrimaryAxis = axes((5 - a) Mod 3)
         SecondaryAxis = axes((3 - a) Mod 3)
         TertiaryAxis = axes((4 - a) Mod 3)
@@ -69,7 +69,7 @@ Public Class DmisMatrix
     End Sub
 
     ' 0 for the X axis planes, 1 for Y, 2 for Z (the level axis).
-    Private Shared Function Select1(plane As ENUM_PLANE_TYPE) As Integer
+    Private Shared Function LevelAxisIndex(plane As ENUM_PLANE_TYPE) As Integer
         Select Case plane
             Case ENUM_PLANE_TYPE.XPLUS, ENUM_PLANE_TYPE.XMINUS : Return 0
             Case ENUM_PLANE_TYPE.YPLUS, ENUM_PLANE_TYPE.YMINUS : Return 1
