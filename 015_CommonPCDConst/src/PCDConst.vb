@@ -7,7 +7,7 @@
 ''' </summary>
 Public Module PCDConst
 
-    ' Data set "all": ClsWriteFeaturesToPP.9 writes an edge's secondary vector as
+    ' Data set "all": ClsWriteFeaturesToPP writes an edge's secondary vector as
     ' PutVector(19, FDAT_ALL, ...) in one place and as PutVector(19, 2, ...) in another.
     Public Const FDAT_ALL As Integer = 2
     Public Const FCOORD_GLOBAL As Integer = 0
