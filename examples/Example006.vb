@@ -12,7 +12,7 @@ Imports ConvertToBFC_NS.ViewModel
 Module Example006
 
     Public Sub Run(args As String())
-        Dim csvFile = If(args.Length > 0, args(0), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "sample.csv"))
+        Dim inFile = If(args.Length > 0, args(0), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "sample.csv"))
         Dim outFile = If(args.Length > 1, args(1), Path.Combine(Path.GetTempPath(), "sample.DMCV"))
 
         Dim app As New Application With {.ShutdownMode = ShutdownMode.OnExplicitShutdown}
@@ -21,15 +21,15 @@ Module Example006
                 Dim vm As New ViewModel_MainWindow With {.BFCFileName = outFile}
                 Dim window As New Window_ConvertToBFC(vm)
                 window.Show()
-                If Path.GetExtension(csvFile).ToUpper = ".BFC" Then
+                If Path.GetExtension(inFile).ToUpper = ".BFC" Then
                     ' Loads the BFC file, which the SDK stand-in refuses for want of a licence.
-                    Await New ClsImportBFC().ImportTheBFCFilesAsync(csvFile, vm)
+                    Await New ClsImportBFC().ImportTheBFCFilesAsync(inFile, vm)
                 Else
                     ' Reads the file, writes the output and closes the window.
-                    Await New ClsImportCSV().ImportTheCSVFilesAsync({csvFile}, vm)
+                    Await New ClsImportCSV().ImportTheCSVFilesAsync({inFile}, vm)
                     Console.WriteLine(If(File.Exists(outFile), "Written: ", "Not written: ") & outFile)
                 End If
-                If {csvFile, outFile}.Any(Function(f) Path.GetExtension(f).ToUpper = ".BFC") Then
+                If {inFile, outFile}.Any(Function(f) Path.GetExtension(f).ToUpper = ".BFC") Then
                     ' The SDK features converted before the refusal become feature view models.
                     Await New ClsCreateViewModelSDKFeatures().CreateViewModelSDKFeaturesAsync(vm)
                     Console.WriteLine("Feature view models built: " & If(vm.VM_MMFeatures?.FeatureNames.Count, 0))
