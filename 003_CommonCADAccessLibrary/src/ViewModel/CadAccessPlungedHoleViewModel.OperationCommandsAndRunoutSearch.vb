@@ -36,7 +36,7 @@ Partial Public Class CadAccessPlungedHoleViewModel
 
     ''' <summary>
     ''' This property is backed by _Command_CADIntersectPoint and runs
-    ''' Command_ExecuteCADIntersectLine.
+    ''' CommandCADIntersectLineExecute.
     ''' </summary>
     Public ReadOnly Property Command_CADIntersectLine As RelayCommand.RelayCommand
         Get

@@ -573,7 +573,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_ReadFeature() As RelayCommand
             Get
                 If _Command_ReadFeature Is Nothing Then
-                    ' Always executable. No state is checked before ReadFeatureFromParent runs.
+                    ' Always executable. No state is checked before ReadFeature runs.
                     _Command_ReadFeature = New RelayCommand(AddressOf ReadFeature, Function() True)
                 End If
                 Return _Command_ReadFeature

@@ -404,7 +404,7 @@ Namespace ViewModel
         Public ReadOnly Property Command_UpdateFeature As RelayCommand
             Get
                 If _Command_UpdateFeature Is Nothing Then
-                    ' Writing the results back is delegated entirely to CallMasterKontur. No
+                    ' Writing the results back is delegated entirely to ExecuteUpdateFeature. No
                     ' update status is checked here, so the button visibility set by
                     ' Command_ComputeHits is the only gate.
                     _Command_UpdateFeature = New RelayCommand(Sub(obj) Me.ExecuteUpdateFeature(),
@@ -551,7 +551,7 @@ Namespace ViewModel
                 If _Command_IntersectCADWithLine Is Nothing Then
                     _Command_IntersectCADWithLine = New RelayCommand(Sub(obj)
                                                                          ' TryCast passes Nothing when the parameter is not a
-                                                                         ' Line, so IntersectCADWithLine receives Nothing
+                                                                         ' Line, so CADIntersectLine receives Nothing
                                                                          ' rather than an exception being raised here.
                                                                          Me.CADIntersectLine(TryCast(obj, Line))
                                                                      End Sub,
