@@ -49,7 +49,7 @@ Public Class ClsWritePCDCommandsFromCSVFeature
 
     ''' <summary>
     ''' The auto feature the feature's PCD type names (a vector point for a point) at its nominal. As
-    ''' ClsWriteFeaturesToPP.9 fills CSV auto features, the diameter or slot length (Var1) goes to the
+    ''' ClsWriteFeaturesToPP.AutoElementParameter fills CSV auto features, the diameter or slot length (Var1) goes to the
     ''' length, the slot width (Var2) to the station and the slot's main axis (I1 J1 K1) to the second normal.
     ''' </summary>
     Public Function Schreibe_AutoFeature(ByRef cmd As Command) As Command

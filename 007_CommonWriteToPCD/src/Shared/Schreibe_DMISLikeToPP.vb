@@ -106,7 +106,7 @@ Public Module Schreibe_DMISLikeToPP
         Return cmd
     End Function
 
-    ''' <summary>The location axis of each tolerance type, as 006 and ClsWriteFeaturesToPP.6 read them: 10/11/12 X/Y/Z, 4 the diameter (a slot's width), 13 a slot's length, 2 the surface.</summary>
+    ''' <summary>The location axis of each tolerance type, as 006 and ClsWriteFeaturesToPP.AbstandIXVIVANUndVx read them: 10/11/12 X/Y/Z, 4 the diameter (a slot's width), 13 a slot's length, 2 the surface.</summary>
     Private ReadOnly TolAxis As New Dictionary(Of String, OBTYPE) From {
         {"10", OBTYPE.DIMENSION_X_LOCATION}, {"11", OBTYPE.DIMENSION_Y_LOCATION}, {"12", OBTYPE.DIMENSION_Z_LOCATION},
         {"4", OBTYPE.DIMENSION_D_LOCATION}, {"13", OBTYPE.DIMENSION_L_LOCATION}, {"2", OBTYPE.DIMENSION_T_LOCATION}}
@@ -701,7 +701,7 @@ Public Module Schreibe_DMISLikeToPP
     End Function
 
     ''' <summary>The X, Y, Z and 3D distances between the two features of a DIST operation, with the bounds of the feature's
-    ''' tolerances 10, 11, 12 and 4 (the types ClsWriteFeaturesToPP.6 reads for them).</summary>
+    ''' tolerances 10, 11, 12 and 4 (the types ClsWriteFeaturesToPP.AbstandIXVIVANUndVx reads for them).</summary>
     Public Function Schreibe_AlleVierAbstandMerkmale(ByRef cmd As Command, curOPR As CSV_OPR, curCSVFeature As ClsCSVFeature, Is2D As Boolean) As Command
         Dim f1 As String = GiveMe.TheFeatureNameFromPartProgram(curOPR.FeatureInExecutionOrder(0), cmd.Parent)
         Dim f2 As String = GiveMe.TheFeatureNameFromPartProgram(curOPR.FeatureInExecutionOrder(1), cmd.Parent)
