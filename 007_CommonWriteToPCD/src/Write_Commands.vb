@@ -16,11 +16,10 @@ Namespace Write_CommandsToPP
 Public Module Write_Group
     ''' <summary>A group start and its end directly after cmd; the start is where the group's commands go.</summary>
     Public Function Schreibe_GroupCommandStartEnd(cmd As Command, sGroupID As String, ByRef Start_GroupCmd As Command, ByRef End_GroupCmd As Command) As Boolean
-        Dim c As Command = cmd
-        Start_GroupCmd = NewCmd(c, OBTYPE.PC_GROUP, 0)
+        Start_GroupCmd = NewCmd(cmd, OBTYPE.PC_GROUP, 0)
         Start_GroupCmd.ID = sGroupID
         Done(Start_GroupCmd)
-        End_GroupCmd = Done(NewCmd(c, OBTYPE.PC_GROUPEND, 0))
+        End_GroupCmd = Done(NewCmd(cmd, OBTYPE.PC_GROUPEND, 0))
         Start_GroupCmd.Parent.InsertionPointAfter(Start_GroupCmd)
         Return True
     End Function
