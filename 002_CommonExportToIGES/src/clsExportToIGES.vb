@@ -445,7 +445,7 @@ Public Class ClsIgesHeader
             Dim HeaderString As String = String.Empty
             For itm As Integer = 0 To  _HeaderList.Count - 1
                 ' This is the number the next output line will get, 1-based. It is taken before
-                ' this item may add a line.
+                ' this item may add a line, so the closing line counts again after a split.
                 Dim index As Integer = HeaderLines.Count + 1
                 Dim item As String = _HeaderList.Item(itm)
                 Dim isStringIndex As Boolean = StringIndex.Contains(itm + 1)
@@ -486,7 +486,7 @@ Public Class ClsIgesHeader
                     ' characters
                     ' "1H,,1H,,,,,,7,38,7,38,14,,1.000000,2,2HMM,,,,0.010000,0.000000,,,5,0,,;".
                     ' That becomes one line padded to 72 plus "G      1", 80 characters in all.
-                    Dim strLine As String = HeaderString.PadRight(72) + String.Format("G{0}", index.ToString.PadLeft(7))
+                    Dim strLine As String = HeaderString.PadRight(72) + String.Format("G{0}", (HeaderLines.Count + 1).ToString.PadLeft(7))
                     HeaderLines.Add(strLine)
                 End If
             Next
