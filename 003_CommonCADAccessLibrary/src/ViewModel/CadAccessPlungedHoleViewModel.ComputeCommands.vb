@@ -32,13 +32,14 @@ Namespace ViewModel
           Dim sProcedureName As String = $"{NameOf(CadAccessViewModel)} - {NameOf(Command_WriteCadPolyLinesOnSurface)}"
 
           Try
-            ' The wait cursor is reset both after success and in the catch.
+            ' The wait cursor is reset after success, on a cancelled dialog and in the catch.
             SwitchCursor(Cursors.Wait)
 
             Dim pacdcmnd As PCDLRN.Command = GetCurrentCommand()
 
             'PCD Dialog wurde abgebrochen
             If pacdcmnd Is Nothing Then
+              SwitchCursor(Cursors.Arrow)
               Return
             End If
 
