@@ -17,7 +17,7 @@ Public Class Converter_AlignmentTypeToVisibility
 
         Try
 
-            Dim alignmenttype As String = value
+            Dim alignmenttype As String = value?.ToString()
 
             Select Case alignmenttype
                 Case "TRANSOFF_ALIGN",
@@ -28,8 +28,6 @@ Public Class Converter_AlignmentTypeToVisibility
             End Select
 
         Catch ex As Exception
-            ' A value that cannot be converted to String ends here, and the element stays
-            ' Visible.
             MessageBox.Show(ex.Message, "Converter_PPToIsChecked - Convert()", MessageBoxButton.OK, MessageBoxImage.Warning)
         End Try
 
