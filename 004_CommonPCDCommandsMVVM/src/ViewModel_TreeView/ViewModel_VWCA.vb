@@ -30,13 +30,12 @@ Namespace ViewModel_TreeView
 
             Try
 
-                ' The command is stored only after this read succeeds. If the read throws, _PCDCmd
-                ' stays Nothing, and Type, Feature and LoadChildren then work on a Nothing
-                ' command.
+                ' The command is set before the read, so Type and LoadChildren still have it when
+                ' the read fails.
+                _PCDCmd = PCDCmd
                 _VWCA = New VW_CA(New oCSVSettings)
                 _VWCA.Read_FromCommand_VWHoleFeature(PCDCmd)
 
-                _PCDCmd = PCDCmd
 
             Catch ex As Exception
                 MessageBox.Show(ex.Message, String.Format("{0} - Sub New()", NameOf(ViewModel_VWCA)), MessageBoxButton.OK, MessageBoxImage.Exclamation)

@@ -29,12 +29,12 @@ Namespace ViewModel_TreeView
             MyBase.New(New Common.PCDWrapper.ClsCommandWrapper(PCDCmd, Nothing), parent, True)
 
             Try
-                ' The command is stored only after this read succeeds. If the read throws, _PCDCmd
-                ' stays Nothing, and Feature and LoadChildren then work on a Nothing command.
+                ' The command is set before the read, so LoadChildren still has it when the read
+                ' fails.
+                _PCDCmd = PCDCmd
                 _VWDx = New VW_DG(New oCSVSettings)
                 _VWDx.Read_FromCommand_VWHoleFeature(PCDCmd)
 
-                _PCDCmd = PCDCmd
 
             Catch ex As Exception
                 MessageBox.Show(ex.Message, String.Format("{0} - Sub New()", NameOf(ViewModel_VWDx)), MessageBoxButton.OK, MessageBoxImage.Exclamation)

@@ -24,12 +24,12 @@ Namespace ViewModel_TreeView
             MyBase.New(New Common.PCDWrapper.ClsCommandWrapper(PCDCmd, Nothing), parent, True)
 
             Try
-                ' The command is stored only after this read succeeds. If the read throws, _PCDCmd
-                ' stays Nothing and Feature and LoadChildren work on a Nothing command.
+                ' The command is set before the read, so LoadChildren still has it when the read
+                ' fails.
+                _PCDCmd = PCDCmd
                 _VWLx = New ClsVWStandardPart(New oCSVSettings)
                 _VWLx.Read_FromCommand_VWHoleFeature(PCDCmd)
 
-                _PCDCmd = PCDCmd
 
             Catch ex As Exception
                 MessageBox.Show(ex.Message, String.Format("{0} - Sub New()", NameOf(ViewModel_VWLx)), MessageBoxButton.OK, MessageBoxImage.Exclamation)
