@@ -620,10 +620,10 @@ Namespace ViewModel
         Public Sub EventHandlerIDHasChanged(Optional ID As String = Nothing)
             Dim strFct As String = $"{NameOf(CadAccessViewModel)} - {NameOf(EventHandlerIDHasChanged)}"
             Try
-                ' Execution carries on after the break, so an empty ID still produces a name made
-                ' of the suffix alone.
+                ' Execution carries on after the break (taken only under a debugger), so an empty
+                ' ID still produces a name made of the suffix alone.
                 If String.IsNullOrEmpty(ID) Then
-                    Debugger.Break()
+                    If Debugger.IsAttached Then Debugger.Break()
                 End If
 
                 _GroupIDCadPolyLinesOnSurface = $"{ID}_CadPolyLinesOnSurface"

@@ -500,7 +500,7 @@ Namespace ViewModel
 
             Try
                 If String.IsNullOrEmpty(ID) = True Then
-                    Debugger.Break()
+                    If Debugger.IsAttached Then Debugger.Break()
                 End If
 
                 ' The group name is derived from the feature ID. For example, ID "F1" gives
