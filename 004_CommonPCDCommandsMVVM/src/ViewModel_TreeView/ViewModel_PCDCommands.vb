@@ -386,9 +386,8 @@ Public Class ViewModel_PCDCommands
             UpdateIntervalValue = CInt(_wrappedCommands.Count / 100) ' Update after every 1% progress
             UpdateIntervalValue = IIf(UpdateIntervalValue = 0, 1, UpdateIntervalValue)
 
-            ' Tree nodes are built in this constructor only inside this block, so with
-            ' multithreading off the model comes back without children. NumThreads = 1 then only
-            ' shapes the read areas.
+            ' With multithreading off, NumThreads = 1 gives one read area over all commands, and
+            ' the calling thread builds the nodes itself.
             If IsMultiThreadingEnabled Then
                 iCount = 0
                 For Z As Integer = 1 To NumThreads
@@ -406,6 +405,8 @@ Public Class ViewModel_PCDCommands
                 For Each thrdAny As Thread In _ThreadList
                     thrdAny.Join() 'Blocks the calling thread until the thread terminates
                 Next
+            Else
+                ThreadWorkCreateChildren(New ClsCommandsWrapper.ClsThreadWorkObject(Nothing, 1, _ReadAreaList(0), sender, e))
             End If
 
             Dim _EndCreateTime As TimeSpan = Date.Now - _StartCallTime
