@@ -852,7 +852,7 @@ Public Class ConvertToSDK
    Dim baseRadius As Double = GetDoubleFromString(CSVFeature.Var1)
    Dim angle As Double = GetDoubleFromString(CSVFeature.Var2)
 
-   nominalCone.Init(NominalPointXYZ, NominalVectorIJK, 0, 0, 0)
+   nominalCone.Init(NominalPointXYZ, NominalVectorIJK, angle, baseRadius, 0)
 
    Dim baseHeigth As Double
    Dim coneLength As Double
