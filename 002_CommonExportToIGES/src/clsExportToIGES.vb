@@ -445,7 +445,7 @@ Public Class ClsIgesHeader
             Dim HeaderString As String = String.Empty
             For itm As Integer = 0 To  _HeaderList.Count - 1
                 ' This is the number the next output line will get, 1-based. It is taken before
-                ' this item may add a line, so the closing line counts again after a split.
+                ' this item may add a line, so the closing line below counts the lines anew.
                 Dim index As Integer = HeaderLines.Count + 1
                 Dim item As String = _HeaderList.Item(itm)
                 Dim isStringIndex As Boolean = StringIndex.Contains(itm + 1)

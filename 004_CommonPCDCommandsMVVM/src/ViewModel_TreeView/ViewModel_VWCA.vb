@@ -36,7 +36,6 @@ Namespace ViewModel_TreeView
                 _VWCA = New VW_CA(New oCSVSettings)
                 _VWCA.Read_FromCommand_VWHoleFeature(PCDCmd)
 
-
             Catch ex As Exception
                 MessageBox.Show(ex.Message, String.Format("{0} - Sub New()", NameOf(ViewModel_VWCA)), MessageBoxButton.OK, MessageBoxImage.Exclamation)
             End Try

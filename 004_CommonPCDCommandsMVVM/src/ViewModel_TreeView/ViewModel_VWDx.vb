@@ -35,7 +35,6 @@ Namespace ViewModel_TreeView
                 _VWDx = New VW_DG(New oCSVSettings)
                 _VWDx.Read_FromCommand_VWHoleFeature(PCDCmd)
 
-
             Catch ex As Exception
                 MessageBox.Show(ex.Message, String.Format("{0} - Sub New()", NameOf(ViewModel_VWDx)), MessageBoxButton.OK, MessageBoxImage.Exclamation)
             End Try

@@ -30,7 +30,6 @@ Namespace ViewModel_TreeView
                 _VWLx = New ClsVWStandardPart(New oCSVSettings)
                 _VWLx.Read_FromCommand_VWHoleFeature(PCDCmd)
 
-
             Catch ex As Exception
                 MessageBox.Show(ex.Message, String.Format("{0} - Sub New()", NameOf(ViewModel_VWLx)), MessageBoxButton.OK, MessageBoxImage.Exclamation)
             End Try
